@@ -1,0 +1,26 @@
+namespace TelmeTro.Wizards.Stages
+{
+    partial class BaseWizardStageUI
+    {
+        private System.ComponentModel.IContainer components;
+
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing && (components != null))
+            {
+                components.Dispose();
+            }
+            base.Dispose(disposing);
+        }
+
+        private void InitializeComponent()
+        {
+            this.SuspendLayout();
+            this.AutoScaleDimensions = new System.Drawing.SizeF(6F, 13F);
+            this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font;
+            this.Name = "BaseWizardStageUI";
+            this.Load += new System.EventHandler(this.BaseWizardStageUI_Load);
+            this.ResumeLayout(false);
+        }
+    }
+}
