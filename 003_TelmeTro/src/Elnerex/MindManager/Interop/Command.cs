@@ -29,7 +29,6 @@ namespace Elnerex.MindManager.Interop
     /// Bridges .NET events to the COM connection point of ICommandEvents, so subscribing with +=
     /// advises the host.
     /// </summary>
-    [ComImport]
     [ComEventInterface(typeof(ICommandEvents), typeof(ICommandEvents))]
     [TypeIdentifier("1e1d4af9-6640-49c1-a33b-8ce8b47c9785", "Elnerex.MindManager.Interop.ICommandEvents_Event")]
     public interface ICommandEvents_Event

@@ -9,7 +9,7 @@ namespace Elnerex.MindManager.Interop
     [ComImport]
     [TypeIdentifier]
     [Guid("4E860C54-F02D-4550-B416-C37D553EE5E6")]
-    public interface IDocument : IBaseObject
+    public partial interface IDocument : IBaseObject
     {
         string Guid { [DispId(1002)] [return: MarshalAs(UnmanagedType.BStr)] get; }
 

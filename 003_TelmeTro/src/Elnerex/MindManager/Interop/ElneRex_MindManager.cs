@@ -54,24 +54,6 @@ namespace Elnerex.MindManager.Interop
         mmDataContainerTypeCustomProperties
     }
 
-    [TypeIdentifier("1e1d4af9-6640-49c1-a33b-8ce8b47c9785", "Elnerex.MindManager.Interop.MmDirectory")]
-    public enum MmDirectory
-    {
-        mmDirectoryApplication = 1,
-        mmDirectorySystem,
-        mmDirectoryMyMaps,
-        mmDirectoryTemplates,
-        mmDirectoryImages,
-        mmDirectoryBackgroundImages,
-        mmDirectoryIcons,
-        mmDirectoryShapes,
-        mmDirectoryMapParts,
-        mmDirectoryStyles,
-        mmDirectoryMapMarkerLists,
-        mmDirectoryMacros,
-        mmDirectoryLocal
-    }
-
     /// <summary>
     /// Bit flags that can be combined with a bitwise OR to subscribe to several events at once, for
     /// example ObjectAdded | ObjectDeleted = 3.
@@ -207,7 +189,8 @@ namespace Elnerex.MindManager.Interop
     public enum MmEdition
     {
         mmEdition17,
-        mmEdition17Enterprise
+        mmEdition17Enterprise,
+        mmEdition14Professional = 0
     }
 
     [TypeIdentifier("1e1d4af9-6640-49c1-a33b-8ce8b47c9785", "Elnerex.MindManager.Interop.MmEventTime")]
@@ -319,7 +302,6 @@ namespace Elnerex.MindManager.Interop
     /// </summary>
     [ComEventInterface(typeof(IOptionPaneEvents), typeof(IOptionPaneEvents))]
     [TypeIdentifier("1e1d4af9-6640-49c1-a33b-8ce8b47c9785", "Elnerex.MindManager.Interop.IOptionPaneEvents_Event")]
-    [ComImport]
     public interface IOptionPaneEvents_Event
     {
         event IOptionPaneEvents_SubmitEventHandler Submit;
@@ -353,7 +335,7 @@ namespace Elnerex.MindManager.Interop
     [Guid("2B9C5AF5-3DA0-4600-BC9F-E697394A4FA6")]
     [TypeIdentifier]
     [ComImport]
-    public interface ITopic : IDocumentObject, IBaseObject
+    public partial interface ITopic : IDocumentObject, IBaseObject
     {
         bool IsValid
         {

@@ -23,7 +23,7 @@ namespace Elnerex.MindManager.Interop
     /// Subscribing to Fire advises the IEventEvents connection point on the host.
     /// </summary>
     [TypeIdentifier("1e1d4af9-6640-49c1-a33b-8ce8b47c9785", "Elnerex.MindManager.Interop.IEventEvents_Event")]
-    [ComImport, ComEventInterface(typeof(IEventEvents), typeof(IEventEvents))]
+    [ComEventInterface(typeof(IEventEvents), typeof(IEventEvents))]
     public interface IEventEvents_Event
     {
         event IEventEvents_FireEventHandler Fire;
