@@ -40,6 +40,7 @@ namespace Elnerex.MindManager.Host
         public Events Events => _events;
         public Ribbon Ribbon => _ribbon;
         public TaskPanes TaskPanes => _taskPanes;
+        public CommandsClass AllCommands => _commands;
         public TaskPanesClass Panes => _taskPanes;
         public RibbonClass RibbonTabs => _ribbon;
         public bool GetTrialExpired() => TrialExpired;
