@@ -2,6 +2,7 @@
 
 using System;
 using System.Collections.Generic;
+using System.IO;
 using Elnerex.MindManager.Interop;
 
 #endregion
@@ -20,7 +21,11 @@ namespace Elnerex.MmExcelExportAddIn
         private const string _fileExtension = "csv";
         private const string _internalMenuCommandName = "SendToExcelCommand";
 
+        private const string _progId = "Elnerex.MmExcelExportAddIn.Connect";
+        private const string _ribbonGroupUri = "http://www.elnerex.com/MindManager/Ribbon/2007/SendToGroup";
+
         private Command _menuCommand;
+        private Control _ribbonControl;
 
         #endregion
 
@@ -31,6 +36,48 @@ namespace Elnerex.MmExcelExportAddIn
         /// </summary>
         private InteractiveSendToExcelCommand()
         {
+        }
+
+        /// <summary>
+        /// Creates the host command, hooks its events and puts it on the ribbon.
+        /// </summary>
+        /// <param name="addIn">Excel Export Addin</param>
+        public InteractiveSendToExcelCommand(ExcelExportAddIn addIn) : base(addIn)
+        {
+            _menuCommand = _application.Commands.Add(_progId, _internalMenuCommandName);
+            _menuCommand.Caption = MmExcelExportAddIn.SendToExcelCommandCaption;
+            _menuCommand.ToolTip = MmExcelExportAddIn.SendToExcelCommandToolTip;
+            // The icons ship beside the add-in's assembly.
+            string folder = Path.GetDirectoryName(typeof(InteractiveSendToExcelCommand).Assembly.Location);
+            _menuCommand.ImagePath = Path.Combine(folder, _smallImageFilename);
+            _menuCommand.LargeImagePath = Path.Combine(folder, _largeImageFilename);
+            _menuCommand.Click += OnClick;
+            _menuCommand.UpdateState += OnUpdateState;
+
+            RibbonGroup group = _application.Ribbon.Tabs.FindRibbonTab(MmRibbonTab.mmRibbonTabHome).Groups.FindRibbonGroupByUri(_ribbonGroupUri);
+            _ribbonControl = group.GroupControls.AddButton(_menuCommand, 0);
+        }
+
+        #endregion
+
+        #region IDisposable Members
+
+        /// <summary>
+        /// Takes the command off the ribbon and unhooks its events.
+        /// </summary>
+        public void Dispose()
+        {
+            if (_ribbonControl != null)
+            {
+                _ribbonControl.Delete();
+                _ribbonControl = null;
+            }
+            if (_menuCommand != null)
+            {
+                _menuCommand.Click -= OnClick;
+                _menuCommand.UpdateState -= OnUpdateState;
+                _menuCommand = null;
+            }
         }
 
         #endregion

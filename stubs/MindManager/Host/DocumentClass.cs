@@ -45,8 +45,8 @@ namespace Elnerex.MindManager.Host
         public DocumentWindow Window => null;
         public MapMarkerGroups MapMarkerGroups => null;
         public Range Range(MmRange Range, bool includeFiltered = false) => null;
-        public ExternalDocument ExternalDocument => null;
-        public Calendar Calendar => null;
+        public ExternalDocument ExternalDocument { get; } = new ExternalDocumentClass();
+        public Calendar Calendar { get; } = new CalendarClass();
 
         internal void Fire(MmDocumentEventFlags flag, object source) => _app.Fire(flag, this, source);
     }
@@ -119,7 +119,7 @@ namespace Elnerex.MindManager.Host
         }
 
         public string Xml { get; set; }
-        public Task Task { get; set; }
+        public Task Task { get; set; } = new TaskClass();
         public TextFont Font { get; set; }
         public Notes Notes { get; set; }
         public Shape Shape { get; set; }
@@ -132,7 +132,7 @@ namespace Elnerex.MindManager.Host
         public SubTopicsLayout SubTopicsLayout => null;
         public TextLabels TextLabels => null;
         public BusinessTopic BusinessTopic => null;
-        public DataContainer DataContainer => null;
+        public DataContainer DataContainer => Properties;
         public void AddControlStripType(string pControlStripTypeUri) { }
         public void RemoveControlStripType(string pControlStripTypeUri) { }
         public void SetLevelOfDetail(int Level) { }
@@ -152,7 +152,7 @@ namespace Elnerex.MindManager.Host
         public void Insert(Topic pTopic, int index = 0) => throw new NotSupportedException();
     }
 
-    public class SelectionClass : Selection
+    public partial class SelectionClass : Selection
     {
         readonly DocumentClass _document;
         readonly List<object> _items = new List<object>();
