@@ -71,6 +71,7 @@ namespace Elnerex.MmExcelExportAddIn
          {
             using (StreamWriter writer = new StreamWriter(filePath, false, Encoding.GetEncoding(codePage)))
             {
+               writer.NewLine = "\r\n";
                List<string> fields = new List<string>();
                if (_settings.AddHeader)
                {

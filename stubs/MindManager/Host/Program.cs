@@ -21,6 +21,9 @@ namespace Elnerex.MindManager.Host
                 if (args[i] == "--edition" && i + 1 < args.Length) edition = (MmEdition)Enum.Parse(typeof(MmEdition), args[++i]);
                 else dlls.Add(args[i]);
             }
+            // An add-in's own dependencies are found beside it.
+            AppDomain.CurrentDomain.AssemblyResolve += (s, e) => dlls.Select(d => System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(d)), new AssemblyName(e.Name).Name + ".dll"))
+                .Where(System.IO.File.Exists).Select(Assembly.LoadFrom).FirstOrDefault();
             System.Windows.Forms.Application.EnableVisualStyles();
             var app = new ApplicationClass(edition);
             using (var window = new HostWindow(app))
