@@ -107,7 +107,7 @@ namespace Elnerex.MmExcelExportAddIn
       /// </summary>
       public string DurationString
       {
-         get { return _startDate == DateTime.MinValue || _dueDate == DateTime.MinValue ? string.Empty : string.Format(_durationFormat, _durationInDays); }
+         get { return _startDate == null || _dueDate == null ? string.Empty : string.Format(_durationFormat, _durationInDays); }
       }
 
       /// <summary>

@@ -131,18 +131,18 @@ public class SendToExcelTests : IDisposable
         task.DueDate = new DateTime(2024, 1, 2);
         task.Resources = "Ann, Bob";
         task.EffortMinutes = 1200;
+        ((TaskClass)_a2.Task).Milestone = true;
         _a1.Properties.Add("Cost", 5);
         _a2.Properties.Add("Owner", "Bob");
         _a2.Properties.Add("cost", 7);
         _b.Properties.Add("Hidden", "x", false);
         var settings = new ExcelExportAddInExportSettings(true, includeEffort) { LayoutType = LayoutType.OutlinedLayout, AddCustomProperties = true };
-        string effort = includeEffort ? "," : "";
 
         string[] lines = Export(settings, new List<Topic> { _a, _b });
 
         Assert.Equal("Level 1,Level 2,Priority,Progress,Start Date,Due Date,Duration (days),Resources,Milestone" + (includeEffort ? ",Effort (days)" : "") + ",Cost,Owner", lines[0]);
         Assert.Equal(",A1,1,0.5000,2024-01-01,2024-01-02,         2,\"Ann, Bob\",0" + (includeEffort ? ",       2.5" : "") + ",5,", lines[2]);
-        Assert.Equal(",A2,,,,,,," + effort + ",7,Bob", lines[3]);
+        Assert.Equal(",A2,,,,,,,1" + (includeEffort ? ",         0" : "") + ",7,Bob", lines[3]);
         Assert.Equal(5, lines.Length);
     }
 
