@@ -45,12 +45,12 @@ Public Class Connect
         setMMapp(Nothing, Nothing)
         m_applicationtaskpane.Delete()
         m_applicationtaskpane = Nothing
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(mmCommand2)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(mmChallenge)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(mmIdea)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(mmInspiration)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(eventHandler)
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(mmCommand)
+        If System.Runtime.InteropServices.Marshal.IsComObject(mmCommand2) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(mmCommand2)
+        If System.Runtime.InteropServices.Marshal.IsComObject(mmChallenge) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(mmChallenge)
+        If System.Runtime.InteropServices.Marshal.IsComObject(mmIdea) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(mmIdea)
+        If System.Runtime.InteropServices.Marshal.IsComObject(mmInspiration) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(mmInspiration)
+        If System.Runtime.InteropServices.Marshal.IsComObject(eventHandler) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(eventHandler)
+        If System.Runtime.InteropServices.Marshal.IsComObject(mmCommand) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(mmCommand)
         m_ApplicationWindow = Nothing
         m_ApplicationObject = Nothing
         o_addInInstance = Nothing

@@ -477,7 +477,8 @@ Module mdlBranches
                     writer.WriteEndElement()
                 End If
             Next
-            writer.WriteEndElement()
+            ' A full end tag, so that a set without branches is read back by BranchesLoad.
+            writer.WriteFullEndElement()
 
         Next
 
@@ -511,7 +512,7 @@ Module mdlBranches
                 End If
             Next
 
-            writer.WriteEndElement()
+            writer.WriteFullEndElement()
 
         Next
 

@@ -91,8 +91,8 @@ Module mdlMapAPI
     End Function
 
     Public Function MAFileExists(ByVal filename As String) As Boolean
-        ' Dir returns "" when nothing matches the path.
-        Return (Dir(filename, FileAttribute.Normal) <> "")
+        ' Dir returns "" when nothing matches the path; "" and Nothing name no file.
+        Return (filename <> "" AndAlso Dir(filename, FileAttribute.Normal) <> "")
     End Function
 
     Public Function MAGetCurrentMap() As MAMap

@@ -43,7 +43,7 @@ namespace Elnerex.MindManager.Host
         public Transaction NewTransaction(string pUndoCaption) => new TransactionClass(this);
 
         public DocumentWindow Window => null;
-        public MapMarkerGroups MapMarkerGroups => null;
+        public MapMarkerGroups MapMarkerGroups { get; } = new MapMarkerGroupsClass();
         public Range Range(MmRange Range, bool includeFiltered = false) => null;
         public ExternalDocument ExternalDocument => null;
         public Calendar Calendar => null;
@@ -119,9 +119,9 @@ namespace Elnerex.MindManager.Host
         }
 
         public string Xml { get; set; }
-        public Task Task { get; set; }
+        public Task Task { get; set; } = new TaskClass();
         public TextFont Font { get; set; }
-        public Notes Notes { get; set; }
+        public Notes Notes { get; set; } = new NotesClass();
         public Shape Shape { get; set; }
         public System.Drawing.Image CreateImage(string pFileName) => null;
         public Hyperlink CreateHyperlink(string pAddress) => null;
@@ -209,7 +209,7 @@ namespace Elnerex.MindManager.Host
         public void DeleteAll() => Values.Clear();
     }
 
-    public class TransactionClass : Transaction
+    public partial class TransactionClass : Transaction
     {
         readonly DocumentClass _document;
 
