@@ -62,7 +62,7 @@ namespace Elnerex.MindManager.Host
             if (control.SubControls.Items.Count > 0 || control.TwoPart)
             {
                 var split = new ToolStripSplitButton();
-                split.ButtonClick += (s, e) => control.Command.DoClick();
+                split.ButtonClick += (s, e) => { control.Command.DoUpdateState(out bool enabled, out bool _); if (enabled) control.Command.DoClick(); };
                 foreach (var sub in control.SubControls.Items) split.DropDownItems.Add(Item(sub));
                 item = split;
             }
@@ -85,7 +85,9 @@ namespace Elnerex.MindManager.Host
                 if (item.Tag is CommandClass command)
                 {
                     command.DoUpdateState(out bool enabled, out bool isChecked);
-                    item.Enabled = enabled;
+                    // A two-part button's drop-down stays open to its own commands while its top part is disabled.
+                    item.Enabled = enabled || item is ToolStripSplitButton;
+                    if (item is ToolStripSplitButton) item.ForeColor = enabled ? SystemColors.ControlText : SystemColors.GrayText;
                     if (item is ToolStripButton button) button.Checked = isChecked;
                     if (item is ToolStripMenuItem menuItem) menuItem.Checked = isChecked;
                 }
