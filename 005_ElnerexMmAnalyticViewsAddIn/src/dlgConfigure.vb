@@ -573,9 +573,9 @@ Public Class dlgConfigure
         Dim thisgroup As MapMarkerGroup
 
         ' MindManager marker collections are indexed from 1, so both loops run from 1 to Count.
-        lstmarkergroups = MAGetCurrentMap().Map().MapMarkerGroups().Count
+        lstmarkergroups = MAGetCurrentMap().Map.MapMarkerGroups().Count
         For currentgroup = 1 To lstmarkergroups
-            thisgroup = MAGetCurrentMap().Map().MapMarkerGroups().Item(currentgroup)
+            thisgroup = MAGetCurrentMap().Map.MapMarkerGroups().Item(currentgroup)
             lstmarkers = thisgroup.Count()
             For currentmarker = 1 To lstmarkers
                 'Save the next icon
