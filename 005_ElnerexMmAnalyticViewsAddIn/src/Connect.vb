@@ -1245,6 +1245,16 @@ Public Class Connect
 		Return "AnalyticViewsCmd" & sId.ToString
 	End Function
 
+	''' <summary>
+	''' Releases what OnDisconnection hands it only when it is a COM object: the host's objects
+	''' are not COM objects when the host runs them in-process, and releasing those throws.
+	''' </summary>
+	Private NotInheritable Class Marshal
+		Friend Shared Sub ReleaseComObject(ByVal o As Object)
+			If System.Runtime.InteropServices.Marshal.IsComObject(o) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(o)
+		End Sub
+	End Class
+
 	#End Region
 
 End Class

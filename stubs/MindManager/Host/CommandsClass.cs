@@ -73,7 +73,7 @@ namespace Elnerex.MindManager.Host
 
         public RibbonGroup Add(int index, string caption, string uri, string imagePath)
         {
-            var group = new RibbonGroupClass { Caption = caption, Uri = uri };
+            var group = new RibbonGroupClass { Caption = caption, Uri = uri, Tab = this };
             Items.Insert(Math.Max(0, Math.Min(index - 1, Items.Count)), group);
             return group;
         }
@@ -82,7 +82,7 @@ namespace Elnerex.MindManager.Host
         public RibbonGroup FindRibbonGroupByUri(string uri) => Items.FirstOrDefault(g => g.Uri == uri) ?? (RibbonGroup)Add(Items.Count + 1, uri.Substring(uri.LastIndexOf('/') + 1), uri, "");
     }
 
-    public class RibbonGroupClass : RibbonGroup
+    public partial class RibbonGroupClass : RibbonGroup
     {
         public string Caption, Uri;
         public readonly ControlsClass Controls = new ControlsClass();

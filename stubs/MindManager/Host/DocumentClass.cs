@@ -43,8 +43,8 @@ namespace Elnerex.MindManager.Host
         public Transaction NewTransaction(string pUndoCaption) => new TransactionClass(this);
 
         public DocumentWindow Window => null;
-        public MapMarkerGroups MapMarkerGroups => null;
-        public Range Range(MmRange Range, bool includeFiltered = false) => null;
+        public MapMarkerGroups MapMarkerGroups => Markers;
+        public Range Range(MmRange Range, bool includeFiltered = false) => new RangeClass(this);
         public ExternalDocument ExternalDocument => null;
         public Calendar Calendar => null;
 
@@ -119,7 +119,7 @@ namespace Elnerex.MindManager.Host
         }
 
         public string Xml { get; set; }
-        public Task Task { get; set; }
+        public Task Task { get; set; } = new TaskClass();
         public TextFont Font { get; set; }
         public Notes Notes { get; set; }
         public Shape Shape { get; set; }
@@ -128,7 +128,7 @@ namespace Elnerex.MindManager.Host
         public Hyperlink Hyperlink => null;
         public Hyperlinks Hyperlinks => null;
         public bool HasHyperlink => false;
-        public Title Title => null;
+        public Title Title => new TitleClass(this);
         public SubTopicsLayout SubTopicsLayout => null;
         public TextLabels TextLabels => null;
         public BusinessTopic BusinessTopic => null;
@@ -161,6 +161,7 @@ namespace Elnerex.MindManager.Host
 
         public int Count => _items.Count;
         public bool IsEmpty => _items.Count == 0;
+        public bool HasTopic => _items.OfType<Topic>().Any();
         public Topic PrimaryTopic => _items.OfType<Topic>().FirstOrDefault();
         public bool Contains(object o) => _items.Contains(o);
         public IEnumerator GetEnumerator() => _items.ToArray().GetEnumerator();
@@ -209,7 +210,7 @@ namespace Elnerex.MindManager.Host
         public void DeleteAll() => Values.Clear();
     }
 
-    public class TransactionClass : Transaction
+    public partial class TransactionClass : Transaction
     {
         readonly DocumentClass _document;
 
