@@ -108,9 +108,8 @@ namespace AxGlgoleLib
                 var path = key.Substring(0, key.Length - "/MoveX".Length);
                 if (!Visible(path)) continue;
                 var text = GetSResource(path + "/Text/String");
-                if (text == "") text = path.Substring(path.LastIndexOf('/') + 1);
                 var at = ToPixel(GetDResource(path + "/MoveX"), GetDResource(path + "/MoveY"));
-                var size = g.MeasureString(text, Font);
+                var size = text == "" ? new SizeF(4, 8) : g.MeasureString(text, Font);
                 yield return (path, new RectangleF(at.X, at.Y - size.Height, size.Width + 4, size.Height), text);
             }
         }
