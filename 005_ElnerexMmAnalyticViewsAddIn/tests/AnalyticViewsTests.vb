@@ -90,6 +90,9 @@ Public Class AnalyticViewsTests
             Drag(glg, "Marker2", -0.07, 0)
             Assert.StartsWith("0.00:75.00:4", run.ViewAttr(0, "analyticslevel"))
             Assert.Contains(":100.00:100.00:25.00:", run.ViewAttr(0, "analyticslevel"))
+
+            ' The chart's picture goes to the clipboard (the bitmap handle the chart gives must be read).
+            HostRun.Click(run.Find("btnCopyClipboard"))
         End Using
     End Sub
 
