@@ -86,7 +86,6 @@ namespace Elnerex.MindManager.Host
                 {
                     command.DoUpdateState(out bool enabled, out bool isChecked);
                     item.Enabled = enabled;
-                    if (command.Mutable) { item.Text = command.Caption?.Split('\n')[0]; item.Available = command.VisibleInDynamicMenu; }
                     if (item is ToolStripButton button) button.Checked = isChecked;
                     if (item is ToolStripMenuItem menuItem) menuItem.Checked = isChecked;
                 }
