@@ -43,7 +43,7 @@ Public Class AddInTests
     End Function
 
     Private Shared Function Icons(ByVal t As Topic) As MmStockIcon()
-        Return CType(t, TopicClass).IconList.Items.Select(Function(i) i.StockIcon).ToArray()
+        Return CType(CType(t, TopicClass).AllIcons, IconsClass).Stock.ToArray()
     End Function
 
     ''' <summary>
@@ -136,7 +136,7 @@ Public Class AddInTests
                 dlg.txtChallenges.SelectionStart = dlg.txtChallenges.Text.Length - 3
                 dlg.btnFocus.PerformClick()
             End Sub)
-        Dim topic = Map.CentralTopic.SubTopics(1)
+        Dim topic = Map.CentralTopic.SubTopics()(1)
         Assert.Equal(1, Map.CentralTopic.SubTopics.Count)
         Assert.Equal("What stops us?", topic.Text)
         Assert.Equal({MmStockIcon.mmStockIconQuestionMark, MmStockIcon.mmStockIconExclamationMark}, Icons(topic))
@@ -159,10 +159,10 @@ Public Class AddInTests
         Next
         Assert.Equal({"Beach 1", "Mountains 1", "Beach 2", "Mountains 2"}, parent.SubTopics.Cast(Of Topic).Select(Function(t) t.Text).ToArray())
         Assert.True(parent.SubTopics.Cast(Of Topic).All(Function(t) Icons(t).SequenceEqual({MmStockIcon.mmStockIconLightbulb})))
-        ' One marker group of the add-in's three markers, however often ideas come in.
-        Dim group = CType(Map.MapMarkerGroups, MapMarkerGroupsClass).Items.Single()
-        Assert.Equal("Brainstorm", group.Name)
-        Assert.Equal(3, group.Items.Count)
+        ' One marker group of the add-in, however often ideas come in; the map's own stock icons are not added again.
+        Dim groups = CType(Map.MapMarkerGroups, MapMarkerGroupsClass).Items
+        Assert.Single(groups.Where(Function(g) g.Name = "Brainstorm"))
+        Assert.Single(groups.SelectMany(Function(g) g.Items).Where(Function(m) m.Icon IsNot Nothing AndAlso m.Icon.StockIcon = MmStockIcon.mmStockIconLightbulb))
         ' Cancel adds nothing.
         WithDialog(Of frmEnterIdeas)(AddressOf Cmd("idea").DoClick, Sub(dlg)
                                                                        dlg.txtIdeas.Text = "Never"

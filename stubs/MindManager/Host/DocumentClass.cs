@@ -43,8 +43,8 @@ namespace Elnerex.MindManager.Host
         public Transaction NewTransaction(string pUndoCaption) => new TransactionClass(this);
 
         public DocumentWindow Window => null;
-        public MapMarkerGroups MapMarkerGroups { get; } = new MapMarkerGroupsClass();
-        public Range Range(MmRange Range, bool includeFiltered = false) => null;
+        public MapMarkerGroups MapMarkerGroups => Markers;
+        public Range Range(MmRange Range, bool includeFiltered = false) => new RangeClass(this);
         public ExternalDocument ExternalDocument { get; } = new ExternalDocumentClass();
         public Calendar Calendar { get; } = new CalendarClass();
 
@@ -128,7 +128,7 @@ namespace Elnerex.MindManager.Host
         public Hyperlink Hyperlink => null;
         public Hyperlinks Hyperlinks => null;
         public bool HasHyperlink => false;
-        public Title Title => null;
+        public Title Title => new TitleClass(this);
         public SubTopicsLayout SubTopicsLayout => null;
         public TextLabels TextLabels => null;
         public BusinessTopic BusinessTopic => null;
@@ -161,6 +161,7 @@ namespace Elnerex.MindManager.Host
 
         public int Count => _items.Count;
         public bool IsEmpty => _items.Count == 0;
+        public bool HasTopic => _items.OfType<Topic>().Any();
         public Topic PrimaryTopic => _items.OfType<Topic>().FirstOrDefault();
         public bool Contains(object o) => _items.Contains(o);
         public IEnumerator GetEnumerator() => _items.ToArray().GetEnumerator();

@@ -1,12 +1,8 @@
-// Stand-in for the host's interop assembly: the members part 001 calls.
+// Stand-in for the host's interop assembly: the members part 001 calls (those it shares with 005 stand in Host.005.cs).
 using System.Collections;
 
 namespace Elnerex.MindManager.Interop
 {
-    public enum MmStockIcon { mmStockIconUnknown = 0, mmStockIconLightbulb, mmStockIconQuestionMark, mmStockIconExclamationMark }
-
-    public enum MmIconType { mmIconTypeStock = 1, mmIconTypeCustom }
-
     public partial interface CommandBar { }
 
     public partial interface Application
@@ -17,47 +13,11 @@ namespace Elnerex.MindManager.Interop
         int Height { get; }
     }
 
-    public partial interface Topic
-    {
-        bool IsMainTopic { get; }
-        bool IsSubTopic { get; }
-        Topics SubTopics { get; }
-        ColorValue TextColor { get; }
-        ColorValue FillColor { get; }
-        Icons AllIcons { get; }
-        Icons UserIcons { get; }
-    }
-
-    public partial interface ColorValue
-    {
-        void SetARGB(byte alpha, byte red, byte green, byte blue);
-        void GetARGB(out byte alpha, out byte red, out byte green, out byte blue);
-    }
-
-    public partial interface Icons : IEnumerable
-    {
-        void AddStockIcon(MmStockIcon stockIcon, bool unique);
-    }
-
-    public partial interface Icon
-    {
-        MmIconType Type { get; }
-        MmStockIcon StockIcon { get; }
-    }
+    public partial interface Icons : IEnumerable { }
 
     public partial interface Notes
     {
         string Text { get; set; }
-        void Commit();
-    }
-
-    public partial interface Task
-    {
-        MmTaskPriority Priority { get; set; }
-    }
-
-    public partial interface Transaction
-    {
         void Commit();
     }
 
@@ -66,15 +26,13 @@ namespace Elnerex.MindManager.Interop
         MapMarkerGroup AddIconMarkerGroup(string name);
     }
 
-    public partial interface MapMarkerGroup : IMapMarkerGroup
+    public partial interface MapMarkerGroup
     {
         MapMarker AddStockIconMarker(string label, MmStockIcon stockIcon);
     }
 
-    public partial interface MapMarker : IMapMarker
+    public partial interface MapMarker
     {
-        MmMapMarkerGroupType Type { get; }
-        Icon Icon { get; }
         void Delete();
     }
 }

@@ -34,7 +34,6 @@ namespace Elnerex.MindManager.Interop
     {
         bool IsValid { get; }
         bool IsEmpty { get; }
-        int Complete { get; }
         bool HasStartDate { get; }
         DateTime StartDate { get; }
         bool HasDueDate { get; }
