@@ -66,6 +66,7 @@ namespace Elnerex.WebDAVFileExplorer
 
         internal static string FEBTFoldervariation_URI = "elnerex.com/2007/WebDAV/FileExplorer/FolderVariation";
         internal static string FEBTFilervariation_URI = "elnerex.com/2007/WebDAV/FileExplorer/FileVariation";
+        internal static MmDirectory MMDIRECTORY_MYMAPS = MmDirectory.mmDirectoryMyMaps;
         #endregion
 
         #region ResourceString

@@ -1,7 +1,6 @@
 using System;
 using Elnerex.MindManager.Interop;
 using System.Collections;
-using PersistentData;
 using System.Windows.Forms;
 using Microsoft.VisualBasic;
 using System.Net;
@@ -9,7 +8,6 @@ using System.Security;
 using System.IO;
 using System.Resources;
 using Elnerex.WebDAVFileExplorer.ShellLibrary;
-using Independentsoft.Webdav;
 
 namespace Elnerex.WebDAVFileExplorer
 {
@@ -377,7 +375,7 @@ new ShellBrowseForFolderDialog.InitializedHandler(InitializedEvent);
             ShellLibrary.ShellApi.StrRetToBSTR(ref aSTRRET, IntPtr.Zero, out path);
             // OK is disabled for selections that are neither an existing directory nor an address
             // containing "http", such as virtual shell folders. Nothing here re-enables it.
-            if ((!Directory.Exists(path.ToUpper()))&&(path.IndexOf("http")==-1))
+            if ((!Directory.Exists(path))&&(path.IndexOf("http")==-1))
             {
                 sender.EnableOk(args.hwnd, false);
             }
@@ -729,7 +727,7 @@ new ShellBrowseForFolderDialog.InitializedHandler(InitializedEvent);
             else
             {
                 MessageBox.Show(Commons.GetResourceString("errorMissingHyperlink2")
-                    , Commons.GetResourceString("fileExploerCaption")
+                    , Commons.GetResourceString("fileExplorerCaption")
                     , MessageBoxButtons.OK, MessageBoxIcon.Information);
 
             }

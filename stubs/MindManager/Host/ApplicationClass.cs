@@ -55,7 +55,7 @@ namespace Elnerex.MindManager.Host
         }
 
         public ControlStripTypeRegistry ControlStripTypeRegistry => null;
-        public BusinessTypeRegistry BusinessTypeRegistry => null;
+        public BusinessTypeRegistry BusinessTypeRegistry => BusinessTypes;
         public OptionPanes OptionPanes => null;
         public NotificationsDialog NotificationsDialog => null;
         public CustomResourcesManager CustomResourcesManager => null;

@@ -48,7 +48,8 @@ namespace Elnerex.MindManager.Host
             enabled = true;
             isChecked = false;
             UpdateCommand?.Invoke();
-            UpdateState?.Invoke(ref enabled, ref isChecked);
+            // The host is the caller of a COM event: a handler that fails leaves the state as it is.
+            try { UpdateState?.Invoke(ref enabled, ref isChecked); } catch (Exception) { }
         }
     }
 
@@ -205,7 +206,7 @@ namespace Elnerex.MindManager.Host
 
         internal void Raise(int flag, MmEventTime time, object source)
         {
-            object extra = null;
+            object extra = flag == (int)MmDocumentEventFlags.mmEventFlagObjectAdded ? new object[] { false } : null;
             Fire?.Invoke(flag, time, source, ref extra);
         }
     }

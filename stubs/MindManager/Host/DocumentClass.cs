@@ -44,7 +44,7 @@ namespace Elnerex.MindManager.Host
 
         public DocumentWindow Window => null;
         public MapMarkerGroups MapMarkerGroups => null;
-        public Range Range(MmRange Range, bool includeFiltered = false) => null;
+        public Range Range(MmRange Range, bool includeFiltered = false) => new RangeClass(AllTopics());
         public ExternalDocument ExternalDocument => null;
         public Calendar Calendar => null;
 
@@ -118,21 +118,21 @@ namespace Elnerex.MindManager.Host
             _document.Fire(MmDocumentEventFlags.mmEventFlagObjectDeleted, this);
         }
 
-        public string Xml { get; set; }
+        public string Xml { get => GetXml(); set => SetXml(value); }
         public Task Task { get; set; }
         public TextFont Font { get; set; }
         public Notes Notes { get; set; }
         public Shape Shape { get; set; }
         public System.Drawing.Image CreateImage(string pFileName) => null;
-        public Hyperlink CreateHyperlink(string pAddress) => null;
-        public Hyperlink Hyperlink => null;
+        public Hyperlink CreateHyperlink(string pAddress) => _hyperlink = new HyperlinkClass(this, pAddress);
+        public Hyperlink Hyperlink => _hyperlink;
         public Hyperlinks Hyperlinks => null;
-        public bool HasHyperlink => false;
+        public bool HasHyperlink => _hyperlink != null;
         public Title Title => null;
         public SubTopicsLayout SubTopicsLayout => null;
         public TextLabels TextLabels => null;
-        public BusinessTopic BusinessTopic => null;
-        public DataContainer DataContainer => null;
+        public BusinessTopic BusinessTopic => _businessTopic ?? (_businessTopic = new BusinessTopicClass(this));
+        public DataContainer DataContainer => _dataContainer ?? (_dataContainer = new DataContainerClass());
         public void AddControlStripType(string pControlStripTypeUri) { }
         public void RemoveControlStripType(string pControlStripTypeUri) { }
         public void SetLevelOfDetail(int Level) { }
@@ -152,7 +152,7 @@ namespace Elnerex.MindManager.Host
         public void Insert(Topic pTopic, int index = 0) => throw new NotSupportedException();
     }
 
-    public class SelectionClass : Selection
+    public partial class SelectionClass : Selection
     {
         readonly DocumentClass _document;
         readonly List<object> _items = new List<object>();

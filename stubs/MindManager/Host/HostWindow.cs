@@ -26,6 +26,7 @@ namespace Elnerex.MindManager.Host
             _mapBar.Items.Add("Add subtopic", null, (s, e) => (SelectedTopic ?? (TopicClass)_app.ActiveDocument?.CentralTopic)?.AddSubTopic("New topic"));
             _mapBar.Items.Add("Rename", null, (s, e) => _tree.SelectedNode?.BeginEdit());
             _mapBar.Items.Add("Delete", null, (s, e) => SelectedTopic?.Delete());
+            _mapBar.Items.Add("Refresh", null, (s, e) => SelectedTopic?.Refresh());
             Controls.Add(_tree);
             Controls.Add(new Splitter { Dock = DockStyle.Right });
             Controls.Add(_panes);
