@@ -55,7 +55,7 @@ namespace Elnerex.WebDAVFileExplorer.ShellLibrary
         private Button m_ok;
 
         /// <summary>
-        /// Shows the dialog modally; hwndOwner, when not zero, is the owner window.
+        /// Shows the dialog modally over the hwndOwner window, when there is one; the flags are not used here.
         /// </summary>
         public DialogResult ShowDialog(int flags)
         {
