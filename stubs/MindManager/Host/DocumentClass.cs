@@ -118,20 +118,20 @@ namespace Elnerex.MindManager.Host
             _document.Fire(MmDocumentEventFlags.mmEventFlagObjectDeleted, this);
         }
 
-        public string Xml { get; set; }
+        public string Xml { get => GetXml(); set => SetXml(value); }
         public Task Task { get; set; } = new TaskClass();
         public TextFont Font { get; set; }
         public Notes Notes { get; set; } = new NotesClass();
         public Shape Shape { get; set; }
         public System.Drawing.Image CreateImage(string pFileName) => null;
-        public Hyperlink CreateHyperlink(string pAddress) => null;
-        public Hyperlink Hyperlink => null;
+        public Hyperlink CreateHyperlink(string pAddress) => _hyperlink = new HyperlinkClass(this, pAddress);
+        public Hyperlink Hyperlink => _hyperlink;
         public Hyperlinks Hyperlinks => null;
-        public bool HasHyperlink => false;
+        public bool HasHyperlink => _hyperlink != null;
         public Title Title => new TitleClass(this);
         public SubTopicsLayout SubTopicsLayout => null;
         public TextLabels TextLabels => null;
-        public BusinessTopic BusinessTopic => null;
+        public BusinessTopic BusinessTopic => _businessTopic ?? (_businessTopic = new BusinessTopicClass(this));
         public DataContainer DataContainer => Properties;
         public void AddControlStripType(string pControlStripTypeUri) { }
         public void RemoveControlStripType(string pControlStripTypeUri) { }

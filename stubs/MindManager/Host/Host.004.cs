@@ -76,6 +76,15 @@ namespace Elnerex.MindManager.Host
         public CustomPropertyCollection CustomPropertyCollection => this;
         public int Count => Items.Count;
         public IEnumerator GetEnumerator() => Items.ToArray().GetEnumerator();
+        public bool Visible { get; set; } = true;
+
+        public object GetCustomPropertyValue(string pName) => (Items.Find(p => p.CustomPropertyName == pName) ?? throw new ArgumentException("No custom property " + pName)).Value;
+
+        public void SetCustomPropertyValue(string pName, object pValue)
+        {
+            var property = Items.Find(p => p.CustomPropertyName == pName);
+            if (property == null) Add(pName, pValue); else property.Value = pValue;
+        }
 
         public CustomPropertyClass Add(string name, object value, bool basic = true)
         {

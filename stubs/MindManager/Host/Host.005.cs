@@ -72,6 +72,8 @@ namespace Elnerex.MindManager.Host
     {
         readonly DocumentClass _document;
         public RangeClass(DocumentClass document) { _document = document; }
+        public int Count => _document.AllTopics().Count();
+        public object this[int index] => _document.AllTopics().ElementAt(index - 1);
         public DocumentObject FindByGuid(string guid) => _document.AllTopics().FirstOrDefault(t => t.Guid == guid);
     }
 
