@@ -10,7 +10,7 @@ namespace Elnerex.MindManager.Host
     public class HostWindow : Form
     {
         readonly ApplicationClass _app;
-        readonly ToolStrip _ribbon = new ToolStrip { Dock = DockStyle.Top };
+        readonly ToolStrip _ribbon = new ToolStrip { Dock = DockStyle.Top, LayoutStyle = ToolStripLayoutStyle.Flow };
         readonly ToolStrip _mapBar = new ToolStrip { Dock = DockStyle.Top };
         readonly TreeView _tree = new TreeView { Dock = DockStyle.Fill, LabelEdit = true, HideSelection = false };
         readonly TabControl _panes = new TabControl { Dock = DockStyle.Right, Width = 300, Visible = false };
