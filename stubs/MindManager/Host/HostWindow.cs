@@ -63,19 +63,26 @@ namespace Elnerex.MindManager.Host
             if (control.SubControls.Items.Count > 0 || control.TwoPart)
             {
                 var split = new ToolStripSplitButton();
-                split.ButtonClick += (s, e) => { control.Command.DoUpdateState(out bool enabled, out bool _); if (enabled) control.Command.DoClick(); };
+                split.ButtonClick += (s, e) => { control.Command.DoUpdateState(out bool enabled, out bool _); if (enabled) RunCommand(control.Command); };
                 foreach (var sub in control.SubControls.Items) split.DropDownItems.Add(Item(sub));
                 item = split;
             }
             else
             {
                 item = new ToolStripButton();
-                item.Click += (s, e) => control.Command.DoClick();
+                item.Click += (s, e) => RunCommand(control.Command);
             }
             item.Text = control.Caption;
             item.ToolTipText = control.Command.ToolTip;
             item.Tag = control.Command;
             return item;
+        }
+
+        /// <summary>An add-in's error in its click handler comes back to the host, which reports it and goes on.</summary>
+        static void RunCommand(CommandClass command)
+        {
+            try { command.DoClick(); }
+            catch (Exception ex) { MessageBox.Show(ex.Message, command.Caption); }
         }
 
         /// <summary>Asks every command for its state, as the host does while it is idle.</summary>
