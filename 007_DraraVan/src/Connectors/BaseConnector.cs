@@ -208,14 +208,14 @@ namespace DraraVan.Connectors
 		/// <summary>
 		/// Returns null for a null operation or when its state is not an Authorization.
 		/// </summary>
-		protected static Authorization getAuthorization(AsyncOperation op)
+		protected static Connectors.UserStates.Authorization getAuthorization(AsyncOperation op)
 		{
 			if (op == null)
 				return null;
 
 			lock (sAsyncOperations)
-				if (op.UserSuppliedState is Authorization)
-					return op.UserSuppliedState as Authorization;
+				if (op.UserSuppliedState is Connectors.UserStates.Authorization)
+					return op.UserSuppliedState as Connectors.UserStates.Authorization;
 			return null;
 		}
 
@@ -713,7 +713,7 @@ namespace DraraVan.Connectors
 						return null;
 
 					WindowsLogin wl = new WindowsLogin(ourl);
-					if (wl.GetCredentials() == WindowsLogin.Results.OK)
+					if (wl.GetCredentials() == System.Windows.Forms.DialogResult.OK)
 					{
 						// A blank password means the user chose their own Windows login, so the
 						// default network credentials are used instead.

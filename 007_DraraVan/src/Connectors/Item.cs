@@ -9,7 +9,6 @@ using System.Security;
 using DraraVan.Columns;
 using DraraVan.Data;
 using DraraVan.Utilities;
-using DraraVan.Workspaces;
 using DraraVan.Utilities.Exceptions;
 using DraraVan.WSSLists;
 using System.Web;

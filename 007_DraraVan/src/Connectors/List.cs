@@ -676,7 +676,7 @@ namespace DraraVan.Connectors
             Lists lists = new Lists();
             setAuthentication(lists);
             lists.Url = generateURL(mUri, cWSSListsASMX);
-            lists.Proxy = Connectors.BaseConnector.generateProxy();
+            lists.Proxy = generateProxy();
             lists.UpdateListItemsCompleted += new DraraVan.WSSLists.UpdateListItemsCompletedEventHandler(callback_UpdateListItemsCompleted);
             try
             {
@@ -903,7 +903,7 @@ namespace DraraVan.Connectors
             DraraVan.WSSViews.Views viewService = new DraraVan.WSSViews.Views();
             setAuthentication(viewService);
             viewService.Url = generateURL(mUri, cWSSViewsASMX);
-            viewService.Proxy = Connectors.BaseConnector.generateProxy();
+            viewService.Proxy = generateProxy();
             viewService.GetViewCollectionCompleted += new GetViewCollectionCompletedEventHandler(callback_GetViewCollectionCompleted);
             try
             {
@@ -941,7 +941,7 @@ namespace DraraVan.Connectors
             DraraVan.WSSViews.Views viewService = new DraraVan.WSSViews.Views();
             setAuthentication(viewService);
             viewService.Url = generateURL(mUri, cWSSViewsASMX);
-            viewService.Proxy = Connectors.BaseConnector.generateProxy();
+            viewService.Proxy = generateProxy();
             viewService.GetViewCollectionCompleted += new GetViewCollectionCompletedEventHandler(callback_CalendarSpecialCase_GetViewCollectionCompleted);
             try
             {
@@ -980,7 +980,7 @@ namespace DraraVan.Connectors
             Lists listService = new Lists();
             setAuthentication(listService);
             listService.Url = generateURL(mUri, cWSSListsASMX);
-            listService.Proxy = Connectors.BaseConnector.generateProxy();
+            listService.Proxy = generateProxy();
             listService.GetListItemsCompleted += new GetListItemsCompletedEventHandler(callback_GetListItemCompleted);
 
             // The id is placed into the CAML query as given, with no escaping.
@@ -1153,7 +1153,7 @@ namespace DraraVan.Connectors
             Lists listService = new Lists();
             setAuthentication(listService);
             listService.Url = generateURL(mUri, cWSSListsASMX);
-            listService.Proxy = Connectors.BaseConnector.generateProxy();
+            listService.Proxy = generateProxy();
             listService.GetListCompleted += new GetListCompletedEventHandler(callback_GetListCompleted);
             try
             {
@@ -1187,7 +1187,7 @@ namespace DraraVan.Connectors
             UserGroup userGroupService = new UserGroup();
             setAuthentication(userGroupService);
             userGroupService.Url = generateURL(mUri, cWSSUserGroupASMX);
-            userGroupService.Proxy = Connectors.BaseConnector.generateProxy();
+            userGroupService.Proxy = generateProxy();
             userGroupService.GetUserLoginFromEmailCompleted += new GetUserLoginFromEmailCompletedEventHandler(callback_GetUserLoginFromEmailCompleted);
             try
             {
@@ -1255,7 +1255,7 @@ namespace DraraVan.Connectors
             Lists listService = new Lists();
             setAuthentication(listService);
             listService.Url = generateURL(mUri, cWSSListsASMX);
-            listService.Proxy = Connectors.BaseConnector.generateProxy();
+            listService.Proxy = generateProxy();
             listService.GetListItemsCompleted += new GetListItemsCompletedEventHandler(callback_GetListItemsCompleted);
 
             viewFields = ensureBaseColumns(viewFields);
@@ -1781,7 +1781,7 @@ namespace DraraVan.Connectors
                     if (fieldNode.Name != cField)
                         continue;
 
-                    BaseColumn c = Factory.CreateColumn(fieldNode);
+                    BaseColumn c = Columns.Factory.CreateColumn(fieldNode);
 
                     // Columns that the factory cannot build are logged and left out of the schema.
                     if (c == null)

@@ -13,8 +13,12 @@ namespace DraraVan.Connectors {
         #endregion
 
         #region External API
-        [DllImport( "wininet.dll" )]
-        private extern static bool InternetCheckConnection( string uri, int flags, int reservedValue );
+        // wininet's connection check, made with a socket: can a connection to the server be opened?
+        private static bool InternetCheckConnection( string uri, int flags, int reservedValue ) {
+            Uri u = new Uri( uri );
+            try { using ( new System.Net.Sockets.TcpClient( u.Host, u.Port ) ) { return true; } }
+            catch ( System.Net.Sockets.SocketException ) { return false; }
+        }
         #endregion
 
         #region Events
@@ -827,7 +831,7 @@ namespace DraraVan.Connectors {
             _activeDefine = null;
 
             foreach ( Connectors.List list in mLists ) {
-                if ( filter == List.ListTypes.NotSet || list.ListType == filter ) {
+                if ( filter == List.ListTypes.Unknown || list.ListType == filter ) {
                     _listsToDefine.Add( list );
                 }
             }
