@@ -1,0 +1,103 @@
+// Stand-in for a SharePoint (WSS 3.0) server: evaluates a CAML Where clause against a stored item.
+using System;
+using System.Globalization;
+using System.Linq;
+using System.Xml;
+
+namespace SharePointStub
+{
+    /// <summary>
+    /// And/Or, Eq, Neq, Gt, Geq, Lt, Leq, Contains, BeginsWith, IsNull and IsNotNull over a
+    /// FieldRef and a typed Value. Numbers, dates and yes/no compare as such; person and lookup
+    /// values ("3;#Ann") compare by their text; text compares ignoring case.
+    /// </summary>
+    public class Caml
+    {
+        private readonly XmlElement mUser;
+
+        /// <param name="user">The user a &lt;UserID/&gt; value stands for.</param>
+        public Caml(XmlElement user)
+        {
+            mUser = user;
+        }
+
+        public bool Matches(XmlElement where, XmlElement item)
+        {
+            var condition = where.ChildNodes.OfType<XmlElement>().FirstOrDefault();
+            return condition == null || eval(condition, item);
+        }
+
+        private bool eval(XmlElement e, XmlElement item)
+        {
+            var parts = e.ChildNodes.OfType<XmlElement>().ToList();
+            if (e.Name == "And")
+                return parts.All(p => eval(p, item));
+            if (e.Name == "Or")
+                return parts.Any(p => eval(p, item));
+
+            var fieldRef = parts.First(p => p.Name == "FieldRef");
+            string name = fieldRef.GetAttribute("Name");
+            string actual = item.HasAttribute(name) ? item.GetAttribute(name) : null;
+            if (e.Name == "IsNull")
+                return string.IsNullOrEmpty(actual);
+            if (e.Name == "IsNotNull")
+                return !string.IsNullOrEmpty(actual);
+
+            var value = parts.First(p => p.Name == "Value");
+            string type = value.GetAttribute("Type");
+            string expected = value["UserID"] != null ? (mUser == null ? "" : mUser.GetAttribute("Name")) : value.InnerText;
+            if (actual == null)
+                return e.Name == "Neq";
+
+            if (type == "User" || type == "Lookup" || actual.Contains(";#"))
+            {
+                actual = actual.Substring(actual.IndexOf(";#") + (actual.Contains(";#") ? 2 : 0));
+                if (fieldRef.GetAttribute("LookupId") == "TRUE")
+                    actual = item.GetAttribute(name).Split(';')[0];
+            }
+
+            int? order = compare(type, actual, expected);
+            switch (e.Name)
+            {
+                case "Eq": return order == 0;
+                case "Neq": return order != 0;
+                case "Gt": return order > 0;
+                case "Geq": return order >= 0;
+                case "Lt": return order < 0;
+                case "Leq": return order <= 0;
+                case "Contains": return actual.IndexOf(expected, StringComparison.OrdinalIgnoreCase) >= 0;
+                case "BeginsWith": return actual.StartsWith(expected, StringComparison.OrdinalIgnoreCase);
+                default: throw new Exception("CAML element not answered: " + e.Name);
+            }
+        }
+
+        /// <summary>
+        /// Null when the two values cannot be compared as the type says.
+        /// </summary>
+        private static int? compare(string type, string actual, string expected)
+        {
+            switch (type)
+            {
+                case "Number":
+                case "Integer":
+                case "Counter":
+                case "Currency":
+                    double a, b;
+                    if (double.TryParse(actual, NumberStyles.Float, CultureInfo.InvariantCulture, out a) &&
+                        double.TryParse(expected, NumberStyles.Float, CultureInfo.InvariantCulture, out b))
+                        return a.CompareTo(b);
+                    return null;
+                case "DateTime":
+                    DateTime da, db;
+                    if (DateTime.TryParse(actual, CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal | DateTimeStyles.AssumeUniversal, out da) &&
+                        DateTime.TryParse(expected, CultureInfo.InvariantCulture, DateTimeStyles.AdjustToUniversal | DateTimeStyles.AssumeUniversal, out db))
+                        return da.CompareTo(db);
+                    return null;
+                case "Boolean":
+                    return (actual == "1" || actual.ToUpper() == "TRUE").CompareTo(expected == "1" || expected.ToUpper() == "TRUE");
+                default:
+                    return string.Compare(actual, expected, StringComparison.OrdinalIgnoreCase);
+            }
+        }
+    }
+}
