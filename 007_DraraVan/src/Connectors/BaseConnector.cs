@@ -604,6 +604,7 @@ namespace DraraVan.Connectors
 			mActivityReporter = activityReporter;
 			mContainer = container;
 			mUri = mContainer.Uri;
+			mLoginType = mContainer.LoginType;
 		}
 
 		public BaseConnector(IActivityReporter activityReporter, BaseConnector container, string id)
@@ -611,6 +612,7 @@ namespace DraraVan.Connectors
 			mActivityReporter = activityReporter;
 			mContainer = container;
 			mUri = mContainer.Uri;
+			mLoginType = mContainer.LoginType;
 			mID = id;
 		}
 
@@ -622,6 +624,7 @@ namespace DraraVan.Connectors
 		{
 			mContainer = container;
 			mUri = mContainer.Uri;
+			mLoginType = mContainer.LoginType;
 		}
 
 		public BaseConnector(IActivityReporter activityReporter, Uri uri)

@@ -542,7 +542,8 @@ namespace DraraVan.Connectors {
 
             try {
                 System.ComponentModel.AsyncOperation op = System.ComponentModel.AsyncOperationManager.CreateOperation( mUri.ToString() );
-                mAuthentication.LoginAsync( newLogin, password, op );
+                AddAsyncOperation( op );
+                mAuthentication.LoginAsync( newLogin, password, op.UserSuppliedState );
                 return Utilities.Logger.ExitingMethod( true );
             }
             catch ( WebException ex ) {
