@@ -14,7 +14,6 @@ namespace DraraVan.Connectors
 	/// </summary>
 	public class View : BaseConnector
 	{
-		public const string cView = "View";
 		public const string cQuery = "Query";
 		public const string cViewFields = "ViewFields";
 		public const string cDisplayName = "DisplayName";
@@ -41,7 +40,6 @@ namespace DraraVan.Connectors
 			: base(activityReporter, list, node)
 		{
 			mActivityReporter = activityReporter;
-			mLoginType = list.LoginType;
 			build(node);
 		}
 
