@@ -11,7 +11,7 @@ namespace DraraVan.Utilities
 		private static string caller()
 		{
 			var method = new StackFrame(2).GetMethod();
-			return method == null ? "" : method.DeclaringType.Name + "." + method.Name;
+			return method == null ? "" : (method.DeclaringType == null ? "" : method.DeclaringType.Name + ".") + method.Name;
 		}
 
 		public static void EnteringMethod()
