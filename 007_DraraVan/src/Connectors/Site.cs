@@ -13,8 +13,12 @@ namespace DraraVan.Connectors {
         #endregion
 
         #region External API
-        [DllImport( "wininet.dll" )]
-        private extern static bool InternetCheckConnection( string uri, int flags, int reservedValue );
+        // wininet's connection check, made with a socket: can a connection to the server be opened?
+        private static bool InternetCheckConnection( string uri, int flags, int reservedValue ) {
+            Uri u = new Uri( uri );
+            try { using ( new System.Net.Sockets.TcpClient( u.Host, u.Port ) ) { return true; } }
+            catch ( System.Net.Sockets.SocketException ) { return false; }
+        }
         #endregion
 
         #region Events
@@ -538,7 +542,8 @@ namespace DraraVan.Connectors {
 
             try {
                 System.ComponentModel.AsyncOperation op = System.ComponentModel.AsyncOperationManager.CreateOperation( mUri.ToString() );
-                mAuthentication.LoginAsync( newLogin, password, op );
+                AddAsyncOperation( op );
+                mAuthentication.LoginAsync( newLogin, password, op.UserSuppliedState );
                 return Utilities.Logger.ExitingMethod( true );
             }
             catch ( WebException ex ) {
@@ -827,7 +832,7 @@ namespace DraraVan.Connectors {
             _activeDefine = null;
 
             foreach ( Connectors.List list in mLists ) {
-                if ( filter == List.ListTypes.NotSet || list.ListType == filter ) {
+                if ( filter == List.ListTypes.Unknown || list.ListType == filter ) {
                     _listsToDefine.Add( list );
                 }
             }
