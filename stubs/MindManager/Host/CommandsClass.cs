@@ -26,7 +26,7 @@ namespace Elnerex.MindManager.Host
         public string ImagePath { get; set; }
         public string LargeImagePath { get; set; }
         public string ToolTip { get; set; }
-        public bool VisibleInDynamicMenu { get; set; }
+        public bool VisibleInDynamicMenu { get; set; } = true;
         public bool VisibleInRibbon { get; set; } = true;
         public void SetDynamicMenu(MmDynamicMenu newMenu, bool isMutable = false) { }
 

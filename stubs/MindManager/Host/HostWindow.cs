@@ -93,6 +93,9 @@ namespace Elnerex.MindManager.Host
                 if (item.Tag is CommandClass command)
                 {
                     command.DoUpdateState(out bool enabled, out bool isChecked);
+                    item.Text = command.Caption?.Split('\n')[0];
+                    // A command left out of dynamic menus is not shown in a drop-down.
+                    if (item.OwnerItem != null) item.Available = command.VisibleInDynamicMenu;
                     // A two-part button's drop-down stays open to its own commands while its top part is disabled.
                     item.Enabled = enabled || item is ToolStripSplitButton;
                     if (item is ToolStripSplitButton) item.ForeColor = enabled ? SystemColors.ControlText : SystemColors.GrayText;
