@@ -14,6 +14,7 @@ namespace Elnerex.MindManager.Host
         readonly ToolStrip _mapBar = new ToolStrip { Dock = DockStyle.Top };
         readonly TreeView _tree = new TreeView { Dock = DockStyle.Fill, LabelEdit = true, HideSelection = false };
         readonly TabControl _panes = new TabControl { Dock = DockStyle.Right, Width = 300, Visible = false };
+        readonly ToolStripComboBox _maps = new ToolStripComboBox { DropDownStyle = ComboBoxStyle.DropDownList };
         readonly Timer _timer = new Timer { Interval = 500 };
         bool _updating;
 
@@ -23,6 +24,9 @@ namespace Elnerex.MindManager.Host
             Text = "Mind map host";
             Size = new Size(1000, 700);
             _mapBar.Items.Add("New map", null, (s, e) => _app.Documents.Add(true));
+            _mapBar.Items.Add(_maps);
+            _maps.ComboBox.DisplayMember = "Name";
+            _maps.SelectedIndexChanged += (s, e) => { if (!_updating) _app.Activate((DocumentClass)_maps.SelectedItem); };
             _mapBar.Items.Add("Add subtopic", null, (s, e) => (SelectedTopic ?? (TopicClass)_app.ActiveDocument?.CentralTopic)?.AddSubTopic("New topic"));
             _mapBar.Items.Add("Rename", null, (s, e) => _tree.SelectedNode?.BeginEdit());
             _mapBar.Items.Add("Delete", null, (s, e) => SelectedTopic?.Delete());
@@ -113,6 +117,9 @@ namespace Elnerex.MindManager.Host
             var document = (DocumentClass)_app.ActiveDocument;
             _tree.BeginUpdate();
             _tree.Nodes.Clear();
+            _maps.Items.Clear();
+            foreach (var map in _app.Documents) _maps.Items.Add(map);
+            _maps.SelectedItem = document;
             if (document != null)
             {
                 Text = "Mind map host - " + document.Name;
