@@ -188,6 +188,21 @@ namespace Elnerex.WebDAVFileExplorer.Tests
         }
 
         [Fact]
+        public void RefreshKeepsFileExplorerTopicsInsertedUnderTheFolderTopic()
+        {
+            string dir = MakeFolder(false), davDir = MakeFolder(true);
+            TopicClass topic = Insert(central, dir), dav = Insert(topic, Url(davDir));
+            doc.Selected.Set(dav);
+            Ui.Answer(() => Command("SelectFolder").DoClick(), Ui.Click("Yes"));
+            File.Delete(Path.Combine(dir, "a.txt"));
+            File.Delete(Path.Combine(davDir, "a.txt"));
+            topic.Refresh();
+            dav.Refresh();
+            Assert.Equal(new[] { "sub", dav.Text }, Kids(topic).Select(t => t.Text));
+            Assert.Equal(new[] { dav.Text, "sub" }, Kids(dav).Select(t => t.Text).OrderBy(t => t));
+        }
+
+        [Fact]
         public void RefreshCommandRefreshesOnlyPendingFolderTopics()
         {
             string pendingDir = MakeFolder(false), otherDir = MakeFolder(false);

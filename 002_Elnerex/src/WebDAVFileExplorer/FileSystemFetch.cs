@@ -63,7 +63,7 @@ namespace Elnerex.WebDAVFileExplorer
             if (Directory.Exists(pPath))
             {
                 SetProperties(pTopic, GetEntry(new DirectoryInfo(pPath), pTopic.Hyperlink.Address));
-                RefreshSubTopics(pTopic, GetEntries(pPath), m_BTFolderUri, m_BTFileUri);
+                RefreshSubTopics(pTopic, new DirectoryInfo(pPath).FullName, GetEntries(pPath), m_BTFolderUri, m_BTFileUri);
             }
             else
             {
@@ -125,11 +125,11 @@ namespace Elnerex.WebDAVFileExplorer
         }
 
         /// <summary>
-        /// Matches the folder topic's File Explorer subtopics to the entries by their links: a
-        /// match is updated, an entry without a topic gets one, a topic without an entry goes.
-        /// Topics the user added to the folder topic stay.
+        /// Matches the folder topic's File Explorer subtopics to the entries of the folder pFolder by
+        /// their links: a match is updated, an entry without a topic gets one, a topic whose link
+        /// lies in pFolder but has no entry goes. Topics the user added, linking elsewhere, stay.
         /// </summary>
-        internal static void RefreshSubTopics(Topic pTopic, List<FileExplorerEntry> pEntries, string pBTFolderUri, string pBTFileUri)
+        internal static void RefreshSubTopics(Topic pTopic, string pFolder, List<FileExplorerEntry> pEntries, string pBTFolderUri, string pBTFileUri)
         {
             Dictionary<string, Topic> topics = new Dictionary<string, Topic>();
             foreach (Topic aTopic in pTopic.get_SubTopics(true))
@@ -148,8 +148,13 @@ namespace Elnerex.WebDAVFileExplorer
                 else
                     AddTopic(pTopic, entry, pBTFolderUri, pBTFileUri);
             }
+            char[] separators = { '/', '\\' };
             foreach (Topic aTopic in topics.Values)
-                aTopic.Delete();
+            {
+                string link = aTopic.Hyperlink.Address.TrimEnd(separators);
+                if (link.Substring(0, link.LastIndexOfAny(separators) + 1).TrimEnd(separators) == pFolder.TrimEnd(separators))
+                    aTopic.Delete();
+            }
         }
     }
 }

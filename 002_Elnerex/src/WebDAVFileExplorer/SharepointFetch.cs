@@ -75,7 +75,7 @@ namespace Elnerex.WebDAVFileExplorer
             FileExplorerEntry folder;
             List<FileExplorerEntry> entries = PropFind(pAddress, pDepth, pCache, out folder);
             FileSystemFetch.SetProperties(pTopic, folder);
-            FileSystemFetch.RefreshSubTopics(pTopic, entries, m_BTFolderUri, m_BTFileUri);
+            FileSystemFetch.RefreshSubTopics(pTopic, new Uri(pAddress).AbsoluteUri, entries, m_BTFolderUri, m_BTFileUri);
         }
 
         /// <summary>
