@@ -196,6 +196,73 @@ namespace DraraVan.Tests
         }
 
         [Fact]
+        public void CreateAndWriteItemsAsAList()
+        {
+            var list = mStandIn.ConnectList("sites/x", "Tasks");
+            var item = new Item(new ActivityReporter(), list);
+            item.SetAttribute("Title", "Batch task");
+            StandIn.Await(d => list.WriteCompleted += s => d(), () => list.Create(null, new List<Item> { item }, list.FieldSwitches));
+            Assert.True(list.Success, list.Message);
+
+            var byTitle = new Query(new List<Predicate> { new Predicate(list.Schema["Title"], Predicate.Comparisons.Equals, "Batch task") });
+            StandIn.Await(d => list.ReadCompleted += s => d(), () => list.Read(byTitle));
+            var change = new Item(new ActivityReporter(), list, list.Items.Single().ID);
+            change.SetAttribute("Status", "Completed");
+            StandIn.Await(d => list.WriteCompleted += s => d(), () => list.Write(null, new List<Item> { change }, list.FieldSwitches));
+
+            StandIn.Await(d => list.ReadCompleted += s => d(), () => list.Read(byTitle));
+            Assert.Equal("Completed", list.Items.Single().GetAttributeValue("Status"));
+        }
+
+        [Fact]
+        public void OrderedQueryOverAPersonWrittenWithoutItsId()
+        {
+            var list = mStandIn.ConnectList("sites/x", "Tasks");
+            var item = new Item(new ActivityReporter(), list);
+            StandIn.Await(d => item.UpdateItemCompleted += s => d(),
+                () => item.Create(null, null, new SortedList<string, object> { { "Title", "Approve the plan" }, { "AssignedTo", "bo@example.com" } }));
+
+            var query = new Query(new List<Predicate> { new Predicate(list.Schema["AssignedTo"], Predicate.Comparisons.Equals, "Bo Berg") },
+                new List<BaseColumn> { list.Schema["Title"] });
+            StandIn.Await(d => list.ReadCompleted += s => d(), () => list.Read(query));
+
+            Assert.True(list.Success, list.Message);
+            Assert.Equal(new[] { "Approve the plan", "Build the prototype" }, list.Items.Select(i => i.DisplayName));
+        }
+
+        private static void readSchemas(Amalgam amalgam)
+        {
+            StandIn.Await(d => amalgam.TestConnectionsCompleted += s => d(), amalgam.TestConnections);
+            StandIn.Await(d => amalgam.GetSubSitesCompleted += s => d(), () => amalgam.GetSubSites(2));
+            StandIn.Await(d => amalgam.GetListsCompleted += s => d(), amalgam.GetLists);
+            StandIn.Await(d => amalgam.ReadSchemasCompleted += s => d(), amalgam.ReadSchemas);
+        }
+
+        [Fact]
+        public void TwoSitesOfOneServerFilteredByListType()
+        {
+            var amalgam = new Amalgam { Filter = List.ListTypes.Tasks };
+            amalgam.Add(new Site(new ActivityReporter(), mStandIn.Url("sites/x")));
+            amalgam.Add(new Site(new ActivityReporter(), mStandIn.Url("sites/x/design")));
+
+            readSchemas(amalgam);
+
+            Assert.Equal(new[] { "Completed", "Deferred", "In Progress", "Not Started" }, amalgam.GetChoiceValues("Status"));
+        }
+
+        [Fact]
+        public void FilteredReadCompletesOverASubSiteWithoutThatListType()
+        {
+            var amalgam = new Amalgam { Filter = List.ListTypes.Announcements };
+            amalgam.Add(new Site(new ActivityReporter(), mStandIn.Url("sites/x")), true);
+
+            readSchemas(amalgam);
+
+            Assert.Contains("Expires", amalgam.MergedSchema.Keys);
+            Assert.DoesNotContain("Status", amalgam.MergedSchema.Keys);
+        }
+
+        [Fact]
         public void QueryRendersCamlSearchPacketAndItsOwnXml()
         {
             var query = new Query(new List<Predicate>

@@ -122,7 +122,7 @@ namespace DraraVan.Tests
 
     /// <summary>
     /// Login paths that fail: no server, a site that answers 401, a wrong password in the login
-    /// dialog, and the limit on attempts.
+    /// dialog or given to Login, and the limit on attempts.
     /// </summary>
     public class LoginFailureTests : IDisposable
     {
@@ -157,6 +157,18 @@ namespace DraraVan.Tests
             Assert.True(site.IsAuthorized, site.Message);
             Assert.Equal(BaseConnector.LoginTypes.SharePointForms, site.LoginType);
             Assert.Equal(System.Net.HttpStatusCode.Unauthorized, site.HttpStatusCode);
+        }
+
+        [Fact]
+        public void RejectedLoginCompletesUnauthorized()
+        {
+            var site = new Site(new ActivityReporter(), BaseConnector.LoginTypes.SharePointForms, mStandIn.Url("sites/forms"));
+            StandIn.Await(d => site.TestConnectionCompleted += s => d(), () => site.Login("", "cy", "wrong"));
+            Assert.False(site.IsAuthorized);
+            Assert.False(site.IsLoggedIn);
+
+            StandIn.Await(d => site.TestConnectionCompleted += s => d(), () => site.Login("", "cy", "secret"));
+            Assert.True(site.IsLoggedIn, site.Message);
         }
 
         [Fact]

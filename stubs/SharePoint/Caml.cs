@@ -49,12 +49,9 @@ namespace SharePointStub
             if (actual == null)
                 return e.Name == "Neq";
 
-            if (type == "User" || type == "Lookup" || actual.Contains(";#"))
-            {
-                actual = actual.Substring(actual.IndexOf(";#") + (actual.Contains(";#") ? 2 : 0));
-                if (fieldRef.GetAttribute("LookupId") == "TRUE")
-                    actual = item.GetAttribute(name).Split(';')[0];
-            }
+            actual = text(actual);
+            if (fieldRef.GetAttribute("LookupId") == "TRUE")
+                actual = item.GetAttribute(name).Split(';')[0];
 
             int? order = compare(type, actual, expected);
             switch (e.Name)
@@ -69,6 +66,27 @@ namespace SharePointStub
                 case "BeginsWith": return actual.StartsWith(expected, StringComparison.OrdinalIgnoreCase);
                 default: throw new Exception("CAML element not answered: " + e.Name);
             }
+        }
+
+        /// <summary>
+        /// The text of a person or lookup value ("3;#Ann"), else the value itself.
+        /// </summary>
+        private static string text(string value)
+        {
+            return value.Contains(";#") ? value.Substring(value.IndexOf(";#") + 2) : value;
+        }
+
+        /// <summary>
+        /// The order of two stored values of a field of the given type, as OrderBy sorts them:
+        /// empty values first.
+        /// </summary>
+        public static int Order(string type, string a, string b)
+        {
+            a = text(a);
+            b = text(b);
+            if (a.Length == 0 || b.Length == 0)
+                return a.Length.CompareTo(b.Length);
+            return compare(type, a, b) ?? string.Compare(a, b, StringComparison.OrdinalIgnoreCase);
         }
 
         /// <summary>

@@ -282,22 +282,53 @@ namespace SharePointStub
         }
 
         /// <summary>
-        /// The query's Where (or else the view's) is applied, then the row limit.
+        /// The query's Where and OrderBy (or else the view's, the default view when none is named)
+        /// are applied, then the row limit.
         /// </summary>
         private string getListItems(XmlElement site, XmlElement list, XmlElement call, XmlElement user)
         {
             var where = descendant(argNode(call, "query"), "Where");
+            var orderBy = descendant(argNode(call, "query"), "OrderBy");
             var view = findView(list, arg(call, "viewName"));
-            if (where == null && arg(call, "viewName").Length > 0)
+            if (where == null)
                 where = descendant(child(view, "Query"), "Where");
+            if (orderBy == null)
+                orderBy = descendant(child(view, "Query"), "OrderBy");
 
             int rowLimit;
             if (!int.TryParse(arg(call, "rowLimit"), out rowLimit) || rowLimit <= 0)
                 rowLimit = int.MaxValue;
 
             var caml = new Caml(user);
-            var rows = children(child(list, "Items"), "Item").Where(item => where == null || caml.Matches(where, item)).Take(rowLimit).ToList();
-            return "<listitems " + cRowsetNs + "><rs:data ItemCount=\"" + rows.Count + "\">" + string.Concat(rows.Select(r => row(site, list, r))) + "</rs:data></listitems>";
+            var rows = children(child(list, "Items"), "Item").Where(item => where == null || caml.Matches(where, item));
+            if (orderBy != null)
+                rows = rows.OrderBy(r => r, Comparer<XmlElement>.Create((a, b) => children(orderBy, "FieldRef").Select(f =>
+                    (f.GetAttribute("Ascending").ToUpper() == "FALSE" ? -1 : 1) * Caml.Order(fieldType(list, f.GetAttribute("Name")),
+                    a.GetAttribute(f.GetAttribute("Name")), b.GetAttribute(f.GetAttribute("Name")))).FirstOrDefault(c => c != 0)));
+            rows = rows.Take(rowLimit).ToList();
+            return "<listitems " + cRowsetNs + "><rs:data ItemCount=\"" + rows.Count() + "\">" + string.Concat(rows.Select(r => row(site, list, r))) + "</rs:data></listitems>";
+        }
+
+        private static string fieldType(XmlElement list, string name)
+        {
+            var field = children(child(list, "Fields"), "Field").FirstOrDefault(f => f.GetAttribute("Name") == name);
+            return field == null ? "Text" : field.GetAttribute("Type");
+        }
+
+        /// <summary>
+        /// A person or lookup value written without "id;#" is stored as the server shows it: a
+        /// person given by ID, login, email or name as "id;#name", a lookup ID as "id;#".
+        /// </summary>
+        private static string storedValue(XmlElement site, XmlElement list, string name, string value)
+        {
+            string type = fieldType(list, name);
+            if (value.Length == 0 || value.Contains(";#") || !(type.StartsWith("User") || type.StartsWith("Lookup")))
+                return value;
+            if (type.StartsWith("Lookup"))
+                return value + ";#";
+            var user = users(site).FirstOrDefault(u => new[] { "ID", "LoginName", "Email", "Name" }.Any(a =>
+                string.Equals(u.GetAttribute(a), value, StringComparison.OrdinalIgnoreCase)));
+            return user == null ? value : user.GetAttribute("ID") + ";#" + user.GetAttribute("Name");
         }
 
         private static string row(XmlElement site, XmlElement list, XmlElement item)
@@ -358,7 +389,7 @@ namespace SharePointStub
                 else
                 {
                     foreach (var f in fields.Where(f => f.Key != "ID"))
-                        item.SetAttribute(f.Key, f.Value);
+                        item.SetAttribute(f.Key, storedValue(site, list, f.Key, f.Value));
                     item.SetAttribute("Modified", now);
                     item.SetAttribute("Editor", userValue);
                 }

@@ -123,6 +123,11 @@ namespace DraraVan.Connectors
         private Dictionary<string, SiteContext> _uniqueConnections = new Dictionary<string, SiteContext>();
 
         /// <summary>
+        /// Each site's own context.
+        /// </summary>
+        private Dictionary<Site, SiteContext> _siteContexts = new Dictionary<Site, SiteContext>();
+
+        /// <summary>
         /// The connections to test.
         /// </summary>
         private List<SiteContext> _connectionsToTest = new List<SiteContext>();
@@ -492,9 +497,10 @@ namespace DraraVan.Connectors
             // Lets use the host since the URI may not be perfect,
             // if we did this to full URI we may end up with duplicated
             // web services..
+            _siteContexts[site] = new SiteContext(site, includeSubsites);
             if (!_uniqueConnections.ContainsKey(site.Uri.Host))
             {
-                _uniqueConnections.Add(site.Uri.Host, new SiteContext(site, includeSubsites));
+                _uniqueConnections.Add(site.Uri.Host, _siteContexts[site]);
             }
 
             _sites.Add(site);
@@ -945,15 +951,12 @@ namespace DraraVan.Connectors
             {
                 foreach (SiteContext siteContext in _passedConnections)
                 {
-                    // Sites are matched to connections by host, because only one SiteContext is
-                    // kept per host. A site whose host failed the test never matches, so its lists
-                    // are never fetched.
+                    // Sites are matched to connections by host, because one connection is tested
+                    // per host. A site whose host failed the test never matches, so its lists are
+                    // never fetched; every other site adds its own context.
                     if (siteContext.Site.Uri.Host == site.Uri.Host)
                     {
-                        // Every site on the same host adds that host's context. For example, two
-                        // sites on one host both enqueue the context's root site, so that root
-                        // appears twice in the queue.
-                        this.addSiteToGet(siteContext);
+                        this.addSiteToGet(_siteContexts[site]);
                     }
                 }
             }
@@ -1031,7 +1034,7 @@ namespace DraraVan.Connectors
                     // must run first.
                     if (siteContext.Site.Uri.Host == site.Uri.Host)
                     {
-                        this.addSiteToDefine(siteContext);
+                        this.addSiteToDefine(_siteContexts[site]);
                     }
                 }
             }
@@ -1058,8 +1061,14 @@ namespace DraraVan.Connectors
             _activeDefine.ReadSchemaCompleted += _readSchemaCompletedHandler;
             _activeDefine.ReadSchemasCompleted += _readSchemasCompletedHandler;
             // The current _filter is read on every dequeue. Changing Filter while a run is going
-            // on affects the sites still queued.
-            return _activeDefine.ReadSchemas(_filter);
+            // on affects the sites still queued. A site with no list of the filter's type reads
+            // nothing and raises no event: the run goes on to the next site.
+            if (!_activeDefine.ReadSchemas(_filter))
+            {
+                callback_ReadSchemasCompleted(_activeDefine);
+            }
+
+            return true;
         }
 
         /// <summary>
@@ -1243,7 +1252,10 @@ namespace DraraVan.Connectors
                 _sitesToDefine.RemoveAt(0);
                 _activeDefine.ReadSchemaCompleted += _readSchemaCompletedHandler;
                 _activeDefine.ReadSchemasCompleted += _readSchemasCompletedHandler;
-                _activeDefine.ReadSchemas(_filter);
+                if (!_activeDefine.ReadSchemas(_filter))
+                {
+                    callback_ReadSchemasCompleted(_activeDefine);
+                }
             }
             else if (ReadSchemasCompleted != null)
             {

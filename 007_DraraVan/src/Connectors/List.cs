@@ -637,8 +637,17 @@ namespace DraraVan.Connectors
             Logger.ExitingMethod();
         }
 
-        private void appendCAML(StringBuilder sb, Item item)
+        private void appendCAML(StringBuilder sb, Item item, int counter, string cmd)
         {
+            // One Method an item, as an Item sends its own: the ID field ("New" for a new item),
+            // then each of the item's values of a column of this list.
+            sb.AppendFormat(@"<Method ID=""{0}"" Cmd=""{1}""><Field Name=""ID"">{2}</Field>", counter, cmd,
+                cmd == "New" ? "New" : System.Security.SecurityElement.Escape(item.ID));
+            foreach (KeyValuePair<string, string> kvp in item.KeyValuePairs)
+                if (kvp.Key != "ID" && mSchema.ContainsKey(kvp.Key))
+                    sb.AppendFormat(@"<Field Name=""{0}"">{1}</Field>", System.Security.SecurityElement.Escape(kvp.Key),
+                        System.Security.SecurityElement.Escape(kvp.Value));
+            sb.Append(@"</Method>");
         }
 
         private bool needsUpdate(Item spItem, Item item, List<FieldSwitch> fieldSwitches)
@@ -729,7 +738,7 @@ namespace DraraVan.Connectors
             string viewID = view == null ? "" : view.ID;
             StringBuilder CAML = new StringBuilder(10000);
             int counter = 1;
-            beginPackage(viewID, CAML, counter);
+            initializeCAML(viewID, CAML);
 
             Hashtable itemByID = new Hashtable();
             foreach (Item item in this.mItems)
@@ -739,14 +748,19 @@ namespace DraraVan.Connectors
             {
                 counter++;
                 Message = "Creating item: " + item.DisplayName;
-                appendCAML(CAML, item);
+                appendCAML(CAML, item, counter, "New");
 
-                // Batches are sent once more than 100 items have been added.
+                // Batches are sent once more than 100 items have been added, the rest after the
+                // last item; WriteCompleted follows each batch.
                 if (counter <= 100)
                     continue;
 
                 writeItems(CAML);
+                CAML = new StringBuilder(10000);
+                initializeCAML(viewID, CAML);
+                counter = 1;
             }
+            writeItems(CAML);
         }
 
         private void updateItems(View view, List<Item> items, List<FieldSwitch> fieldSwitches)
@@ -754,7 +768,7 @@ namespace DraraVan.Connectors
             string viewID = view == null ? "" : view.ID;
             StringBuilder CAML = new StringBuilder(10000);
             int counter = 1;
-            beginPackage(viewID, CAML, counter);
+            initializeCAML(viewID, CAML);
 
             Hashtable itemByID = new Hashtable();
             foreach (Item item in this.mItems)
@@ -778,13 +792,17 @@ namespace DraraVan.Connectors
 
                 counter++;
                 Message = "Updating item: " + item.DisplayName;
-                appendCAML(CAML, item);
+                appendCAML(CAML, item, counter, "Update");
 
                 if (counter <= 100)
                     continue;
 
                 writeItems(CAML);
+                CAML = new StringBuilder(10000);
+                initializeCAML(viewID, CAML);
+                counter = 1;
             }
+            writeItems(CAML);
         }
 
         //
@@ -1706,7 +1724,28 @@ namespace DraraVan.Connectors
 
         private void callback_UpdateListItemsCompleted(object sender, UpdateListItemsCompletedEventArgs e)
         {
+            try
+            {
+                // Each Result answers one Method; an error code other than 0 is a refused one.
+                foreach (XmlNode result in e.Result.ChildNodes)
+                    if (result["ErrorCode"] != null && result["ErrorCode"].InnerText != "0x00000000")
+                    {
+                        mSuccess = false;
+                        Message = result["ErrorText"] == null ? result["ErrorCode"].InnerText : result["ErrorText"].InnerText;
+                    }
+            }
+            catch (Exception ex)
+            {
+                mSuccess = false;
+                Message = ex.InnerException == null ? ex.Message : ex.InnerException.Message;
+                Logger.LogException(ex);
+            }
 
+            if (WriteCompleted != null)
+                WriteCompleted(this);
+
+            if (mSuccess)
+                Message = cDone;
         }
 
         private void callback_ViewReadWrapper(object sender)

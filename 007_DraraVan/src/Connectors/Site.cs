@@ -1045,14 +1045,23 @@ namespace DraraVan.Connectors {
                 op = ResolveUserState( e.UserState );
                 string CookieName = e.Result.CookieName;
                 // A result without a cookie name means the server rejected the credentials.
-                // internalTestConnection then counts the attempt and, from the second attempt on,
-                // prompts the user or stops at MaxAttempts.
+                // For a login of TestConnection, internalTestConnection then counts the attempt
+                // and, from the second attempt on, prompts the user or stops at MaxAttempts.
                 if ( CookieName == null ) {
                     mSuccess = false;
                     mIsAuthorized = false;
 
-                    // The operation is not removed here because internalTestConnection still needs
-                    // its Authorization.
+                    // Login's own credentials have no Authorization to try again with: the call
+                    // ends here, unauthorized. Otherwise the operation is not removed, because
+                    // internalTestConnection still needs its Authorization.
+                    if ( getAuthorization( op ) == null ) {
+                        RemoveAsyncOperation( op );
+                        Message = "The server refused the login: " + e.Result.ErrorCode;
+                        if ( TestConnectionCompleted != null ) {
+                            TestConnectionCompleted( this );
+                        }
+                        return;
+                    }
                     internalTestConnection( op );
                     return;
                 }
