@@ -373,10 +373,10 @@ Public Class Connect
 		' Place the dockable dialog into the application.
 		If IsNothing(mform) Then mform = New MainForm()
 
-		' Each value is one flag from the list in eventHandler_Fire: document create 8, before
-		' close 64, topic update 128, before launch hyperlink 256, before delete shape 2048
-		' and map parts changed 524288. Or-ed together they give 526792.
-		Dim myEventTypes As Integer = 8 Or 64 Or 128 Or 256 Or 2048 Or 524288
+		' Each value is one flag from the list in eventHandler_Fire: object modified 4, document
+		' added 8, closed 64, activated 128, deactivated 256, selection changed 2048 and before
+		' object deleted 524288. Or-ed together they give 526796.
+		Dim myEventTypes As Integer = 4 Or 8 Or 64 Or 128 Or 256 Or 2048 Or 524288
 
 		eventHandler = m_ApplicationObject.Events.AddDocumentEvent(myEventTypes, True, True, Nothing)
 
@@ -1060,8 +1060,8 @@ Public Class Connect
 	''' <remarks></remarks>
 	Private Sub UpdateViewAddCommands()
 
-		' Called at connection, on clicks on any entry, and on topic update and map open
-		' events. Without an open map the count is 0, which hides every entry.
+		' Called at connection, on clicks on any entry, and on object modified and document
+		' activated events. Without an open map the count is 0, which hides every entry.
 		If Not IsNothing(MAGetCurrentMap().Map) Then
 			viewscount = views.ViewsLoad(MAGetCurrentMap())
 		Else
@@ -1171,48 +1171,36 @@ Public Class Connect
 	Private Sub eventHandler_Fire(ByVal flag As System.Int32, ByVal timing As MmEventTime, ByVal source As Object, _
 	  ByRef extra As Object) Handles eventHandler.Fire
 
-		'flag  1    mmeventWindowCreate        A window is created.
-
-		'flag  2    mmeventWindowClose         A window is closed.
-		'flag  4    mmEventMapOpen             A document is opened.
-
-		'flag  8    mmeventDocumentCreate      A document is created.
-		'flag 16    mmeventdocumentsave        A document is saved, using File Save command, or by Save() or the SaveAs() method.
-
-		'flag 32    mmeventdocumentclose       A document is closed.
-		'flag 64    mmeventDocumentBeforeClose A document is being closed.
-
-		'Topic attributes changed, such as text, fill or line color, .. That's useful to update the add-command state based on the properties of the currently selected topics.
-		'flag128    mmeventtopicupdate         An existing topic was modified.
-
-		'flag256    mmeventBeforeLaunchHyperlink   A hyperlink is selected for launching. I should remain subscribed to this event even when mmeventBeforeFollowHyperlink is being used.
-		'flag512    mmeventBeforeFollowHyperlink   A hyperlink is selected for following. Whether it launches a separate application or not such as following links inside a document.
-
-		'flag 1024  mmeventTaskPaneBarVisible  The task pane bar is made visible or invisible.
-		'flag 2048  mmeventBeforeDeleteShape   An object, such as a topic, boundary, callout, and others, is shaped for deletion.
-
-		'flag 4096  mmeventselectionchanged    The current selection changes.
-		'flag 8192  mmeventBeforeCopy          Data is about to be copied to the Clipboard.
-
-		'flag 524288    mmeventMapPartsChanged   A document has a topic, drawing object, or topic part added, removed or modified as result of a map part buffer being applied to the document.
+		'The flags as the host's MmDocumentEventFlags numbers them:
+		'flag  1    mmEventFlagObjectAdded           A topic or other object is added.
+		'flag  2    mmEventFlagObjectDeleted         An object is deleted.
+		'flag  4    mmEventFlagObjectModified        An object is modified, such as a topic's text or attributes.
+		'flag  8    mmEventFlagDocumentAdded         A document is created.
+		'flag 16    mmEventFlagDocumentOpened        A document is opened.
+		'flag 32    mmEventFlagDocumentSaved         A document is saved.
+		'flag 64    mmEventFlagDocumentClosed        A document is closed.
+		'flag128    mmEventFlagDocumentActivated     A document becomes the active one.
+		'flag256    mmEventFlagDocumentDeactivated   A document stops being the active one.
+		'flag 2048  mmEventFlagDocumentSelectionChanged  The current selection changes.
+		'flag 524288    mmEventFlagBeforeObjectDeleted   An object is about to be deleted.
 
 		Select Case flag
 			' These cases do nothing in the Select; the flags still reach the form below.
 			Case 524288
 			Case 8, 256, 2048
 			Case 128
-				' A topic update rebuilds both lists from the current map.
+				' An activated map rebuilds both lists from the current map.
 				UpdateViewAddCommands()
-			Case 64 'BeforeClose
+			Case 64 'DocumentClosed
 				' Runs before the form is told of the same event below.
 				p_ClearCurrentMap()
-			Case 4 'mmEventMapOpen            
-				' The lists follow the newly opened map.
+			Case 4 'ObjectModified
+				' The lists follow the views saved in the map, as New Analysis or a rename changes them.
 				UpdateViewAddCommands()
 		End Select
 
 		' Every event that reaches this handler is passed on to the form after the Select,
-		' including the flags whose cases are empty. For BeforeClose the form sees the event
+		' including the flags whose cases are empty. For DocumentClosed the form sees the event
 		' after p_ClearCurrentMap has run.
 		If Not IsNothing(mform) Then
 			mform.MMHandleSelectionEvent(flag)

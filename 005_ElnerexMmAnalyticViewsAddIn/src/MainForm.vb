@@ -2142,11 +2142,11 @@ Public Class MainForm
     ''' </summary>
     Public Sub MMHandleSelectionEvent(ByVal flag As Integer)
 
-        If flag = 2048 Then ' map changed
+        If flag = 2048 Then ' selection changed
             mapchanged = True
-        ElseIf flag = 8 Then ' manage templates
+        ElseIf flag = 8 Then ' map added
             i__ViewToShow = -1
-        ElseIf flag = 256 Then ' workspace closed
+        ElseIf flag = 256 Then ' map deactivated
             If views.HasViews(v_MyMap) Then
                 views.ViewsSave(v_MyMap)
                 Dim ca As CustomAttributes = v_MyMap.Map("http://www.realize.se/schemas/analytic")
@@ -2154,7 +2154,7 @@ Public Class MainForm
                 ca = Nothing
             End If
             v_MyMap.Map = Nothing
-        ElseIf flag = 128 Then ' workspace changed
+        ElseIf flag = 128 Then ' map activated
             Dim tabindexstr As String = ""
             Dim viewindex As Integer
             v_MyMap.Map = Nothing
@@ -2169,11 +2169,11 @@ Public Class MainForm
                 ca = Nothing
             End If
             p_EnableControls(MAIsEditable())
-        ElseIf flag = 64 Then ' workspace closing
+        ElseIf flag = 64 Then ' map closed
             If Me.Visible Then Me.Close()
-        ElseIf flag = 524288 Then ' resize all map windows
+        ElseIf flag = 524288 Then ' before an object is deleted
             mapchanged = True
-        ElseIf flag = 4 Then ' selection changed
+        ElseIf flag = 4 Then ' object modified
             mapchanged = True
         ElseIf flag = 2 Then
 

@@ -76,6 +76,19 @@ Friend Class mdlTopic
 
     End Sub
 
+    ''' <summary>
+    ''' Moves the place of every topic in the list from the namespace of view fromno to that of
+    ''' view tono, as a view moves to another slot.
+    ''' </summary>
+    Friend Sub TopicsMoveCoords(v_Map As MAMap, fromno As Integer, tono As Integer)
+
+        For Each t As mdlUtil.TopicInfo In alltopics
+            TopicDeleteCoord(v_Map, fromno, t)
+            TopicSaveCoord(v_Map, tono, t)
+        Next
+
+    End Sub
+
     Public Function TopicCountAll() As Integer
 
         Return alltopics.Count

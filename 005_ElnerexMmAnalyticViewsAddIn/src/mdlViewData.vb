@@ -58,6 +58,12 @@ Friend Class mdlViewData
             ' Later views move down one list position, while their map slots keep their old
             ' indexes until the next ViewsSave.
             allviews.RemoveAt(viewindex)
+            ' The topics of each later view move with it, from its old slot to its new one.
+            For i As Integer = viewindex To allviews.Count - 1
+                Dim moved As New mdlTopic()
+                moved.TopicsLoadFromMap(MAGetCurrentMap, allviews.Item(i), i + 1)
+                moved.TopicsMoveCoords(MAGetCurrentMap, i + 1, i)
+            Next
             'Reduce currentindex if it becomes out of range
             If viewindex > 0 Then
                 ' When the first view is deleted, currentindex is left unchanged.

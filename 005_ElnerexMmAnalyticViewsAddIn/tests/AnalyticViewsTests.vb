@@ -35,6 +35,10 @@ Public Class AnalyticViewsTests
             run.Topic("Beta")
             run.NewView(2)
             Assert.Equal({"Alpha", "Beta"}, run.ListTexts())
+            ' Open View and Add to View offer the new view at once, with no other map activated.
+            Assert.Equal("Priority Matrix", run.Cmd(5).Caption)
+            Assert.True(run.Cmd(5).VisibleInDynamicMenu)
+            Assert.True(run.Cmd(25).VisibleInDynamicMenu)
             Assert.Equal("Priority Matrix", run.ViewAttr(0, "analyticsname"))
             Assert.Equal("Effort,High,Low,True", run.ViewAttr(0, "analyticsx"))
             Assert.Equal("@@notfound@@", run.ViewAttr(1, "analyticsname"))
@@ -159,18 +163,28 @@ Public Class AnalyticViewsTests
             Dim tabs As TabControl = run.Find("tabControl")
             Assert.Equal("Risks", tabs.TabPages(0).Text)
             Assert.Equal("Risks", run.ViewAttr(0, "analyticsname"))
+            Assert.Equal("Risks", run.Cmd(5).Caption)
             Assert.StartsWith("TaskPriorityIcon-1.jpg,", run.ViewAttr(0, "analyticsicon"))
 
-            ' The "+" tab adds a view; Delete takes the shown one out of the map again.
-            tabs.SelectedIndex = tabs.TabPages.Count - 1
+            ' The "+" tab adds a view; Delete takes the shown one out of the map again, and the
+            ' topics of the views after it move with their views.
+            For i As Integer = 1 To 2
+                tabs.SelectedIndex = tabs.TabPages.Count - 1
+                HostRun.Raise(tabs, "OnClick", EventArgs.Empty)
+            Next
+            Assert.Equal("New View 1", run.ViewAttr(2, "analyticsname"))
+            run.List.Items(0).Selected = True
+            HostRun.Click(run.Find("btnAddTopicToMatrix"))
+            tabs.SelectedIndex = 1
             HostRun.Raise(tabs, "OnClick", EventArgs.Empty)
-            Assert.Equal("New View", run.ViewAttr(1, "analyticsname"))
-            Assert.Equal(3, tabs.TabPages.Count)
             HostRun.AnswerMessage(DialogResult.OK)
             HostRun.Click(run.Find("btnDelete"))
-            Assert.Equal(2, tabs.TabPages.Count)
-            Assert.Equal("@@notfound@@", run.ViewAttr(1, "analyticsname"))
-            Assert.Equal("Risks", run.ViewAttr(0, "analyticsname"))
+            Assert.Equal(3, tabs.TabPages.Count)
+            Assert.Equal("New View 1", run.ViewAttr(1, "analyticsname"))
+            Assert.Equal("@@notfound@@", run.ViewAttr(2, "analyticsname"))
+            Assert.Equal("inuse", run.TopicAttr(alpha, 1, "analyticsstatus"))
+            Assert.Equal("50.0;50.0", run.TopicAttr(alpha, 1, "analyticscoord"))
+            Assert.Equal({"Risks", "New View 1"}, {run.Cmd(5).Caption, run.Cmd(6).Caption})
         End Using
     End Sub
 

@@ -204,10 +204,12 @@ namespace Elnerex.MindManager.Host
         public Document Document;
         public event IEventEvents_FireEventHandler Fire;
 
+        /// <summary>An add-in's error in its handler is reported and goes no further, as across the host's COM boundary: the change that raised the event goes on.</summary>
         internal void Raise(int flag, MmEventTime time, object source)
         {
             object extra = flag == (int)MmDocumentEventFlags.mmEventFlagObjectAdded ? new object[] { false } : null;
-            Fire?.Invoke(flag, time, source, ref extra);
+            try { Fire?.Invoke(flag, time, source, ref extra); }
+            catch (Exception ex) { Console.Error.WriteLine("Event " + flag + ": " + ex.Message); }
         }
     }
 }

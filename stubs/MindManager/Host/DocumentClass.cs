@@ -54,7 +54,7 @@ namespace Elnerex.MindManager.Host
     public partial class TopicClass : Topic
     {
         readonly DocumentClass _document;
-        readonly AttributeStore _attributes = new AttributeStore();
+        readonly AttributeStore _attributes;
         internal readonly List<TopicClass> Children = new List<TopicClass>();
         string _text;
         bool _deleted;
@@ -64,6 +64,7 @@ namespace Elnerex.MindManager.Host
             _document = document;
             Parent = parent;
             _text = text;
+            _attributes = new AttributeStore(() => document.Fire(MmDocumentEventFlags.mmEventFlagObjectModified, this));
         }
 
         public TopicClass Parent { get; private set; }
@@ -187,16 +188,19 @@ namespace Elnerex.MindManager.Host
         void Changed() => _document.Fire(MmDocumentEventFlags.mmEventFlagDocumentSelectionChanged, _document);
     }
 
-    /// <summary>Custom attributes of a topic or a map, one set a namespace.</summary>
+    /// <summary>Custom attributes of a topic or a map, one set a namespace; a change is reported to the owner.</summary>
     class AttributeStore
     {
         readonly Dictionary<string, CustomAttributesClass> _sets = new Dictionary<string, CustomAttributesClass>();
+        readonly Action _changed;
+
+        public AttributeStore(Action changed = null) { _changed = changed; }
 
         public bool Has(string ns) => _sets.ContainsKey(ns) && _sets[ns].Values.Count > 0;
 
         public CustomAttributesClass Get(string ns)
         {
-            if (!_sets.TryGetValue(ns, out var set)) _sets[ns] = set = new CustomAttributesClass();
+            if (!_sets.TryGetValue(ns, out var set)) _sets[ns] = set = new CustomAttributesClass { Changed = _changed };
             return set;
         }
     }
@@ -204,10 +208,11 @@ namespace Elnerex.MindManager.Host
     public partial class CustomAttributesClass : CustomAttributes
     {
         internal readonly Dictionary<string, string> Values = new Dictionary<string, string>();
+        internal Action Changed;
 
         public string GetAttributeValue(string name) => Values.TryGetValue(name, out var value) ? value : "";
-        public void SetAttributeValue(string name, string value) => Values[name] = value;
-        public void DeleteAll() => Values.Clear();
+        public void SetAttributeValue(string name, string value) { Values[name] = value; Changed?.Invoke(); }
+        public void DeleteAll() { Values.Clear(); Changed?.Invoke(); }
     }
 
     public partial class TransactionClass : Transaction

@@ -65,7 +65,7 @@ namespace Elnerex.MindManager.Host
     public partial class CustomAttributesClass
     {
         public bool HasAttribute(string name) => Values.ContainsKey(name);
-        public void DeleteAttribute(string name) => Values.Remove(name);
+        public void DeleteAttribute(string name) { Values.Remove(name); Changed?.Invoke(); }
     }
 
     public class RangeClass : Range
