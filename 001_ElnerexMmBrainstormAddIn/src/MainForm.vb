@@ -35,6 +35,7 @@ Public Class MainForm
         pnlBrainstorm.Controls.Add(NewButton("Add branches to map", AddressOf AddBranches))
         pnlBrainstorm.Controls.Add(txtSetName)
         pnlBrainstorm.Controls.Add(NewButton("New branch set", AddressOf NewBranchSet))
+        pnlBrainstorm.Controls.Add(NewButton(My.Resources.MmBrainstormAddIn.btnDelete, AddressOf DeleteBranchSet))
         pnlBrainstorm.Controls.Add(NewButton("Load branch sets...", AddressOf LoadBranches))
         pnlBrainstorm.Controls.Add(NewButton("Save branch sets...", AddressOf SaveBranches))
         AddHandler cboBranchType.SelectedIndexChanged, Sub() ShowBranchSets(0)
@@ -44,6 +45,7 @@ Public Class MainForm
         ' Mode 2: the cards.
         pnlCards.Controls.Add(New PictureBox With {.Image = My.Resources.cardlook2, .Width = 250, .Height = 120, .SizeMode = PictureBoxSizeMode.Zoom, .BorderStyle = BorderStyle.FixedSingle})
         pnlCards.Controls.Add(NewButton(My.Resources.MmBrainstormAddIn.mmInspiration & "...", AddressOf dlgCardShow))
+        pnlCards.Controls.Add(NewButton("Load deck from text...", AddressOf LoadDeckTxt))
         pnlCards.Controls.Add(NewButton(My.Resources.MmBrainstormAddIn.connectName, Sub() SetMode(1)))
         Controls.Add(pnlCards)
         Controls.Add(pnlBrainstorm)
@@ -136,6 +138,19 @@ Public Class MainForm
         cards.Show()
         cards.BringToFront()
     End Sub
+
+    ''' <summary>
+    ''' A deck from a tab-separated text file replaces the open deck, and its cards show.
+    ''' </summary>
+    Private Sub LoadDeckTxt()
+        Using dlg As New OpenFileDialog With {.Filter = "Text (*.txt)|*.txt"}
+            If dlg.ShowDialog() = DialogResult.OK Then
+                DeckLoadTxt(dlg.FileName)
+                deckchanged = True
+                dlgCardShow()
+            End If
+        End Using
+    End Sub
 #End Region
 
 #Region "Branches"
@@ -153,6 +168,12 @@ Public Class MainForm
         BranchSetCreate(cboBranchType.Text, BranchSetCount(cboBranchType.Text), Trim(txtSetName.Text))
         txtSetName.Text = ""
         ShowBranchSets(BranchSetCount(cboBranchType.Text) - 1)
+    End Sub
+
+    Private Sub DeleteBranchSet()
+        BranchesDelete(cboBranchType.Text, cboBranchSet.SelectedIndex)
+        BranchSetDelete(cboBranchType.Text, cboBranchSet.SelectedIndex)
+        ShowBranchSets(0)
     End Sub
 
     ''' <summary>
@@ -367,7 +388,7 @@ Friend Class frmChallenges
 
     Private Sub btnFocus_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnFocus.Click
         Dim lines() As String = Split(Replace(txtChallenges.Text, vbCr, ""), vbLf)
-        Dim ix As Integer = UBound(Split(Replace(txtChallenges.Text, vbCr, "").Substring(0, txtChallenges.SelectionStart), vbLf))
+        Dim ix As Integer = UBound(Split(txtChallenges.Text.Substring(0, txtChallenges.SelectionStart), vbLf))
         If ix >= lines.Length OrElse Trim(lines(ix)) = "" Then Exit Sub
         If IsNothing(MAGetCurrentMap().map) Then Exit Sub
         MAStartUndo(Text)

@@ -50,21 +50,29 @@ Public Class AddInTests
     ''' Runs opener, which shows a modal dialog of type T; act drives the dialog, which is then closed if still open.
     ''' </summary>
     Private Shared Sub WithDialog(Of T As Form)(ByVal opener As Action, ByVal act As Action(Of T))
-        Dim seen As Boolean = False, ticks As Integer = 0
+        WithDialogs(opener, Sub(f) act(CType(f, T)))
+    End Sub
+
+    ''' <summary>
+    ''' Runs opener, which shows modal dialogs one after another; each act drives the next newly opened one, which is then closed if still open.
+    ''' </summary>
+    Private Shared Sub WithDialogs(ByVal opener As Action, ByVal ParamArray acts() As Action(Of Form))
+        Dim seen As New List(Of Form)(System.Windows.Forms.Application.OpenForms.Cast(Of Form)()), ticks As Integer = 0, done As Integer = 0
         Dim err As Exception = Nothing
         Using timer As New Timer With {.Interval = 50}
             AddHandler timer.Tick, Sub()
                                        ticks += 1
-                                       Dim f = System.Windows.Forms.Application.OpenForms.OfType(Of T)().FirstOrDefault()
+                                       Dim f = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) Not seen.Contains(x))
                                        If f Is Nothing AndAlso ticks < 100 Then Return
-                                       timer.Stop()
+                                       If f Is Nothing OrElse done + 1 = acts.Length Then timer.Stop()
                                        If f Is Nothing Then Return
-                                       seen = True
+                                       seen.Add(f)
                                        Try
-                                           act(f)
+                                           acts(done)(f)
                                        Catch ex As Exception
                                            err = ex
                                        End Try
+                                       done += 1
                                        If Not f.IsDisposed AndAlso f.DialogResult = DialogResult.None Then f.DialogResult = DialogResult.Cancel
                                    End Sub
             timer.Start()
@@ -72,8 +80,12 @@ Public Class AddInTests
             timer.Stop()
         End Using
         If err IsNot Nothing Then Throw err
-        Assert.True(seen, GetType(T).Name & " was not shown")
+        Assert.True(done = acts.Length, done & " of " & acts.Length & " dialogs were shown")
     End Sub
+
+    Private Function PaneButton(ByVal caption As String) As Button
+        Return PaneForm.Controls.Cast(Of System.Windows.Forms.Control).SelectMany(Function(p) p.Controls.OfType(Of Button)()).First(Function(b) b.Text = caption)
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If addIn IsNot Nothing AndAlso app.Panes.Items.Count > 0 Then
@@ -132,8 +144,8 @@ Public Class AddInTests
         ChallengesSet("")
         WithDialog(Of frmChallenges)(AddressOf Cmd("challenge").DoClick,
             Sub(dlg)
-                dlg.txtChallenges.Text = "How might we save time?" & vbCrLf & "What stops us?"
-                dlg.txtChallenges.SelectionStart = dlg.txtChallenges.Text.Length - 3
+                dlg.txtChallenges.Text = "How might we save time?" & vbCrLf & "How to sell more tickets?" & vbCrLf & "What stops us?"
+                dlg.txtChallenges.SelectionStart = dlg.txtChallenges.Text.Length
                 dlg.btnFocus.PerformClick()
             End Sub)
         Dim topic = Map.CentralTopic.SubTopics()(1)
@@ -141,7 +153,16 @@ Public Class AddInTests
         Assert.Equal("What stops us?", topic.Text)
         Assert.Equal({MmStockIcon.mmStockIconQuestionMark, MmStockIcon.mmStockIconExclamationMark}, Icons(topic))
         Assert.Same(topic, Map.Selection.PrimaryTopic)
-        Assert.Equal("How might we save time?" & vbCrLf & "What stops us?" & vbCrLf, ChallengesGet())
+        Assert.Equal("How might we save time?" & vbCrLf & "How to sell more tickets?" & vbCrLf & "What stops us?" & vbCrLf, ChallengesGet())
+        ' Reopened, the list is read back from ChallengesGet: the caret at the end of line 2, then at the end of the text, on the empty last line.
+        WithDialog(Of frmChallenges)(AddressOf Cmd("challenge").DoClick,
+            Sub(dlg)
+                dlg.txtChallenges.SelectionStart = dlg.txtChallenges.Text.IndexOf(vbCrLf & "What")
+                dlg.btnFocus.PerformClick()
+                dlg.txtChallenges.SelectionStart = dlg.txtChallenges.Text.Length
+                dlg.btnFocus.PerformClick()
+            End Sub)
+        Assert.Equal({"What stops us?", "How to sell more tickets?"}, Map.CentralTopic.SubTopics.Cast(Of Topic).Select(Function(t) t.Text).ToArray())
     End Sub
 
     <Fact>
@@ -237,6 +258,48 @@ Public Class AddInTests
                 dlg.Cancel_Button.PerformClick()
             End Sub)
         Assert.Equal(count + 1, DeckCount())
+    End Sub
+
+    <Fact>
+    Public Sub LoadDeckFromText_OnTheCardsPage_ConfirmedHeader_ItsCardsShow()
+        Start(False)
+        Cmd("inspiration").DoClick()
+        Dim txt = Path.GetTempFileName()
+        File.WriteAllLines(txt, {String.Join(vbTab, "No", "Type", "Mode", "Name", "Back", "Mode", "Text", "Word", "Image", "Favorite"),
+                                 String.Join(vbTab, "1", "Regular", "Ideas", "Door", "Ask who comes", "Ideas", "Sell tickets at the door", "Door", "", "False")})
+        WithDialogs(AddressOf PaneButton("Load deck from text...").PerformClick,
+                    Sub(dlg)
+                        ' As a user would: into the file's folder first (the folder the dialog recalls may be gone), then the file.
+                        Dim fileName = dlg.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
+                        For Each typed In {Path.GetDirectoryName(txt), txt}
+                            fileName.Text = typed
+                            dlg.AcceptButton.PerformClick()
+                        Next
+                    End Sub,
+                    Sub(confirm) confirm.DialogResult = DialogResult.Yes)
+        File.Delete(txt)
+        Assert.Equal(1, DeckCount())
+        Assert.Equal("Sell tickets at the door", PaneForm.cards.lblCardText.Text)
+        Assert.Equal("Door", PaneForm.cards.lblCardWord.Text)
+        Assert.True(deckchanged)
+    End Sub
+
+    <Fact>
+    Public Sub DeleteBranchSet_TheChosenSetGoesWithItsBranches_TheNextKeepsItsOwn()
+        Start(False)
+        Dim pane = PaneForm
+        Dim count = BranchSetCount("categorization")
+        For Each name In {"Guests", "Venues"}
+            pane.txtSetName.Text = name
+            PaneButton("New branch set").PerformClick()
+            pane.txtBranches.Text = name & " 1" & vbCrLf & name & " 2"
+        Next
+        pane.cboBranchSet.SelectedIndex = count
+        PaneButton("Delete").PerformClick()
+        Assert.Equal(count + 1, BranchSetCount("categorization"))
+        Assert.Equal("Venues", BranchSetRead("categorization", count))
+        Assert.Equal("Venues 1" & vbCrLf & "Venues 2", BranchesRead("categorization", count))
+        Assert.DoesNotContain("Guests", pane.cboBranchSet.Items.Cast(Of String))
     End Sub
 
     <Fact>
