@@ -1,0 +1,37 @@
+using System.Collections.Generic;
+using DraraVan.Connectors;
+using TelmeTro.Filter_Components;
+
+namespace TelmeTro.Wizards.Stages
+{
+    /// <summary>
+    /// Filter stage for Documents: created by and keywords.
+    /// </summary>
+    public partial class StageUIDocFilter : BaseFilterStageUI
+    {
+        public StageUIDocFilter(BaseSyncDefStage stageModel)
+            : base(stageModel)
+        {
+            InitializeComponent();
+            loadResources();
+
+            _listType = List.ListTypes.Documents;
+            _retrieveChoicesFromSP = false;
+        }
+
+        void loadResources()
+        {
+            lblCreatedBy.Text = TelmeTro.Filter_CreatedBy;
+        }
+
+        protected override void initializeUI()
+        {
+            base.initializeUI();
+
+            _filterControls = new List<IUIFilter>();
+
+            addFilterControl(filterUICreatedBy);
+            addFilterControl(filterUIKeywordsSimple);
+        }
+    }
+}

@@ -1,0 +1,51 @@
+using System.Collections.Generic;
+using DraraVan.Connectors;
+using TelmeTro.Filter_Components;
+
+namespace TelmeTro.Wizards.Stages
+{
+    /// <summary>
+    /// Filter stage for Search: the keywords to search for and created by.
+    /// </summary>
+    public partial class StageUISearchFilter : BaseFilterStageUI
+    {
+        public StageUISearchFilter(BaseSyncDefStage stageModel)
+            : base(stageModel)
+        {
+            InitializeComponent();
+            loadResources();
+
+            _listType = List.ListTypes.Unknown;
+            _retrieveChoicesFromSP = false;
+        }
+
+        void loadResources()
+        {
+            lblCreatedBy.Text = TelmeTro.Filter_CreatedBy;
+        }
+
+        /// <summary>
+        /// A search needs criteria: the stage is complete once the filter holds any.
+        /// </summary>
+        protected override bool uiToModel()
+        {
+            bool isOkay = base.uiToModel();
+            if (isOkay)
+            {
+                Query query = _stageModel.SyncDefinition.GetQuery();
+                (_stageModel as StageDefineFilter).FilterDefined = query.Predicates.Count > 0 || !Utils.IsBlank(query.Keywords);
+            }
+            return isOkay;
+        }
+
+        protected override void initializeUI()
+        {
+            base.initializeUI();
+
+            _filterControls = new List<IUIFilter>();
+
+            addFilterControl(filterUIKeywords);
+            addFilterControl(filterUICreatedBy);
+        }
+    }
+}
