@@ -160,7 +160,7 @@ namespace TelmeTro.Filter_Components
             foreach (Predicate predicate in spQuery.Predicates)
             {
                 if (_sharePointField == SPUtils.SPColumnName.Unknown ||
-                    (predicate.BaseColumn != null && predicate.BaseColumn.Name == fieldName))
+                    predicate.Name == fieldName)
                     predicates.Add(predicate);
             }
             return predicates;

@@ -1,0 +1,182 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Windows.Forms;
+using Elnerex.MindManager.Interop;
+using TelmeTro.Data;
+using TelmeTro.MMHelpers;
+using TelmeTro.SiteConnections;
+using TelmeTro.Wizards;
+
+namespace TelmeTro
+{
+    /// <summary>
+    /// The map parts' sync definitions: reading them from their topics, editing them in the
+    /// definition wizard, and the site connections they and the user keep.
+    /// </summary>
+    public partial class MMUtils
+    {
+        /// <summary>
+        /// Edits the map part's definition in the wizard (a first edit starts at the first stage,
+        /// a later one at the review) and stores it with the topic when the wizard finishes.
+        /// </summary>
+        public static DialogResult EditSPAIMapPart(Topic topic, bool isFirstEdit)
+        {
+            SyncDefinition syncDef = GetSyncDefinition(topic, isFirstEdit);
+            DialogResult result = showWizard(syncDef, isFirstEdit ? 0 : -1);
+            if (result == DialogResult.OK)
+                SyncDefinition.StoreWithTopic(topic, syncDef, true);
+            return result;
+        }
+
+        /// <summary>
+        /// Edits a definition that no topic holds (the imports). Finishing an import of resources
+        /// connects to the chosen sites, which fills their resource lists.
+        /// </summary>
+        public static DialogResult EditSyncDefinition(SyncDefinition syncDef, int startingStage)
+        {
+            DialogResult result = showWizard(syncDef, startingStage);
+            if (result == DialogResult.OK && syncDef.SyncDefType == SyncDefinitionType.ImportResources)
+            {
+                foreach (SPSiteConnection siteConnection in syncDef.SiteConnections.Items)
+                    siteConnection.Authenticate(AppSiteConnections.Connections, false);
+            }
+            return result;
+        }
+
+        private static DialogResult showWizard(SyncDefinition syncDef, int startingStage)
+        {
+            DialogResult result = DialogResult.Cancel;
+            using (frmSyncDefinitionWizard wizard = new frmSyncDefinitionWizard())
+            {
+                if (wizard.Initialize(syncDef.SyncDefType, syncDef, startingStage))
+                    result = wizard.ShowDialog();
+            }
+            return result;
+        }
+
+        /// <summary>
+        /// The definition stored with the topic; a topic with none gets a new one of its map part
+        /// type (null when it has no type either). isFirstEdit is true for a map part just made
+        /// from its template, whose stored definition is read the same way.
+        /// </summary>
+        public static SyncDefinition GetSyncDefinition(Topic topic, bool isFirstEdit)
+        {
+            SyncDefinition syncDef = null;
+            string xml = MMTopic.GetTopicAttrVal(topic, MMTopic.TopicAttrs.SyncDefinition);
+            if (!Utils.IsBlank(xml))
+            {
+                try
+                {
+                    syncDef = SyncDefinition.FromXml(xml);
+                }
+                catch (Exception ex)
+                {
+                    Logging.LogException(ex, "Unable to read the sync definition of topic " + topic.Guid);
+                }
+            }
+            if (syncDef == null)
+            {
+                SyncDefinitionType mapPartType = getMapPartType(topic);
+                if (mapPartType != SyncDefinitionType.None)
+                    syncDef = new SyncDefinition(mapPartType);
+            }
+            return syncDef;
+        }
+
+        private static SyncDefinitionType getMapPartType(Topic topic)
+        {
+            string mapPartType = MMTopic.GetTopicAttrVal(topic, "MapPartType");
+            if (!Utils.IsBlank(mapPartType) && Enum.IsDefined(typeof(SyncDefinitionType), mapPartType))
+                return (SyncDefinitionType)Enum.Parse(typeof(SyncDefinitionType), mapPartType);
+            return SyncDefinitionType.None;
+        }
+
+        /// <summary>
+        /// Shows the definition's sites, one address a line, in the topic's site connections
+        /// property.
+        /// </summary>
+        public static void SetSiteConnectionsProperty(SyncDefinition syncDef, Topic topic)
+        {
+            List<string> urls = new List<string>();
+            foreach (SPSiteConnection siteConnection in syncDef.SiteConnections.Items)
+                urls.Add(siteConnection.SiteUrl);
+            MMCustomProperties.SetCustomPropStrVal(topic, "SPSiteConnections", string.Join(Environment.NewLine, urls.ToArray()), true, false, true);
+        }
+
+        public static SPSiteConnections GetSPConnections(Topic topic)
+        {
+            SyncDefinition syncDef = GetSyncDefinition(topic, false);
+            return syncDef == null ? new SPSiteConnections() : syncDef.SiteConnections;
+        }
+
+        public static bool GetIncludeSubSites(Topic topic)
+        {
+            SyncDefinition syncDef = GetSyncDefinition(topic, false);
+            return syncDef != null && syncDef.IncludeSubSites;
+        }
+
+        /// <summary>
+        /// Gives the map parts of the document with these GUIDs the site connections.
+        /// </summary>
+        public static void UpdateStoredConnections(Document document, List<string> topicGuids, SPSiteConnections siteConnections)
+        {
+            updateMapParts(document, topicGuids, delegate(SyncDefinition syncDef) { syncDef.SiteConnections = siteConnections; });
+        }
+
+        public static void UpdateIncludeSubSites(Document document, List<string> topicGuids, bool includeSubSites)
+        {
+            updateMapParts(document, topicGuids, delegate(SyncDefinition syncDef) { syncDef.IncludeSubSites = includeSubSites; });
+        }
+
+        private static void updateMapParts(Document document, List<string> topicGuids, Action<SyncDefinition> update)
+        {
+            foreach (string guid in topicGuids)
+            {
+                Topic topic = FindTopicByGuid(document, guid);
+                if (topic == null)
+                    continue;
+                try
+                {
+                    SyncDefinition syncDef = GetSyncDefinition(topic, false);
+                    if (syncDef != null)
+                    {
+                        update(syncDef);
+                        SyncDefinition.StoreWithTopic(topic, syncDef, true);
+                    }
+                }
+                finally
+                {
+                    ComUtilities.Release(topic);
+                }
+            }
+        }
+
+        /// <summary>
+        /// Adds the categories the active map's categories marker group lacks as its text labels.
+        /// </summary>
+        public static IMapMarkerGroup BuildSPGeneralCategories(IEnumerable<string> categories)
+        {
+            MapMarkerGroup group = GetMapMarkerGroup(MMAppContext.Instance.MMApp.ActiveDocument, TelmeTro.Tag_Categories, true);
+            HashSet<string> labels = new HashSet<string>();
+            foreach (MapMarker marker in group)
+                labels.Add(marker.Label);
+            foreach (string category in categories)
+            {
+                if (labels.Add(category))
+                    group.AddTextLabelMarker(category);
+            }
+            return group;
+        }
+
+        /// <summary>
+        /// The file the user's site connections are kept in, in the add-in's folder of the user's
+        /// application data.
+        /// </summary>
+        public static string GetSiteConnectionsFilePath()
+        {
+            return Path.Combine(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData),
+                Utils.GetAppName()), "SiteConnections.xml");
+        }
+    }
+}
