@@ -171,7 +171,7 @@ namespace TelmeTro
         /// The IDs of the sites from the root site down to the connector's site, joined by the
         /// delimiter; each site is added to siteInfos under its ID.
         /// </summary>
-        public static string BuildSiteIDTreePath(BaseConnector connector, string delimiter, SortedList<string, SPPartialSiteInfo> siteInfos)
+        public static string BuildSiteIDTreePath(BaseConnector connector, char[] delimiter, SortedList<string, SPPartialSiteInfo> siteInfos)
         {
             List<string> ids = new List<string>();
             for (BaseConnector c = connector; c != null; c = c.Container)
@@ -183,7 +183,7 @@ namespace TelmeTro
                 if (siteInfos != null && !siteInfos.ContainsKey(site.ID))
                     siteInfos.Add(site.ID, new SPPartialSiteInfo(site.ID, site.DisplayName, GetSiteUriString(site)));
             }
-            return string.Join(delimiter, ids.ToArray());
+            return string.Join(new string(delimiter), ids.ToArray());
         }
 
         /// <summary>
@@ -508,13 +508,13 @@ namespace TelmeTro
         }
 
         /// <summary>
-        /// A text summary of the filter: each predicate as "column comparison value" and, for a
-        /// search, its keywords.
+        /// A text summary of the filter: each predicate as "column comparison value" and its
+        /// keywords; empty when the query holds neither.
         /// </summary>
         public static string GetFilterSummary(Query query, bool isSearch)
         {
             SummaryTextBuilder builder = new SummaryTextBuilder();
-            if (query == null)
+            if (query == null || (query.Predicates.Count == 0 && Utils.IsBlank(query.Keywords)))
                 return "";
             builder.addTextLine(TelmeTro.Wiz_DefineFilter_ShortTitle, 1);
             if (!Utils.IsBlank(query.Keywords))

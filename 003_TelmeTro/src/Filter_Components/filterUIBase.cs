@@ -113,6 +113,11 @@ namespace TelmeTro.Filter_Components
             return loadPredicates(predicates);
         }
 
+        public bool LoadPredicate(Predicate predicate)
+        {
+            return loadPredicates(new List<Predicate>(new Predicate[] { predicate }));
+        }
+
         public void ClearFilterUI()
         {
             clearFilterUI();

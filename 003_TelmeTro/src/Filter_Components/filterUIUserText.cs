@@ -30,13 +30,6 @@ namespace TelmeTro.Filter_Components
             set { txtUser.Text = value; }
         }
 
-        public bool LoadPredicate(Predicate predicate)
-        {
-            _comparison = predicate.Comparison;
-            Value = predicate.Value;
-            return true;
-        }
-
         protected override bool hasFilter()
         {
             return !Utils.IsBlank(Value);
@@ -51,7 +44,9 @@ namespace TelmeTro.Filter_Components
 
         protected override bool loadPredicates(List<Predicate> predicates)
         {
-            return LoadPredicate(predicates[0]);
+            _comparison = predicates[0].Comparison;
+            Value = predicates[0].Value;
+            return true;
         }
 
         protected override void clearFilterUI()

@@ -5,6 +5,7 @@ using DraraVan.Connectors;
 using TelmeTro.Commands;
 using TelmeTro.ErrorsAndReporting;
 using TelmeTro.SiteConnections;
+using View = DraraVan.Connectors.View;
 
 namespace TelmeTro.Wizards.Stages
 {
