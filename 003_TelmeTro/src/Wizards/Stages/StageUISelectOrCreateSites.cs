@@ -74,9 +74,10 @@ namespace TelmeTro.Wizards.Stages
             if (!_sitesLoaded)
             {
                 _sitesLoaded = true;
+                // The browser matches its default selections in upper case.
                 List<string> urls = new List<string>();
                 foreach (SPSiteConnection siteConnection in _model.SiteConnections.Items)
-                    urls.Add(siteConnection.SiteUrl);
+                    urls.Add(siteConnection.SiteUrl.ToUpper());
                 siteBrowser.DefaultURLSelections = urls;
 
                 siteBrowser.LoadSiteConnections(AppSiteConnections.Connections);
