@@ -4,7 +4,9 @@ using System.IO;
 using System.Windows.Forms;
 using DraraVan.Columns;
 using DraraVan.Connectors;
+using DraraVan.Data;
 using DraraVan.Utilities;
+using TelmeTro.Commands;
 using TelmeTro.Data;
 using TelmeTro.SiteConnections;
 
@@ -543,6 +545,84 @@ namespace TelmeTro
         public static string GetAnyoneDisplay(SPColumnName columnName)
         {
             return TelmeTro.FilterValue_Anyone;
+        }
+
+        #endregion
+
+                #region Writing items
+
+        /// <summary>
+        /// The Priority choice for a topic's priority (1 is the first choice, 2 the second...);
+        /// no priority gives an empty value, and one past the choices the last choice. A list with
+        /// no priority choices is reported and gives an empty value.
+        /// </summary>
+        public static string GetPriorityValue(SortedList<string, BaseColumn> schema, int priorityRating, SharePointContext spContext, HandleErrorCallback handleError, bool isUpdate)
+        {
+            if (priorityRating <= 0)
+                return "";
+            List<string> choices = GetColumnChoices(schema, TaskData.cPriority);
+            if (choices == null || choices.Count == 0)
+            {
+                handleError(isUpdate ? CommandErrors.SPOperation.UpdateItem : CommandErrors.SPOperation.CreateItem,
+                    CommandErrors.ErrorCode.Unknown, "The list has no priority choices.", spContext, null, false, false, false);
+                return "";
+            }
+            return choices[Math.Min(priorityRating, choices.Count) - 1];
+        }
+
+        /// <summary>
+        /// Writes a topic's values (as MMTopic.GetBidirectionalPropertyValues reads them) into the
+        /// task: title, description (when shouldUpdateBody), priority, dates, percent complete and
+        /// the people assigned, matched by name among the site's members (the names matched are
+        /// added to matchedResourceNames). Returns true when the task is new or a value changed.
+        /// </summary>
+        public static bool AssignTaskData(Site site, List list, TaskData task, SortedList<string, object> values, SortedList<string, BaseColumn> schema,
+            SharePointContext spContext, HandleErrorCallback handleError, bool isUpdate, bool shouldUpdateBody,
+            List<string> matchedResourceNames, List<string> matchedCategoryNames)
+        {
+            object value;
+            if (values.TryGetValue(BaseData.cTitle, out value) && value != null)
+                task.DisplayName = value.ToString();
+            if (shouldUpdateBody && values.TryGetValue(BaseData.cDescription, out value))
+                task.Description = value == null ? "" : value.ToString();
+            if (values.TryGetValue(TaskData.cPriority, out value))
+                task.Priority = GetPriorityValue(schema, Convert.ToInt32(value), spContext, handleError, isUpdate);
+            if (values.TryGetValue(TaskData.cStartDate, out value) && value is DateTime)
+                task.StartDateTime = (DateTime)value;
+            if (values.TryGetValue(TaskData.cDueDate, out value) && value is DateTime)
+                task.FinishDateTime = (DateTime)value;
+            if (values.TryGetValue(TaskData.cPercentComplete, out value) && value != null)
+                task.PercentComplete = Math.Max(0.0, Convert.ToDouble(value));
+            if (values.TryGetValue(TaskData.cAssignedTo, out value))
+                task.AssignedTo = getAssignedMembers(site, value as string, matchedResourceNames);
+
+            return !isUpdate || task.DisplayNameModified || task.DescriptionModified || task.PriorityModified ||
+                task.StartDateTimeModified || task.FinishDateTimeModified || task.PercentCompleteModified || task.AssignedToModified;
+        }
+
+        /// <summary>
+        /// The site members named in a ';' or ',' separated list, as "ID;#Name" values joined by
+        /// ";#"; names no member has are left out.
+        /// </summary>
+        private static string getAssignedMembers(Site site, string names, List<string> matchedNames)
+        {
+            List<string> assigned = new List<string>();
+            if (Utils.IsBlank(names))
+                return "";
+            foreach (string name in names.Split(names.IndexOf(';') > -1 ? ';' : ','))
+            {
+                string shortName = name.Trim().ToLowerInvariant();
+                foreach (Member member in site.Members)
+                {
+                    if (shortName.Length > 0 && member.DisplayName.ToLowerInvariant() == shortName)
+                    {
+                        assigned.Add(member.ID + ";#" + member.DisplayName);
+                        matchedNames.Add(member.DisplayName);
+                        break;
+                    }
+                }
+            }
+            return string.Join(";#", assigned.ToArray());
         }
 
         #endregion
