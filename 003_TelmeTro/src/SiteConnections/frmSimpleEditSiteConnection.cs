@@ -60,7 +60,7 @@ namespace TelmeTro.SiteConnections
 			string url = txtUrl.Text.Trim();
 			if (!Uri.TryCreate(url, UriKind.Absolute, out uri) || (uri.Scheme != Uri.UriSchemeHttp && uri.Scheme != Uri.UriSchemeHttps))
 			{
-				UIMessaging.ShowErrorMsg(TelmeTro.ErrMsg_NoValidSiteWithTopic);
+				UIMessaging.ShowErrorMsg(Utils.StringFormat(TelmeTro.ErrMsg_CreatingSC, url));
 				txtUrl.Focus();
 				return;
 			}
