@@ -32,6 +32,7 @@ namespace TelmeTro.Wizards.Stages
         private Dictionary<SPListsRetriever, KeyValuePair<SPSiteConnection, Site>> _listsRetrievers = new Dictionary<SPListsRetriever, KeyValuePair<SPSiteConnection, Site>>();
         private List<SPViewsRetriever> _viewsRetrievers = new List<SPViewsRetriever>();
         private SPSiteConnections _loadedSiteConnections;
+        private HashSet<string> _loadedSiteUrls = new HashSet<string>();
         private List.ListTypes _loadedListType;
         private bool _ignoreChecks = false;
 
@@ -84,6 +85,7 @@ namespace TelmeTro.Wizards.Stages
             cboViews.Items.Clear();
             _loadedSiteConnections = siteConnections;
             _loadedListType = _model.ListType;
+            _loadedSiteUrls.Clear();
             lblBusy.Visible = siteConnections.Items.Count > 0;
             foreach (SPSiteConnection siteConnection in siteConnections.Items)
             {
@@ -92,8 +94,11 @@ namespace TelmeTro.Wizards.Stages
                 retriever.IsSilent = true;
                 _listsRetrievers.Add(retriever, new KeyValuePair<SPSiteConnection, Site>(siteConnection, site));
                 retriever.ExecutionFinished += new ExecutionFinishedEventHandler(listsRetriever_ExecutionFinished);
-                retriever.Execute(true);
             }
+            // All are registered before any runs, so a retriever that finishes at once does not
+            // count as the last one.
+            foreach (SPListsRetriever retriever in new List<SPListsRetriever>(_listsRetrievers.Keys))
+                retriever.Execute(true);
             if (siteConnections.Items.Count == 0)
                 listsLoaded();
         }
@@ -108,7 +113,10 @@ namespace TelmeTro.Wizards.Stages
             try
             {
                 if (retriever.Success)
+                {
                     addLists(siteEntry.Key, siteEntry.Value);
+                    _loadedSiteUrls.Add(siteEntry.Key.SiteUrl);
+                }
             }
             catch (Exception ex)
             {
@@ -148,8 +156,9 @@ namespace TelmeTro.Wizards.Stages
         }
 
         /// <summary>
-        /// Chosen list views whose list is no longer on the sites are dropped; the loaded lists of
-        /// the others are handed to the model, and a pending jump to another stage is made.
+        /// Chosen list views whose list is no longer on its site (or whose site is no longer
+        /// chosen) are dropped; those of a site that could not be read stay. The loaded lists are
+        /// handed to the model, and a pending jump to another stage is made.
         /// </summary>
         private void listsLoaded()
         {
@@ -163,7 +172,9 @@ namespace TelmeTro.Wizards.Stages
             }
             foreach (Data.SPSiteListView siteListView in new List<Data.SPSiteListView>(_model.SiteListViews))
             {
-                if (!loadedLists.ContainsKey(siteListView.ListID))
+                bool siteRead = siteListView.SiteConnection == null || _loadedSiteUrls.Contains(siteListView.SiteConnection.SiteUrl) ||
+                    !_loadedSiteConnections.ContainsSiteConnectionUrl(siteListView.SiteConnection.SiteUrl);
+                if (siteRead && !loadedLists.ContainsKey(siteListView.ListID))
                     _model.RemoveList(siteListView.ListID);
             }
             _model.SetLoadedLists(loadedLists);
