@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Text.RegularExpressions;
 using System.Windows.Forms;
 using DraraVan.Columns;
 using DraraVan.Connectors;
@@ -479,20 +480,17 @@ namespace TelmeTro
         }
 
         /// <summary>
-        /// The quoted keywords of a query's keyword text that are excluded ("-") or, unless
-        /// excluded, the others; each keyword in double quotes, separated by a space.
+        /// The keywords of a query's keyword text that are excluded (written "-word" or
+        /// -"some words") or, unless excluded, the others; each in double quotes, separated by a
+        /// space.
         /// </summary>
         public static string GetKeywordSet(string keywords, bool excluded)
         {
             List<string> set = new List<string>();
-            foreach (string keyword in Utils.ParseKeywordListInQuotes(keywords ?? ""))
+            foreach (Match m in Regex.Matches(keywords ?? "", "(-?)(?:\"([^\"]*)\"|([^\\s\"]+))"))
             {
-                string k = keyword.Trim();
-                bool isExcluded = k.StartsWith("-");
-                if (isExcluded)
-                    k = k.Substring(1);
-                k = Utils.StripWrappingQuotes(k);
-                if (!Utils.IsBlank(k) && isExcluded == excluded)
+                string k = (m.Groups[2].Success ? m.Groups[2].Value : m.Groups[3].Value).Trim();
+                if (!Utils.IsBlank(k) && (m.Groups[1].Value == "-") == excluded)
                     set.Add("\"" + k + "\"");
             }
             return string.Join(" ", set.ToArray());
@@ -505,7 +503,7 @@ namespace TelmeTro
         {
             bool valid = !Utils.IsBlank(keyword) && keyword.IndexOf('"') < 0 && keyword.Length <= Utils.MaxFilterKeywordFieldLength;
             if (!valid && !silent)
-                UIMessaging.ShowErrorMsg(Utils.StringFormat(TelmeTro.ErrMsg_UnableToLoadFilter, keyword));
+                UIMessaging.ShowErrorMsg(Utils.StringFormat(TelmeTro.ErrMsg_InvalidKeyword, keyword));
             return valid;
         }
 
