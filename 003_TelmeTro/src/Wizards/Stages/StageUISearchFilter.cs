@@ -25,17 +25,27 @@ namespace TelmeTro.Wizards.Stages
         }
 
         /// <summary>
-        /// A search needs criteria: the stage is complete once the filter holds any.
+        /// A search needs criteria: the stage is complete once the filter holds any, as read from
+        /// the definition or entered.
         /// </summary>
+        protected override void modelToUI()
+        {
+            base.modelToUI();
+            updateFilterDefined();
+        }
+
         protected override bool uiToModel()
         {
             bool isOkay = base.uiToModel();
             if (isOkay)
-            {
-                Query query = _stageModel.SyncDefinition.GetQuery();
-                (_stageModel as StageDefineFilter).FilterDefined = query.Predicates.Count > 0 || !Utils.IsBlank(query.Keywords);
-            }
+                updateFilterDefined();
             return isOkay;
+        }
+
+        private void updateFilterDefined()
+        {
+            Query query = _stageModel.SyncDefinition.GetQuery();
+            (_stageModel as StageDefineFilter).FilterDefined = query.Predicates.Count > 0 || !Utils.IsBlank(query.Keywords);
         }
 
         protected override void initializeUI()
