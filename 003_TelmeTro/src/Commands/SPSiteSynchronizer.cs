@@ -376,7 +376,7 @@ namespace TelmeTro.Commands
                     }
                     else if (itemTopic.ParentTopic == null || itemTopic.ParentTopic.Guid != parent.Guid)
                     {
-                        parent.AllSubTopics.Insert(itemTopic, parent.AllSubTopics.Count);
+                        parent.AllSubTopics.Insert(itemTopic);
                     }
                     TopicUpdater.UpdateTopicFromSP(itemTopic, spList, spItem, "", spList.FieldSwitches, mapPart.Guid, itemContext,
                         reportMessage, handleItemError, ref errors);

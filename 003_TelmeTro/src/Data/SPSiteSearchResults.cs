@@ -1,7 +1,7 @@
 using System.Collections.Generic;
 using DraraVan.Connectors;
 
-namespace TelmeTro.Commands
+namespace TelmeTro.Data
 {
     /// <summary>
     /// The items a search found on one site, kept by the synchronizer until they are brought into
