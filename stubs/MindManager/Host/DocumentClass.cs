@@ -93,7 +93,7 @@ namespace Elnerex.MindManager.Host
 
         public Topics this[bool includeFiltered = false] => new TopicsClass(Children);
         public Topics get_SubTopics(bool includeFiltered = false) => new TopicsClass(Children);
-        public Topics AllSubTopics => new TopicsClass(Descendants().ToList());
+        public Topics AllSubTopics => new TopicsClass(Descendants().ToList(), this);
         IEnumerable<TopicClass> Descendants() => Children.SelectMany(c => new[] { c }.Concat(c.Descendants()));
 
         public Topic AddSubTopic(string pText) => Insert(new TopicClass(_document, this, pText), Children.Count);
@@ -120,17 +120,17 @@ namespace Elnerex.MindManager.Host
 
         public string Xml { get => GetXml(); set => SetXml(value); }
         public Task Task { get; set; } = new TaskClass();
-        public TextFont Font { get; set; }
+        public TextFont Font { get; set; } = new TextFontClass();
         public Notes Notes { get; set; } = new NotesClass();
         public Shape Shape { get; set; }
         public System.Drawing.Image CreateImage(string pFileName) => null;
         public Hyperlink CreateHyperlink(string pAddress) => _hyperlink = new HyperlinkClass(this, pAddress);
         public Hyperlink Hyperlink => _hyperlink;
-        public Hyperlinks Hyperlinks => null;
+        public Hyperlinks Hyperlinks => new HyperlinksClass(this);
         public bool HasHyperlink => _hyperlink != null;
         public Title Title => new TitleClass(this);
         public SubTopicsLayout SubTopicsLayout => null;
-        public TextLabels TextLabels => null;
+        public TextLabels TextLabels => _textLabels;
         public BusinessTopic BusinessTopic => _businessTopic ?? (_businessTopic = new BusinessTopicClass(this));
         public DataContainer DataContainer => Properties;
         public void AddControlStripType(string pControlStripTypeUri) { }
@@ -142,14 +142,17 @@ namespace Elnerex.MindManager.Host
     public class TopicsClass : Topics
     {
         readonly List<TopicClass> _items;
+        readonly TopicClass _owner;
 
-        public TopicsClass(List<TopicClass> items) { _items = items; }
+        public TopicsClass(List<TopicClass> items, TopicClass owner = null) { _items = items; _owner = owner; }
 
         public int Count => _items.Count;
         public Topic this[int index] => _items[index - 1];
         public IEnumerator GetEnumerator() => _items.ToArray().GetEnumerator();
-        public Topic Add(string pTemplateFile = "") => throw new NotSupportedException();
-        public void Insert(Topic pTopic, int index = 0) => throw new NotSupportedException();
+        /// <summary>A subtopic of the collection's topic, read from a template file (Host.003.parts.cs).</summary>
+        public Topic Add(string pTemplateFile = "") => _owner.AddFromFile(pTemplateFile);
+        /// <summary>Moves the topic under the collection's topic, last.</summary>
+        public void Insert(Topic pTopic, int index = 0) => _owner.MoveHere((TopicClass)pTopic);
     }
 
     public partial class SelectionClass : Selection

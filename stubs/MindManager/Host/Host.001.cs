@@ -20,7 +20,7 @@ namespace Elnerex.MindManager.Host
         public void GetARGB(out byte alpha, out byte red, out byte green, out byte blue) { alpha = _a; red = _r; green = _g; blue = _b; }
     }
 
-    public class NotesClass : Notes
+    public partial class NotesClass : Notes
     {
         public string Text { get; set; } = "";
         /// <summary>The text is kept as it was set.</summary>

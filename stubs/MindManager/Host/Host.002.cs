@@ -78,7 +78,7 @@ namespace Elnerex.MindManager.Host
         public void Delete() => _topic.DeleteHyperlink();
     }
 
-    public class BusinessTopicClass : BusinessTopic
+    public partial class BusinessTopicClass : BusinessTopic
     {
         readonly TopicClass _topic;
         string _uri = "";
@@ -115,7 +115,7 @@ namespace Elnerex.MindManager.Host
         public BusinessTypeClass Find(string uri) => uri != null && Items.TryGetValue(uri, out var type) ? type : null;
     }
 
-    public class BusinessTypeClass : BusinessType, DataContainerDefinition, BusinessTypeVariations
+    public partial class BusinessTypeClass : BusinessType, DataContainerDefinition, BusinessTypeVariations
     {
         public string Uri, Name;
         public readonly CustomPropertiesDefinitionClass Properties = new CustomPropertiesDefinitionClass();
@@ -158,7 +158,7 @@ namespace Elnerex.MindManager.Host
         }
     }
 
-    public class CustomPropertyDefinitionClass : CustomPropertyDefinition
+    public partial class CustomPropertyDefinitionClass : CustomPropertyDefinition
     {
         public string Name, DisplayName;
         public bool Basic { get; set; }

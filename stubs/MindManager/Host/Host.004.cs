@@ -44,7 +44,7 @@ namespace Elnerex.MindManager.Host
     }
 
     /// <summary>A topic's task info; Complete is -1 while no progress is set.</summary>
-    public class TaskClass : Task
+    public partial class TaskClass : Task
     {
         public bool IsValid => true;
         public bool IsEmpty => Priority == MmTaskPriority.mmTaskPriorityNone && Complete < 0 && !HasStartDate && !HasDueDate && !HasEffort && string.IsNullOrEmpty(Resources) && !Milestone;
@@ -67,7 +67,7 @@ namespace Elnerex.MindManager.Host
             : 8 * 60 * (unit == MmDurationUnit.mmDurationUnitWeek ? 5 : unit == MmDurationUnit.mmDurationUnitMonth ? 20 : 1);
     }
 
-    public class CustomPropertiesClass : DataContainer, CustomProperties, CustomPropertyCollection
+    public partial class CustomPropertiesClass : DataContainer, CustomProperties, CustomPropertyCollection
     {
         public readonly List<CustomPropertyClass> Items = new List<CustomPropertyClass>();
 
@@ -96,11 +96,11 @@ namespace Elnerex.MindManager.Host
 
     public class CustomPropertyClass : CustomProperty
     {
-        public string Uri => "";
+        public string Uri { get; } = System.Guid.NewGuid().ToString();
         public string CustomPropertyName { get; set; }
         public object Value { get; set; }
         public bool Basic { get; set; }
-        public CustomPropertyFormat CustomPropertyFormat => null;
+        public CustomPropertyFormat CustomPropertyFormat { get; } = new CustomPropertyFormatClass();
         public bool ReadOnly { get; set; }
         public string DisplayValue => Convert.ToString(Value);
     }

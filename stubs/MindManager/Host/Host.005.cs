@@ -92,7 +92,7 @@ namespace Elnerex.MindManager.Host
         public TopicColor FillColor { get; } = new TopicColorClass();
     }
 
-    public class TitleClass : Title
+    public partial class TitleClass : Title
     {
         readonly TopicClass _topic;
         public TitleClass(TopicClass topic) { _topic = topic; }
@@ -132,7 +132,7 @@ namespace Elnerex.MindManager.Host
         public string CustomIconSignature { get; set; } = "";
     }
 
-    public class MapMarkerGroupsClass : MapMarkerGroups
+    public partial class MapMarkerGroupsClass : MapMarkerGroups
     {
         public readonly List<MapMarkerGroupClass> Items;
         public MapMarkerGroupsClass(params MapMarkerGroupClass[] groups) { Items = groups.ToList(); }

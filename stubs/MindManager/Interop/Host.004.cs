@@ -35,11 +35,11 @@ namespace Elnerex.MindManager.Interop
         bool IsValid { get; }
         bool IsEmpty { get; }
         bool HasStartDate { get; }
-        DateTime StartDate { get; }
+        DateTime StartDate { get; set; }
         bool HasDueDate { get; }
-        DateTime DueDate { get; }
+        DateTime DueDate { get; set; }
         bool HasEffort { get; }
-        string Resources { get; }
+        string Resources { get; set; }
         bool Milestone { get; }
         int GetDuration(MmDurationUnit unit);
         int GetEffort(MmDurationUnit unit);
