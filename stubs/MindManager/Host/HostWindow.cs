@@ -31,6 +31,7 @@ namespace Elnerex.MindManager.Host
             _mapBar.Items.Add("Rename", null, (s, e) => _tree.SelectedNode?.BeginEdit());
             _mapBar.Items.Add("Delete", null, (s, e) => SelectedTopic?.Delete());
             _mapBar.Items.Add("Refresh", null, (s, e) => SelectedTopic?.Refresh());
+            _mapBar.Items.Add("Edit", null, (s, e) => SelectedTopic?.EditBusinessTopic());
             Controls.Add(_tree);
             Controls.Add(new Splitter { Dock = DockStyle.Right });
             Controls.Add(_panes);
