@@ -302,11 +302,13 @@ namespace TelmeTro.Commands
                 }
                 else if (_collectedItems != null)
                 {
+                    MMAppContext.Instance.SPCache.AddSPList(aList);
                     _collectedItems.AddRange(aList.Items);
                     _listsSynchronized.Add(aList.ID);
                 }
                 else
                 {
+                    MMAppContext.Instance.SPCache.AddSPList(aList);
                     _spContext = new SharePointContext(aList);
                     updateTopics(aList);
                     _listsSynchronized.Add(aList.ID);
