@@ -57,6 +57,8 @@ namespace TelmeTro.Commands
             _listReadCallback = list_ReadCompleted;
             _site = site;
             _refreshContext = refreshContext;
+            // the site's title names its grouping topic
+            _getSiteInformation = true;
             _includeSubsites = refreshContext.SyncDef.IncludeSubSites;
             _spContext = new SharePointContext(site);
             _commandName = Utils.StringFormat(TelmeTro.Operation_RefreshMapPart, site.DisplayName);
