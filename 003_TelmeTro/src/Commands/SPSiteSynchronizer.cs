@@ -365,12 +365,12 @@ namespace TelmeTro.Commands
             MMAppContext.Instance.EventHandlers.DisableTopicEvents(mapPart.Guid);
             try
             {
+                GroupingManager.CreateFilterTargetTopics(mapPart, refreshContext.SyncGroupings, new SharePointContext(), refreshContext.OrphanedTopicSet);
                 foreach (Item spItem in items)
                 {
                     List spList = spItem.Container as List;
                     SharePointContext itemContext = new SharePointContext(spList);
                     string qualifiedID = SPUtils.CreateQualifiedServerID(spList.ID, spItem);
-                    GroupingManager.CreateFilterTargetTopics(mapPart, refreshContext.SyncGroupings, itemContext, refreshContext.OrphanedTopicSet);
                     Topic parent = GroupingManager.GetTargetTopic(mapPart, refreshContext.SyncGroupings, spItem, itemContext, refreshContext.OrphanedTopicSet);
                     Topic itemTopic = findItemTopic(doc, refreshContext.OriginalTopicSet, qualifiedID);
                     if (itemTopic == null)

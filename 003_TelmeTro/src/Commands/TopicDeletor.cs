@@ -9,7 +9,8 @@ namespace TelmeTro.Commands
     /// <summary>
     /// Removes one topic of a map part that the refresh no longer reached: a grouping topic left
     /// without content, or an item topic whose item is gone. An item topic of a list that could not
-    /// be read this time is kept, when the lists' success is to be checked.
+    /// be read this time is kept, with the grouping topics above it, when the lists' success is to
+    /// be checked.
     /// </summary>
     internal class TopicDeletor : SPCommand
     {
@@ -66,7 +67,11 @@ namespace TelmeTro.Commands
         /// </summary>
         private bool isToBeDeleted(Topic aTopic)
         {
-            if (MMTopic.IsGroupingTopic(aTopic) || !_checkListSuccess)
+            if (MMTopic.IsGroupingTopic(aTopic))
+            {
+                return !keepsItemTopics(aTopic);
+            }
+            if (!_checkListSuccess)
             {
                 return true;
             }
@@ -92,6 +97,20 @@ namespace TelmeTro.Commands
                     || _syncDef.ObjectTypes.Contains(MMUtils.StringToListType(MMTopic.GetTopicAttrVal(aTopic, MMTopic.TopicAttrs.ListType)));
             }
             return !listInDefinition;
+        }
+
+        /// <summary>A grouping topic stays while an item topic below it is kept.</summary>
+        private bool keepsItemTopics(Topic groupingTopic)
+        {
+            foreach (Topic subTopic in groupingTopic.get_SubTopics(true))
+            {
+                bool isItemTopic = !Utils.IsBlank(MMTopic.GetTopicAttrVal(subTopic, MMTopic.TopicAttrs.QualifiedServerID));
+                if ((isItemTopic && !isToBeDeleted(subTopic)) || (!isItemTopic && keepsItemTopics(subTopic)))
+                {
+                    return true;
+                }
+            }
+            return false;
         }
     }
 }
