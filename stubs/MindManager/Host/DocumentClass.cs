@@ -122,7 +122,7 @@ namespace Elnerex.MindManager.Host
         public Task Task { get; set; } = new TaskClass();
         public TextFont Font { get; set; } = new TextFontClass();
         public Notes Notes { get; set; } = new NotesClass();
-        public Shape Shape { get; set; }
+        public Shape Shape { get; set; } = new ShapeClass();
         public System.Drawing.Image CreateImage(string pFileName) => null;
         public Hyperlink CreateHyperlink(string pAddress) => _hyperlink = new HyperlinkClass(this, pAddress);
         public Hyperlink Hyperlink => _hyperlink;

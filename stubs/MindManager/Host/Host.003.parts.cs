@@ -127,6 +127,13 @@ namespace Elnerex.MindManager.Host
         public void RemoveTextLabel(string label) => Labels.Remove(label);
     }
 
+    /// <summary>A topic's shape: automatic, or as set.</summary>
+    public class ShapeClass : Shape
+    {
+        public bool Automatic { get; private set; } = true;
+        public void SetAutomatic() => Automatic = true;
+    }
+
     public class TextFontClass : TextFont
     {
         public bool Bold { get; set; }

@@ -70,6 +70,11 @@ namespace Elnerex.MindManager.Interop
         void SetEffort(MmDurationUnit unit, int value);
     }
 
+    public partial interface Shape
+    {
+        void SetAutomatic();
+    }
+
     public partial interface TextFont
     {
         bool Bold { get; set; }
