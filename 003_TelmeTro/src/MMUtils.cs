@@ -123,14 +123,14 @@ namespace TelmeTro
             return GetPath(SPAIDirectory.UserData) + "SiteConnections.xml";
         }
 
-        /// <summary>The add-in's activity, errors included, written where the activity window loads it.</summary>
+        /// <summary>The add-in's activity of a refresh that had errors, written where the activity window loads logs.</summary>
         public static void SaveXMLErrorLog()
         {
             try
             {
                 if (MMAppContext.Instance.XmlReporter != null)
                 {
-                    MMAppContext.Instance.XmlReporter.Save(GetPath(SPAIDirectory.Logging) + "Errors_" + DateTime.Now.ToString("yyyyMMdd_HHmmss") + ".xml");
+                    MMAppContext.Instance.XmlReporter.Save(GetPath(SPAIDirectory.Logging) + "ErrorLog.xml");
                 }
             }
             catch (Exception e)
