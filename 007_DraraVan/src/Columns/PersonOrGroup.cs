@@ -8,6 +8,13 @@ namespace DraraVan.Columns
 	{
 		public const string cDefaultType = "User";
 		public const string cCheckedOutTo = "CheckoutUser";
+		public const string cMultiType = "UserMulti";
+		public const string cMult = "Mult";
+
+		/// <summary>
+		/// True for a column that takes several people (type UserMulti, or Mult="TRUE").
+		/// </summary>
+		public bool SupportsMultipleAssignments { get; set; }
 
 		public PersonOrGroup(string name) : base(name, cDefaultType)
 		{
@@ -18,6 +25,13 @@ namespace DraraVan.Columns
 			: 
 			base(column)
 		{
+		}
+
+		protected override void build(XmlNode column)
+		{
+			base.build(column);
+			var mult = column.Attributes[cMult];
+			SupportsMultipleAssignments = Type == cMultiType || (mult != null && mult.Value.ToUpper() == "TRUE");
 		}
 
 		public string GetValue(string s)

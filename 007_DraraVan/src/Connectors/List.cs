@@ -125,6 +125,8 @@ namespace DraraVan.Connectors
         private List<View> mViews = new List<View>();
         private List<FieldSwitch> mFieldSwitches = new List<FieldSwitch>();
         private List<Item> mItems = new List<Item>();
+        private List<string> mCategories;
+        private const string cCategories = "Categories";
         private string mWebFullUrl = "";
         private Queue<Action<List>> mActions = new Queue<Action<List>>();
 
@@ -222,6 +224,29 @@ namespace DraraVan.Connectors
         public List<string> DeletedIDs
         {
             get { return mDeletedIDs; }
+        }
+        /// <summary>
+        /// The list's categories, gathered once: the choices of its "Categories" column, else the
+        /// values its items hold there ("A; B" or "A, B"). Names added to it stay with the list.
+        /// </summary>
+        public List<string> Categories
+        {
+            get
+            {
+                if (mCategories == null)
+                {
+                    mCategories = new List<string>();
+                    BaseColumn column;
+                    if (mSchema != null && mSchema.TryGetValue(cCategories, out column) && column is Choice)
+                        mCategories.AddRange(((Choice)column).Choices);
+                    else
+                        foreach (Item item in mItems)
+                            foreach (string name in (item.GetAttributeValue(cCategories) ?? "").Split(';', ','))
+                                if (name.Trim().Length > 0 && !mCategories.Contains(name.Trim()))
+                                    mCategories.Add(name.Trim());
+                }
+                return mCategories;
+            }
         }
         public List<Item> Items
         {
@@ -1395,7 +1420,10 @@ namespace DraraVan.Connectors
 
             // Keyword filtering runs after all rows are in, and it only removes items.
             if (mMostRecentQuery != null)
+            {
                 handleQueryKeywords();
+                mItems.RemoveAll(item => mMostRecentQuery.Predicates.Exists(p => p.Excludes(item.GetAttributeValue(p.Name))));
+            }
 
             Logger.ExitingMethod();
         }

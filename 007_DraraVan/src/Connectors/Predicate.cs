@@ -51,7 +51,8 @@ namespace DraraVan.Connectors
 			Like,
 			BeginsWith,
 			IsNull,
-			IsNotNull
+			IsNotNull,
+			DoesNotContain
 		}
 
 		private String mName = "";
@@ -612,6 +613,15 @@ namespace DraraVan.Connectors
 		}
 		#endregion
 		
+		/// <summary>
+		/// True when a DoesNotContain predicate finds its text in the value (ignoring case).
+		/// </summary>
+		public bool Excludes(string theValue)
+		{
+			return mComparison == Comparisons.DoesNotContain && theValue != null
+				&& theValue.IndexOf(mValue ?? "", StringComparison.OrdinalIgnoreCase) >= 0;
+		}
+
 		#region Output Utility
 
 		public string ToXml()
@@ -640,6 +650,23 @@ namespace DraraVan.Connectors
 		{
 			StringWriter strWriter = new StringWriter();
 			XmlWriter w = new XmlTextWriter(strWriter);
+
+			// CAML has no negated Contains: the server is asked for every value of the column
+			// and the list drops the items that contain the text (Excludes) once they are read.
+			if (mComparison == Comparisons.DoesNotContain)
+			{
+				w.WriteStartElement("Or");
+				foreach (string op in new[] { "IsNull", "IsNotNull" })
+				{
+					w.WriteStartElement(op);
+					w.WriteStartElement("FieldRef");
+					w.WriteAttributeString("Name", mName == "BaseName" ? "FileLeafRef" : mName);
+					w.WriteEndElement();
+					w.WriteEndElement();
+				}
+				w.WriteEndElement();
+				return strWriter.ToString();
+			}
 
 			w.WriteStartElement(this.CamlComparison);
 

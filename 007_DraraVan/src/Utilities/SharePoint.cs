@@ -8,6 +8,7 @@ namespace DraraVan.Utilities
 	public class SharePoint
 	{
 		public const string cIDSeparator = ";#";
+		public const string cFolderContentTypeId = "0x0120";
 
 		/// <summary>
 		/// The date format the server takes in UpdateListItems, e.g. 2024-05-01T08:00:00Z.
@@ -26,6 +27,22 @@ namespace DraraVan.Utilities
 				return "";
 			int i = member.IndexOf(cIDSeparator);
 			return i == -1 ? member : member.Substring(i + cIDSeparator.Length);
+		}
+
+		/// <summary>
+		/// The list's create form for a new item, or a new folder, in the folder at folderPath
+		/// (blank: the list's root), e.g. ".../NewForm.aspx?RootFolder=%2Fsites%2Fx%2FLists%2FT%2FA".
+		/// </summary>
+		public static Uri BuildCreateUri(Uri createUri, string folderPath, bool isFolder)
+		{
+			var query = new System.Collections.Generic.List<string>();
+			if (!string.IsNullOrEmpty(folderPath))
+				query.Add("RootFolder=" + Uri.EscapeDataString(folderPath));
+			if (isFolder)
+				query.Add("ContentTypeId=" + cFolderContentTypeId);
+			var builder = new UriBuilder(createUri);
+			builder.Query = string.Join("&", query.ToArray());
+			return builder.Uri;
 		}
 	}
 }
