@@ -54,11 +54,11 @@ namespace Elnerex.MindManager.Host
             return path + Path.DirectorySeparatorChar;
         }
 
-        public ControlStripTypeRegistry ControlStripTypeRegistry => null;
+        public ControlStripTypeRegistry ControlStripTypeRegistry => ControlStrips;
         public BusinessTypeRegistry BusinessTypeRegistry => BusinessTypes;
         public OptionPanes OptionPanes => null;
         public NotificationsDialog NotificationsDialog => null;
-        public CustomResourcesManager CustomResourcesManager => null;
+        public CustomResourcesManager CustomResourcesManager => Resources;
         public object GetAddInByProgramId(string progId) => null;
         public void ShowHelp(int helpId) { }
 
