@@ -740,6 +740,8 @@ namespace DraraVan.Connectors
 			
 			if (IsText)
 			{
+				if (mComparison == Comparisons.DoesNotContain)
+					sbSQLResult.Append(" NOT");
 				string escapedValue = Value.Replace("'", "''");
 				if (needsDoubleQuotes(Value))
 				{
