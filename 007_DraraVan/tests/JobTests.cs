@@ -141,6 +141,25 @@ namespace DraraVan.Tests
         }
 
         [Fact]
+        public void CategoriesPeopleCreateFormAndTextNotContained()
+        {
+            var list = mStandIn.ConnectList("sites/x", "Tasks");
+            Assert.False(((PersonOrGroup)list.Schema["AssignedTo"]).SupportsMultipleAssignments);
+            Assert.True(((PersonOrGroup)list.Schema["Reviewers"]).SupportsMultipleAssignments);
+            Assert.Equal(new[] { "Red", "Blue" }, list.Categories);
+            Assert.Equal(mStandIn.Url("sites/x/Lists/Tasks/NewForm.aspx").AbsoluteUri + "?RootFolder=%2Fsites%2Fx%2FLists%2FTasks%2FA&ContentTypeId=0x0120",
+                SharePoint.BuildCreateUri(list.CreateUri, "/sites/x/Lists/Tasks/A", true).AbsoluteUri);
+
+            var query = new Query(new List<Predicate> { new Predicate(list.Schema["Title"], Predicate.Comparisons.DoesNotContain, "PROTOTYPE") });
+            StandIn.Await(d => list.ReadCompleted += s => d(), () => list.Read(query));
+            Assert.Equal("Write the plan", list.Items.Single().DisplayName);
+
+            var news = mStandIn.ConnectList("sites/x", "Announcements");
+            StandIn.Await(d => news.ReadCompleted += s => d(), () => news.Read(false));
+            Assert.Equal(new[] { "News", "Team", "Start" }, news.Categories);
+        }
+
+        [Fact]
         public void ReadItemsWithAnEmailInTheFilter()
         {
             var list = mStandIn.ConnectList("sites/x", "Tasks");
