@@ -56,7 +56,7 @@ namespace Elnerex.MindManager.Host
 
         public ControlStripTypeRegistry ControlStripTypeRegistry => null;
         public BusinessTypeRegistry BusinessTypeRegistry => BusinessTypes;
-        public OptionPanes OptionPanes => Options;
+        public OptionPanes OptionPanes => OptionPaneList;
         public NotificationsDialog NotificationsDialog => null;
         public CustomResourcesManager CustomResourcesManager => null;
         public object GetAddInByProgramId(string progId) => null;

@@ -10,7 +10,7 @@ namespace Elnerex.MindManager.Host
 {
     public partial class ApplicationClass
     {
-        public readonly OptionPanesClass Options = new OptionPanesClass();
+        public readonly OptionPanesClass OptionPaneList = new OptionPanesClass();
     }
 
     public class OptionPanesClass : OptionPanes

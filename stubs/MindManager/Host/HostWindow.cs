@@ -40,7 +40,7 @@ namespace Elnerex.MindManager.Host
             _tree.AfterSelect += (s, e) => SelectInMap();
             _app.Changed += (s, e) => ShowMap();
             _app.Panes.Changed += (s, e) => ShowPanes();
-            _mapBar.Items.Add("Options", null, (s, e) => _app.Options.ShowDialog(this));
+            _mapBar.Items.Add("Options", null, (s, e) => _app.OptionPaneList.ShowDialog(this));
             _timer.Tick += (s, e) => UpdateCommands(_ribbon.Items);
             _timer.Start();
         }
