@@ -19,7 +19,7 @@ namespace Elnerex.MindManager.Host
 
         public OptionPane Add(int id, string caption)
         {
-            var pane = new OptionPaneClass(this) { Id = id, Caption = caption };
+            var pane = new OptionPaneClass(this) { Caption = caption, Form = System.Windows.Forms.Control.FromHandle(new IntPtr(id)) };
             Items.Add(pane);
             return pane;
         }
@@ -27,7 +27,7 @@ namespace Elnerex.MindManager.Host
         /// <summary>The Options dialog: every pane loads its data, shows on its tab, and submits on OK.</summary>
         public DialogResult ShowDialog(IWin32Window owner)
         {
-            using (var dialog = new Form { Text = "Options", Size = new Size(560, 560), StartPosition = FormStartPosition.CenterParent })
+            using (var dialog = new Form { Text = "Options", StartPosition = FormStartPosition.CenterParent, FormBorderStyle = FormBorderStyle.FixedDialog })
             {
                 var tabs = new TabControl { Dock = DockStyle.Fill };
                 var buttons = new FlowLayoutPanel { Dock = DockStyle.Bottom, FlowDirection = FlowDirection.RightToLeft, Height = 34 };
@@ -39,16 +39,22 @@ namespace Elnerex.MindManager.Host
                 dialog.AcceptButton = ok;
                 dialog.CancelButton = cancel;
                 var panes = Items.FindAll(p => p.Form != null);
+                // Each pane keeps the size its add-in gave it; the dialog is as large as the largest.
+                var size = new Size(300, 200);
+                foreach (var pane in panes) size = new Size(Math.Max(size.Width, pane.Form.Width), Math.Max(size.Height, pane.Form.Height));
+                dialog.ClientSize = new Size(size.Width + 8, size.Height + 26 + buttons.Height);
                 foreach (var pane in panes)
                 {
                     pane.DoInitializeData();
                     var page = new TabPage(pane.Caption);
                     if (pane.Form is Form f) { f.TopLevel = false; f.FormBorderStyle = FormBorderStyle.None; }
-                    pane.Form.Dock = DockStyle.Fill;
+                    pane.Form.Location = Point.Empty;
                     page.Controls.Add(pane.Form);
                     pane.Form.Show();
                     tabs.TabPages.Add(page);
                 }
+                // A modal dialog disables the other forms of the program; the panes on it are its own.
+                dialog.Shown += (s, e) => panes.ForEach(p => p.Form.Enabled = true);
                 DialogResult result = dialog.ShowDialog(owner);
                 // The panes belong to their add-ins: they leave the dialog before it is disposed.
                 foreach (var pane in panes) pane.Form.Parent = null;
@@ -61,16 +67,16 @@ namespace Elnerex.MindManager.Host
     public class OptionPaneClass : OptionPane
     {
         readonly OptionPanesClass _owner;
-        public int Id;
         public string Caption;
+
+        /// <summary>The add-in's form, found by the window handle it gave as the pane's id.</summary>
+        public System.Windows.Forms.Control Form;
 
         public OptionPaneClass(OptionPanesClass owner) { _owner = owner; }
 
         public event IOptionPaneEvents_SubmitEventHandler Submit;
         public event IOptionPaneEvents_InitializeDataEventHandler InitializeData;
 
-        /// <summary>The add-in's form: the pane's id is its window handle.</summary>
-        public System.Windows.Forms.Control Form => System.Windows.Forms.Control.FromHandle(new IntPtr(Id));
         public bool IsValid => _owner.Items.Contains(this);
         public void Delete() => _owner.Items.Remove(this);
         public void DoInitializeData() => InitializeData?.Invoke(this);
