@@ -57,7 +57,7 @@ namespace Elnerex.MindManager.Host
         public ControlStripTypeRegistry ControlStripTypeRegistry => null;
         public BusinessTypeRegistry BusinessTypeRegistry => BusinessTypes;
         public OptionPanes OptionPanes => OptionPaneList;
-        public NotificationsDialog NotificationsDialog => null;
+        public NotificationsDialog NotificationsDialog => Notifications;
         public CustomResourcesManager CustomResourcesManager => null;
         public object GetAddInByProgramId(string progId) => null;
         public void ShowHelp(int helpId) { }

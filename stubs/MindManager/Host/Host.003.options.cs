@@ -1,5 +1,6 @@
 // Stand-in for the host: the option panes that add-ins put in the host's Options dialog, and the
-// dialog itself: a tab a pane, InitializeData before it shows, Submit when the user confirms.
+// dialog itself: a tab a pane, InitializeData before it shows, Submit when the user confirms; and the
+// notifications window, which shows an add-in's message without stopping it.
 using System;
 using System.Collections.Generic;
 using System.Drawing;
@@ -11,6 +12,7 @@ namespace Elnerex.MindManager.Host
     public partial class ApplicationClass
     {
         public readonly OptionPanesClass OptionPaneList = new OptionPanesClass();
+        public readonly NotificationsDialogClass Notifications = new NotificationsDialogClass();
     }
 
     public class OptionPanesClass : OptionPanes
@@ -81,5 +83,28 @@ namespace Elnerex.MindManager.Host
         public void Delete() => _owner.Items.Remove(this);
         public void DoInitializeData() => InitializeData?.Invoke(this);
         public void DoSubmit() => Submit?.Invoke(this);
+    }
+
+    public class NotificationsDialogClass : NotificationsDialog
+    {
+        /// <summary>The messages shown, oldest first.</summary>
+        public readonly List<string> Shown = new List<string>();
+
+        /// <summary>A modeless window on the host's thread; a click closes it.</summary>
+        public void ShowNotification(string pTitle = "", string pMessage = "", MmNotificationsDialogOptions dialogOptions = MmNotificationsDialogOptions.mmNotificationsDialogOptionsDefault)
+        {
+            lock (Shown) Shown.Add(pMessage);
+            var forms = System.Windows.Forms.Application.OpenForms;
+            var host = forms.Count > 0 ? forms[0] : null;
+            if (host == null) return;
+            host.BeginInvoke((Action)(() =>
+            {
+                var window = new Form { Text = pTitle, Size = new Size(360, 120), FormBorderStyle = FormBorderStyle.FixedToolWindow, ShowInTaskbar = false };
+                var text = new Label { Dock = DockStyle.Fill, Text = pMessage };
+                text.Click += (s, e) => window.Close();
+                window.Controls.Add(text);
+                window.Show(host);
+            }));
+        }
     }
 }

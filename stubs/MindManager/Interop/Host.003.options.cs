@@ -11,3 +11,8 @@ namespace Elnerex.MindManager.Interop
         void Delete();
     }
 }
+
+namespace Elnerex.MindManager.Interop
+{
+    public partial interface NotificationsDialog : INotificationsDialog { }
+}
