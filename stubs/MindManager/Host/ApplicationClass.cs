@@ -56,8 +56,8 @@ namespace Elnerex.MindManager.Host
 
         public ControlStripTypeRegistry ControlStripTypeRegistry => ControlStrips;
         public BusinessTypeRegistry BusinessTypeRegistry => BusinessTypes;
-        public OptionPanes OptionPanes => null;
-        public NotificationsDialog NotificationsDialog => null;
+        public OptionPanes OptionPanes => OptionPaneList;
+        public NotificationsDialog NotificationsDialog => Notifications;
         public CustomResourcesManager CustomResourcesManager => Resources;
         public object GetAddInByProgramId(string progId) => null;
         public void ShowHelp(int helpId) { }
