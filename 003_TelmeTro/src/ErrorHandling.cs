@@ -76,7 +76,7 @@ namespace TelmeTro
         case CommandErrors.ErrorCode.PriorityOutOfRange:
           string priority = errorData[0].ToString();
           // The same priority value fills both format slots of the resource string.
-          message = string.Format(TelmeTro.SPModeless_ErrMsgPriorityOutOfRange, priority, priority);
+          message = string.Format(Res.SPModeless_ErrMsgPriorityOutOfRange, priority, priority);
           break;
       }
       return message;
@@ -132,64 +132,64 @@ namespace TelmeTro
       switch (operation)
       {
         case CommandErrors.SPOperation.CancelCommand:
-          message = TelmeTro.ErrMsg_CancellingCommand;
+          message = Res.ErrMsg_CancellingCommand;
           break;
         case CommandErrors.SPOperation.DeleteTopics:
-          message = TelmeTro.ErrMsg_DeleteSPTopics;
+          message = Res.ErrMsg_DeleteSPTopics;
           break;
         case CommandErrors.SPOperation.GetItemRTF:
-          message = TelmeTro.ErrMsg_ConvertingToRTF;
+          message = Res.ErrMsg_ConvertingToRTF;
           break;
         case CommandErrors.SPOperation.GetLists:
-          message = TelmeTro.ErrMsg_ReadingSPLists;
+          message = Res.ErrMsg_ReadingSPLists;
           break;
         case CommandErrors.SPOperation.GetMembers:
-          message = TelmeTro.ErrMsg_GettingMembers;
+          message = Res.ErrMsg_GettingMembers;
           break;
         case CommandErrors.SPOperation.GetSubSites:
-          message = TelmeTro.ErrMsg_RetrieveSubsites;
+          message = Res.ErrMsg_RetrieveSubsites;
           break;
         case CommandErrors.SPOperation.GetSiteInfo:
-          message = TelmeTro.ErrMsg_GettingSiteInfo;
+          message = Res.ErrMsg_GettingSiteInfo;
           break;
         case CommandErrors.SPOperation.ReadList:
-          message = TelmeTro.ErrMsg_ReadingSPLists;
+          message = Res.ErrMsg_ReadingSPLists;
           break;
         case CommandErrors.SPOperation.ReadView:
-          message = TelmeTro.ErrMsg_ReadingSPListView;
+          message = Res.ErrMsg_ReadingSPListView;
           break;
         case CommandErrors.SPOperation.ReadViews:
-          message = TelmeTro.ErrMsg_ReadingSPListViews;
+          message = Res.ErrMsg_ReadingSPListViews;
           break;
         case CommandErrors.SPOperation.RefreshMapPart:
-          message = TelmeTro.ErrMsg_RefreshingMapPartGeneral;
+          message = Res.ErrMsg_RefreshingMapPartGeneral;
           break;
         case CommandErrors.SPOperation.RetrieveItems:
-          message = TelmeTro.ErrMsg_RetrievingSPItems;
+          message = Res.ErrMsg_RetrievingSPItems;
           break;
         case CommandErrors.SPOperation.SearchSite:
-          message = TelmeTro.ErrMsg_PerformingContentSearch;
+          message = Res.ErrMsg_PerformingContentSearch;
           break;
         case CommandErrors.SPOperation.SyncList:
-          message = TelmeTro.ErrMsg_ReadListItems;
+          message = Res.ErrMsg_ReadListItems;
           break;
         case CommandErrors.SPOperation.SyncSite:
-          message = TelmeTro.ErrMsg_RetrievingSPItems;
+          message = Res.ErrMsg_RetrievingSPItems;
           break;
         case CommandErrors.SPOperation.TestConnection:
-          message = TelmeTro.ErrMsg_ConnectingToSP;
+          message = Res.ErrMsg_ConnectingToSP;
           break;
         case CommandErrors.SPOperation.UpdateItem:
-          message = TelmeTro.ErrMsg_UpdatingTopic;
+          message = Res.ErrMsg_UpdatingTopic;
           break;
         case CommandErrors.SPOperation.UpdateMapPartListTopics:
-          message = TelmeTro.ErrMsg_UpdatingMapPartFiles;
+          message = Res.ErrMsg_UpdatingMapPartFiles;
           break;
         case CommandErrors.SPOperation.UpdateMapPartTopics:
-          message = TelmeTro.ErrMsg_UpdatingMapPartFiles;
+          message = Res.ErrMsg_UpdatingMapPartFiles;
           break;
         case CommandErrors.SPOperation.CreateItem:
-          message = TelmeTro.ErrMsg_AddingItemToSP;
+          message = Res.ErrMsg_AddingItemToSP;
           break;
         default:
           message = "";
@@ -297,24 +297,24 @@ namespace TelmeTro
 
         if (includeSite)
         {
-          sbContext.Append(createContextPiece(TelmeTro.ItemType_Site, spContext.SiteName));
+          sbContext.Append(createContextPiece(Res.ItemType_Site, spContext.SiteName));
         }
 
         if (includeList)
         {
-          sbContext.Append(createContextPiece(TelmeTro.ItemType_List, spContext.ListName));
+          sbContext.Append(createContextPiece(Res.ItemType_List, spContext.ListName));
         }
         if (includeView)
         {
-          sbContext.Append(createContextPiece(TelmeTro.ItemType_View, spContext.ViewName));
+          sbContext.Append(createContextPiece(Res.ItemType_View, spContext.ViewName));
         }
         if (includeItem)
         {
-          sbContext.Append(createContextPiece(TelmeTro.ItemType_Item, spContext.ItemName));
+          sbContext.Append(createContextPiece(Res.ItemType_Item, spContext.ItemName));
         }
         if (includeProperty)
         {
-          sbContext.Append(createContextPiece(TelmeTro.ItemType_Property, spContext.PropertyName));
+          sbContext.Append(createContextPiece(Res.ItemType_Property, spContext.PropertyName));
         }
 
         // Trim removes the two trailing spaces first, so the last character left is the delimiter.

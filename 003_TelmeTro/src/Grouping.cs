@@ -5,7 +5,6 @@ using DraraVan.Connectors;
 using TelmeTro.Data;
 using TelmeTro.Commands;
 using TelmeTro.MMHelpers;
-using TelmeTro.HelperExtensions;
 
 namespace TelmeTro
 {
@@ -332,7 +331,7 @@ namespace TelmeTro
 			}
 			catch (Exception ex)
 			{
-                string errMsg = Utils.StringFormat(TelmeTro.ErrMsg_CreatingTopicStructure, ex.Message);
+                string errMsg = Utils.StringFormat(Res.ErrMsg_CreatingTopicStructure, ex.Message);
                 UIMessaging.ShowErrorMsg(errMsg);
 				Logging.LogError(errMsg);
 			}
@@ -799,7 +798,7 @@ namespace TelmeTro
 				catch (Exception ex)
 				{
 					ErrorHandling.HandleException(ex, Utils.StringFormat(
-                        TelmeTro.ErrMsg_LoadingGroupingInfo, ex.Message), true);
+                        Res.ErrMsg_LoadingGroupingInfo, ex.Message), true);
 					aGroupingSet = null;
 				}
 				finally

@@ -2,12 +2,9 @@ using Elnerex.MindManager.Interop;
 using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
-using TelmeTro.Mm8Browser.Controls.Settings;
 using TelmeTro.MMHelpers;
 using System.IO;
 using System.Runtime.InteropServices;
-using TelmeTro.HowardDierking;
-using SPLogger = TelmeTro.SPLogging.SPLogger;
 
 namespace TelmeTro
 {
@@ -220,20 +217,20 @@ namespace TelmeTro
                 {
                     if (m_UpdateState != null)
                     {
-                        // ComAwareEventInfo removes the handler through the COM event interface,
+                        // The handler is removed from the command's event,
                         // so the handler does not keep the COM command alive.
-                        new ComAwareEventInfo(typeof(Elnerex.MindManager.Interop.ICommandEvents_Event), "UpdateState").RemoveEventHandler(_mmCommand, m_UpdateState);
+                        _mmCommand.UpdateState -= m_UpdateState;
                         m_UpdateState = null;
 
                     }
                     if (m_UpdateCommand != null)
                     {
-                        new ComAwareEventInfo(typeof(Elnerex.MindManager.Interop.ICommandEvents_Event), "UpdateCommand").RemoveEventHandler(_mmCommand, m_UpdateCommand);
+                        _mmCommand.UpdateCommand -= m_UpdateCommand;
                         m_UpdateCommand = null;
                     }
                     if (m_Click != null)
                     {
-                        new ComAwareEventInfo(typeof(Elnerex.MindManager.Interop.ICommandEvents_Event), "Click").RemoveEventHandler(_mmCommand, m_Click);
+                        _mmCommand.Click -= m_Click;
                         m_Click = null;
                     }
                     if (_mmCommand != null)

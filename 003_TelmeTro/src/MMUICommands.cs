@@ -3,17 +3,14 @@ using System.Collections.Generic;
 using System.Runtime.InteropServices;
 using Elnerex.MindManager;
 using Elnerex.MindManager.Interop;
-using Elnerex.MindManager.UI;
 using DraraVan;
-using DraraVan.Connectors.List;
-using DraraVan.Connectors.Data;
-using DraraVan.Query;
+using static DraraVan.Connectors.List;
 using TelmeTro.SharePointItems;
 using System.IO;
 using TelmeTro.SiteConnections;
 using TelmeTro.Commands;
 using TelmeTro.Utilities;
-using DraraVan.Connectors.Site;
+using static DraraVan.Connectors.Site;
 using TelmeTro.Data;
 using TelmeTro.MMHelpers;
 using System.Xml;
@@ -139,19 +136,12 @@ namespace TelmeTro
             // remove the command event handlers                          
             if (_mainSPAICommand != null)
             {
-                // COM events have to be detached with ComAwareEventInfo and the same delegate
-                // instance that was attached. That is why both handlers are kept in fields rather
-                // than created inline.
-                ComAwareEventInfo eventInfo = new ComAwareEventInfo(
-                    typeof(ICommandEvents_Event), "UpdateState");
-
-                eventInfo.RemoveEventHandler(_mainSPAICommand, _mainCmdUpdateState);
+                // Events have to be detached with the same delegate instance that was attached.
+                // That is why both handlers are kept in fields rather than created inline.
+                _mainSPAICommand.UpdateState -= _mainCmdUpdateState;
                 _mainCmdUpdateState = null;
 
-                eventInfo = new ComAwareEventInfo(
-                    typeof(ICommandEvents_Event), "UpdateCommand");
-
-                eventInfo.RemoveEventHandler(_mainSPAICommand, _mainCmdUpdateCommand);
+                _mainSPAICommand.UpdateCommand -= _mainCmdUpdateCommand;
                 _mainCmdUpdateCommand = null;
 
                 // This repeats the outer null check; the release happens once and the field is
@@ -200,7 +190,7 @@ namespace TelmeTro
             // from finding the button. Only the first match is deleted.
             foreach (Elnerex.MindManager.Interop.Control ctrl in cmdRibbonGroup.GroupControls)
             {
-                if (ctrl.Caption.Equals(TelmeTro.Cmd_MainButton_Title))
+                if (ctrl.Caption.Equals(Res.Cmd_MainButton_Title))
                 {
                     ctrl.Delete();
                     break;
@@ -218,7 +208,7 @@ namespace TelmeTro
             // first match is deleted.
             foreach (Elnerex.MindManager.Interop.Control ctrl in sendRibbonGroup.GroupControls)
             {
-                if (ctrl.Caption.Equals(TelmeTro.SendToSPRibbon_MainBtnTitle))
+                if (ctrl.Caption.Equals(Res.SendToSPRibbon_MainBtnTitle))
                 {
                     ctrl.Delete();
                     break;
@@ -236,101 +226,101 @@ namespace TelmeTro
             Elnerex.MindManager.Interop.Control mainSPAICtrl = ribbonGroup.GroupControls.AddButton(_mainSPAICommand);
 
             // the send to command is a submenu
-            this.Add(TelmeTro.SendToSPRibbon_SendBtnTitle, "", "",
-                TelmeTro.SendToSPRibbon_SendHotKey,
+            this.Add(Res.SendToSPRibbon_SendBtnTitle, "", "",
+                Res.SendToSPRibbon_SendHotKey,
                 MMUICommand.CommandScope.AllNonBusinessTopics, new MMUICommand.commandCallback(sendTopicToSP_Click), mainSPAICtrl.Controls, MmDynamicMenu.mmDynamicMenuSendTo, true);
 
             // import/create commands                                
-            mainSPAICtrl.Controls.AddLabel(TelmeTro.Ribbon_Query_Menu_Label);
+            mainSPAICtrl.Controls.AddLabel(Res.Ribbon_Query_Menu_Label);
 
             // Every entry below follows the same pattern: a resource title, two tooltips, an
             // accelerator, a scope and a click handler, attached to the main button's submenu. The
             // order of these calls and of the labels and separators is the order the menu shows.
-            this.Add(TelmeTro.Cmd_Documents_Title,
-                TelmeTro.Cmd_Documents_ToolTipShort,
-                TelmeTro.Cmd_Documents_ToolTip,
-                TelmeTro.Cmd_Documents_Accelerator,
+            this.Add(Res.Cmd_Documents_Title,
+                Res.Cmd_Documents_ToolTipShort,
+                Res.Cmd_Documents_ToolTip,
+                Res.Cmd_Documents_Accelerator,
                 MMUICommand.CommandScope.None, new MMUICommand.commandCallback(addDocumentsMapPart_Click), mainSPAICtrl.Controls);
 
             // This entry takes the About accelerator, not an Images one.
-            this.Add(TelmeTro.Cmd_Images_Title,
-                TelmeTro.Cmd_Images_ToolTipShort,
-                TelmeTro.Cmd_Images_ToolTip,
-                TelmeTro.Cmd_About_Accelerator,
+            this.Add(Res.Cmd_Images_Title,
+                Res.Cmd_Images_ToolTipShort,
+                Res.Cmd_Images_ToolTip,
+                Res.Cmd_About_Accelerator,
                 MMUICommand.CommandScope.None, new MMUICommand.commandCallback(addImagesMapPart_Click), mainSPAICtrl.Controls);
 
-            this.Add(TelmeTro.Cmd_List_Title,
-                TelmeTro.Cmd_List_ToolTipShort,
-                TelmeTro.Cmd_List_ToolTip,
-                TelmeTro.Cmd_List_Accelerator,
+            this.Add(Res.Cmd_List_Title,
+                Res.Cmd_List_ToolTipShort,
+                Res.Cmd_List_ToolTip,
+                Res.Cmd_List_Accelerator,
                 MMUICommand.CommandScope.None, new MMUICommand.commandCallback(addSharePointListMapPart_Click), mainSPAICtrl.Controls);
 
-            this.Add(TelmeTro.Cmd_CustomList_Title,
-                TelmeTro.Cmd_CustomList_ToolTipShort,
-                TelmeTro.Cmd_CustomList_ToolTip,
-                TelmeTro.Cmd_CustomList_Accelerator,
+            this.Add(Res.Cmd_CustomList_Title,
+                Res.Cmd_CustomList_ToolTipShort,
+                Res.Cmd_CustomList_ToolTip,
+                Res.Cmd_CustomList_Accelerator,
                 MMUICommand.CommandScope.None, new MMUICommand.commandCallback(addSharePointCustomListMapPart_Click), mainSPAICtrl.Controls);
 
-            this.Add(TelmeTro.Cmd_Calendar_Title,
-                TelmeTro.Cmd_Calendar_ToolTipShort,
-                TelmeTro.Cmd_Calendar_ToolTip,
-                TelmeTro.Cmd_Calendar_Accelerator,
+            this.Add(Res.Cmd_Calendar_Title,
+                Res.Cmd_Calendar_ToolTipShort,
+                Res.Cmd_Calendar_ToolTip,
+                Res.Cmd_Calendar_Accelerator,
                 MMUICommand.CommandScope.None, new MMUICommand.commandCallback(addCalendarMapPart_Click), mainSPAICtrl.Controls);
 
-            this.Add(TelmeTro.Cmd_Tasks_Title,
-                TelmeTro.Cmd_Tasks_ToolTipShort,
-                TelmeTro.Cmd_Tasks_ToolTip,
-                TelmeTro.Cmd_Tasks_Accelerator,
+            this.Add(Res.Cmd_Tasks_Title,
+                Res.Cmd_Tasks_ToolTipShort,
+                Res.Cmd_Tasks_ToolTip,
+                Res.Cmd_Tasks_Accelerator,
                 MMUICommand.CommandScope.None, new MMUICommand.commandCallback(addTasksMapPart_Click), mainSPAICtrl.Controls);
 
-            this.Add(TelmeTro.Cmd_Issues_Title,
-                TelmeTro.Cmd_Issues_ToolTipShort,
-                TelmeTro.Cmd_Issues_ToolTip,
-                TelmeTro.Cmd_Issues_Accelerator,
+            this.Add(Res.Cmd_Issues_Title,
+                Res.Cmd_Issues_ToolTipShort,
+                Res.Cmd_Issues_ToolTip,
+                Res.Cmd_Issues_Accelerator,
                MMUICommand.CommandScope.None, new MMUICommand.commandCallback(addIssuesMapPart_Click), mainSPAICtrl.Controls);
 
             // add a seperator between the "create" commands and the search command
             mainSPAICtrl.Controls.AddSeparator();
 
-            this.Add(TelmeTro.Cmd_Search_Title,
-                TelmeTro.Cmd_Search_ToolTipShort,
-                TelmeTro.Cmd_Search_ToolTip,
-                TelmeTro.Cmd_Search_Accelerator,
+            this.Add(Res.Cmd_Search_Title,
+                Res.Cmd_Search_ToolTipShort,
+                Res.Cmd_Search_ToolTip,
+                Res.Cmd_Search_Accelerator,
                 MMUICommand.CommandScope.None, new MMUICommand.commandCallback(addSearchMapPart_Click), mainSPAICtrl.Controls);
 
             // add a seperator between the "create" commands and the site explorer command
             mainSPAICtrl.Controls.AddSeparator();
 
-            this.Add(TelmeTro.Cmd_SiteExplorer_Title,
-                TelmeTro.Cmd_SiteExplorer_ToolTipShort,
-                TelmeTro.Cmd_SiteExplorer_ToolTip,
-                TelmeTro.Cmd_SiteExplorer_Accelerator,
+            this.Add(Res.Cmd_SiteExplorer_Title,
+                Res.Cmd_SiteExplorer_ToolTipShort,
+                Res.Cmd_SiteExplorer_ToolTip,
+                Res.Cmd_SiteExplorer_Accelerator,
                MMUICommand.CommandScope.None, new MMUICommand.commandCallback(addSiteExplorerMapPart_Click), mainSPAICtrl.Controls);
 
             // add new folder command
-            mainSPAICtrl.Controls.AddLabel(TelmeTro.Ribbon_Management_Menu_Label);
+            mainSPAICtrl.Controls.AddLabel(Res.Ribbon_Management_Menu_Label);
 
-            this.Add(TelmeTro.Cmd_NewSPFolder_Title,
-                TelmeTro.Cmd_NewSPFolder_ToolTipShort,
-                TelmeTro.Cmd_NewSPFolder_ToolTip,
-                TelmeTro.Cmd_NewSPFolder_Accelerator,
+            this.Add(Res.Cmd_NewSPFolder_Title,
+                Res.Cmd_NewSPFolder_ToolTipShort,
+                Res.Cmd_NewSPFolder_ToolTip,
+                Res.Cmd_NewSPFolder_Accelerator,
                 MMUICommand.CommandScope.None, new MMUICommand.commandCallback(createNewSPFolder), mainSPAICtrl.Controls);
 
             // add new item command.
-            this.Add(TelmeTro.Cmd_NewSPItem_Title,
-                TelmeTro.Cmd_NewSPItem_ToolTipShort,
-                TelmeTro.Cmd_NewSPItem_ToolTip,
-                TelmeTro.Cmd_NewSPItem_Accelerator,
+            this.Add(Res.Cmd_NewSPItem_Title,
+                Res.Cmd_NewSPItem_ToolTipShort,
+                Res.Cmd_NewSPItem_ToolTip,
+                Res.Cmd_NewSPItem_Accelerator,
                 MMUICommand.CommandScope.None, new MMUICommand.commandCallback(createNewSPItem), mainSPAICtrl.Controls);
 
             // add a seperator between the new folder \ item commands and dashboards
             mainSPAICtrl.Controls.AddSeparator();
 
             // create the new dashboard command            
-            this.Add(TelmeTro.Cmd_Dashboard_Title,
-                TelmeTro.Cmd_Dashboard_ToolTipShort,
-                TelmeTro.Cmd_Dashboard_ToolTip,
-                TelmeTro.Cmd_Dashboard_Accelerator,
+            this.Add(Res.Cmd_Dashboard_Title,
+                Res.Cmd_Dashboard_ToolTipShort,
+                Res.Cmd_Dashboard_ToolTip,
+                Res.Cmd_Dashboard_Accelerator,
                 MMUICommand.CommandScope.Universal, new MMUICommand.commandCallback(createNewDashBoard), mainSPAICtrl.Controls);
 
             // add a seperator between the dashboard command and the syncing commands
@@ -339,28 +329,28 @@ namespace TelmeTro
             // The refresh entries have empty tooltips and use all-selected state checking. Refresh
             // Selected applies to synchronized topics, and Refresh All is scoped to maps that
             // contain such topics.
-            this.Add(TelmeTro.SendToSPRibbon_RefreshSelectedBtnTitle, "", "",
-                TelmeTro.SendToSPRibbon_RefreshSelectedBtnHotkey,
+            this.Add(Res.SendToSPRibbon_RefreshSelectedBtnTitle, "", "",
+                Res.SendToSPRibbon_RefreshSelectedBtnHotkey,
                 MMUICommand.CommandScope.AllSPCTopics, new MMUICommand.commandCallback(refreshSelected_Click), mainSPAICtrl.Controls, MmDynamicMenu.mmDynamicMenuNone, true);
 
-            this.Add(TelmeTro.SendToSPRibbon_RefreshAllBtnTitle, "", "",
-                TelmeTro.SendToSPRibbon_RefreshAllBtnHotkey,
+            this.Add(Res.SendToSPRibbon_RefreshAllBtnTitle, "", "",
+                Res.SendToSPRibbon_RefreshAllBtnHotkey,
                 MMUICommand.CommandScope.MapHasSPTopics, 
                 new MMUICommand.commandCallback(refreshAll_Click), mainSPAICtrl.Controls, MmDynamicMenu.mmDynamicMenuNone, true);
 
-            mainSPAICtrl.Controls.AddLabel(TelmeTro.Ribbon_Import_Menu_Label);
+            mainSPAICtrl.Controls.AddLabel(Res.Ribbon_Import_Menu_Label);
 
             // import commands
-            this.Add(TelmeTro.Cmd_ImportResources_Title,
-                TelmeTro.Cmd_ImportResources_ToolTipShort,
-                TelmeTro.Cmd_ImportResources_ToolTip,
-                TelmeTro.Cmd_ImportResources_Accelerator,
+            this.Add(Res.Cmd_ImportResources_Title,
+                Res.Cmd_ImportResources_ToolTipShort,
+                Res.Cmd_ImportResources_ToolTip,
+                Res.Cmd_ImportResources_Accelerator,
                 MMUICommand.CommandScope.None, new MMUICommand.commandCallback(importSPResources_Click), mainSPAICtrl.Controls);
 
             // Import Categories is registered with no accelerator.
-            this.Add(TelmeTro.Cmd_ImportCategories_Title,
-                TelmeTro.Cmd_ImportCategories_ToolTipShort,
-                TelmeTro.Cmd_ImportCategories_ToolTip,
+            this.Add(Res.Cmd_ImportCategories_Title,
+                Res.Cmd_ImportCategories_ToolTipShort,
+                Res.Cmd_ImportCategories_ToolTip,
                 "",
                 MMUICommand.CommandScope.None, new MMUICommand.commandCallback(importSPCategories_Click), mainSPAICtrl.Controls);
 
@@ -441,14 +431,14 @@ namespace TelmeTro
                     }
                     else
                     {
-                        UIMessaging.ShowMsg(TelmeTro.ErrMsg_AddingNewMapPart + "  " + TelmeTro.ErrMsgDetails_CantGetMapPart);
+                        UIMessaging.ShowMsg(Res.ErrMsg_AddingNewMapPart + "  " + Res.ErrMsgDetails_CantGetMapPart);
                     }
                 }
             }
 
             catch (System.Exception ex)
             {
-                ErrorHandling.HandleException(ex, TelmeTro.ErrMsg_AddingNewMapPart, true);
+                ErrorHandling.HandleException(ex, Res.ErrMsg_AddingNewMapPart, true);
             }
             finally
             {
@@ -472,7 +462,7 @@ namespace TelmeTro
             {
                 // display the generic from for sp connections - pass null for the site url to show all available siteurls
                 List<ListTypes> allowedListTypes = new List<DraraVan.Connectors.List.ListTypes>();
-                allowedListTypes.Add(DraraVan.Connectors.List.ListTypes.GenericList);
+                allowedListTypes.Add(DraraVan.Connectors.List.ListTypes.Generic);
 
                 // Passing null for the site URL offers every stored connection. Only generic lists
                 // are allowed as targets.
@@ -607,7 +597,7 @@ namespace TelmeTro
             catch (System.Exception ex)
             {
                 // Failures are reported with the exception message appended and are not rethrown.
-                UIMessaging.ShowErrorMsg(TelmeTro.ErrMsg_CreatingNewSPItem + "  " + ex.Message);
+                UIMessaging.ShowErrorMsg(Res.ErrMsg_CreatingNewSPItem + "  " + ex.Message);
             }
             finally
             {
@@ -758,7 +748,7 @@ namespace TelmeTro
             catch (Exception ex)
             {
                 // Errors are shown to the user; the topics are released regardless.
-                UIMessaging.ShowEx(ex, TelmeTro.ErrMsg_RefreshingSelected);                
+                UIMessaging.ShowEx(ex, Res.ErrMsg_RefreshingSelected);                
             }
             finally
             {

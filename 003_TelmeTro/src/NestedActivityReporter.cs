@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using MindManager;
 using System.Windows.Forms;
 using DraraVan;
 

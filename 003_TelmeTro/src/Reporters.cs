@@ -3,7 +3,6 @@ using TelmeTro.Utilities;
 using TelmeTro.Commands;
 using Elnerex.MindManager.Interop;
 using TelmeTro.Properties;
-using TelmeTro.HelperExtensions;
 using TelmeTro.UI_Components;
 
 namespace TelmeTro

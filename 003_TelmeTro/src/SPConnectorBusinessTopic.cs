@@ -128,7 +128,7 @@ namespace TelmeTro
             catch (Exception e)
             {
                 pCancel = true;    //in case the EditSPAIMapPart throws an exception
-                ErrorHandling.HandleException(e, String.Format(TelmeTro.ErrMsg_EditMapPart,  tTitle, e.Message), true);
+                ErrorHandling.HandleException(e, String.Format(Res.ErrMsg_EditMapPart,  tTitle, e.Message), true);
             }
             finally
             {
@@ -439,7 +439,7 @@ namespace TelmeTro
             }
             catch (Exception e)
             {
-                ErrorHandling.HandleException(e, String.Format(TelmeTro.ErrMsg_EditMapPart, tTitle, e.Message), true);
+                ErrorHandling.HandleException(e, String.Format(Res.ErrMsg_EditMapPart, tTitle, e.Message), true);
             }
             finally
             {
@@ -511,7 +511,7 @@ namespace TelmeTro
                 // custPropsDef is released here; custPropDef is not.
                 custPropsDef = _spaiConnectorBizType.DataContainerDefinition.CustomPropertiesDefinition;
                 custPropDef = custPropsDef.CustomPropertyDefinitionCollection.AddCustomPropertyDefinition
-                ("SPSiteConnections", TelmeTro.MapPart_PropertyNameSC);
+                ("SPSiteConnections", Res.MapPart_PropertyNameSC);
                 custPropDef.Format.FormatType = MmCustomPropertyFormatType.mmCustomPropertyFormatTypeMultiLineText;
                 custPropDef.ReadOnly = false;
                 custPropDef.Basic = true;
@@ -551,7 +551,7 @@ namespace TelmeTro
                 }
                 catch( Exception e )
                 {
-                    ErrorHandling.HandleException( e, Utils.StringFormat(TelmeTro.ErrMsg_Initialization, TelmeTro.SharePointMapPart, e.Message), true );
+                    ErrorHandling.HandleException( e, Utils.StringFormat(Res.ErrMsg_Initialization, Res.SharePointMapPart, e.Message), true );
                 }
                 finally
                 {
@@ -613,7 +613,7 @@ namespace TelmeTro
                 }
                 catch (Exception e)
                 {
-                    UIMessaging.ShowErrorMsg(Utils.StringFormat(TelmeTro.ErrMsg_EditMapPart, title, e.Message));
+                    UIMessaging.ShowErrorMsg(Utils.StringFormat(Res.ErrMsg_EditMapPart, title, e.Message));
                 }
                 finally
                 {

@@ -6,10 +6,10 @@ using Data = TelmeTro.Data;
 using Conn = DraraVan.Connectors;
 using SiteConns = TelmeTro.SiteConnections;
 using Elnerex.MindManager.Interop;
+using Application = Elnerex.MindManager.Interop.Application;
 
 namespace TelmeTro
 {
-    using Res = TelmeTro;
 
     public partial class SPDashboardBusinessTopic
     {
@@ -363,7 +363,7 @@ namespace TelmeTro
                 case DashboardPart.MyTasks:
                     //Assigned To = Me
                     column = SPUtils.GetBaseColumn(SPUtils.SPColumnName.AssignedTo);
-                    whereExpr = new Conn.Predicate(column, Conn.Predicate.Comparisons.Equal, "Me");
+                    whereExpr = new Conn.Predicate(column, Conn.Predicate.Comparisons.Equals, "Me");
                     SPUtils.AddPredicate(query, whereExpr);
                     
                     //ingnore % Complete = 1
@@ -371,7 +371,7 @@ namespace TelmeTro
                     // Excludes tasks whose percent complete equals the converted value of 0.99,
                     // not of 1.0, so whatever that conversion returns decides which finished tasks
                     // drop out.
-                    Conn.Predicate pctPred = new Conn.Predicate(pctCol, Conn.Predicate.Comparisons.NotEqual, DraraVan.Columns.Number.PercentCompleteToSPNumber(0.99));
+                    Conn.Predicate pctPred = new Conn.Predicate(pctCol, Conn.Predicate.Comparisons.NotEquals, DraraVan.Columns.Number.PercentCompleteToSPNumber(0.99));
                     SPUtils.AddPredicate(query, pctPred);
 
                     // When the setting is on, tasks with no percent complete are kept by the query
@@ -384,7 +384,7 @@ namespace TelmeTro
                 case DashboardPart.MyIssues:
                     //Assigned To = Me
                     column = SPUtils.GetBaseColumn(SPUtils.SPColumnName.AssignedTo);
-                    whereExpr = new Conn.Predicate(column, Conn.Predicate.Comparisons.Equal, "Me");
+                    whereExpr = new Conn.Predicate(column, Conn.Predicate.Comparisons.Equals, "Me");
                     SPUtils.AddPredicate(query, whereExpr);
                     break;
                 case DashboardPart.ThisWeek:
@@ -400,7 +400,7 @@ namespace TelmeTro
                         // The range is passed as the enum name, "Week" or "Month", as the
                         // comparison value.
                         whereExpr1 = new Conn.Predicate(column1,
-                                                        Conn.Predicate.Comparisons.Equal,
+                                                        Conn.Predicate.Comparisons.Equals,
                                                         range.ToString());
 
                         SPUtils.AddPredicate(query, whereExpr1);

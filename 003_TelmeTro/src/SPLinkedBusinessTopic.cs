@@ -65,7 +65,7 @@ namespace TelmeTro
             }
             catch (System.Exception ex)
             {
-                UIMessaging.ShowEx(ex, TelmeTro.ErrMsg_RefreshingSelected);
+                UIMessaging.ShowEx(ex, Res.ErrMsg_RefreshingSelected);
             }
         }
 

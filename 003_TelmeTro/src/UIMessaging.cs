@@ -180,7 +180,7 @@ namespace TelmeTro
 			// never sees an exception from this call.
 			try
 			{
-				MMAppContext.Instance.MMApp.NotificationsDialog.ShowNotification(TelmeTro.SPModeless_Caption, message, MmNotificationsDialogOptions.mmNotificationsDialogOptionsDefault);
+				MMAppContext.Instance.MMApp.NotificationsDialog.ShowNotification(Res.SPModeless_Caption, message, MmNotificationsDialogOptions.mmNotificationsDialogOptionsDefault);
 			}
 			catch (Exception ex)
 			{

@@ -231,7 +231,7 @@ namespace TelmeTro
 
         public static string GetAppName()
         {
-            return TelmeTro.AddInName;
+            return Res.AddInName;
         }
 
         /// <summary>

@@ -4,7 +4,7 @@
  using System.Linq;
  using System.Text;
  using DraraVan.Connectors;
- using DraraVan.Connectors.List;
+ using static DraraVan.Connectors.List;
  using DraraVan.Utilities;
  using DraraVan.Columns;
  using TelmeTro.Data;
@@ -72,7 +72,7 @@
                 Metrics localMetrics = new Metrics();
                 // PropertyName follows the current step so that an error recorded in the catch
                 // block names the property being processed.
-                spContext.PropertyName = TelmeTro.TopicPropertyName_Title;
+                spContext.PropertyName = Res.TopicPropertyName_Title;
                 // Set the MM Topic Title
                 String itemTitle = SPUtils.GetItemTitle(spItem, spListType);
                 // Titles are compared before assignment so an unchanged topic gets no COM write.
@@ -82,7 +82,7 @@
                 }
                 localMetrics.reportElapsed("TranslateFromSP-SetTitle");
                 // set the notes
-                spContext.PropertyName = TelmeTro.TopicPropertyName_Notes;
+                spContext.PropertyName = Res.TopicPropertyName_Notes;
                 // remove any custom props of the topic that no longer have a field switch
 
                 List<FieldSwitch> orderedSwitches = orderFieldSwitches(fieldSwitches);
@@ -148,7 +148,7 @@
                                 // This overwrites the DisplayName on the caller's FieldSwitch
                                 // object, so the ID property always uses the connector's fixed
                                 // name.
-                                fs.DisplayName = TelmeTro.CustomPropName_ID;
+                                fs.DisplayName = Res.CustomPropName_ID;
                                 sortedSwitches.Add(000000, fs);
                                 break;
                             case "ContentType":
@@ -542,7 +542,7 @@
             // A clone is stored so that later changes to PropertyName on the shared context do not
             // alter the recorded error.
             SharePointContext contextCopy = (SharePointContext)spContext.Clone();
-            details = TelmeTro.ErrMsg_UpdatingTopicProperty + "  " + details;
+            details = Res.ErrMsg_UpdatingTopicProperty + "  " + details;
             CommandError cmdErr = new CommandError(details, contextCopy, null);
             errors.Add(cmdErr);
         }

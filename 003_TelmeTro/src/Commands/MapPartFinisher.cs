@@ -3,6 +3,7 @@ using System.Collections;
 using System.Windows.Forms;
 using Elnerex.MindManager.Interop;
 using TelmeTro.Data;
+using Application = System.Windows.Forms.Application;
 
 namespace TelmeTro.Commands
 {
@@ -47,7 +48,7 @@ namespace TelmeTro.Commands
             catch(Exception lx)
             {
                 handleError(
-                    string.Concat(TelmeTro.ErrMsg_UpdatingTopicsFromSP, "  ", lx.Message),
+                    string.Concat(Res.ErrMsg_UpdatingTopicsFromSP, "  ", lx.Message),
                     (SharePointContext) null, true, false);
             }
         }
@@ -70,7 +71,7 @@ namespace TelmeTro.Commands
             catch (Exception lx)
             {
                 handleError(
-                    string.Concat(TelmeTro.ErrMsg_UpdatingTopicsFromSP, "  ", lx.Message),
+                    string.Concat(Res.ErrMsg_UpdatingTopicsFromSP, "  ", lx.Message),
                     (SharePointContext) null, true, false);
             }
         }
@@ -122,7 +123,7 @@ namespace TelmeTro.Commands
             catch (Exception lx)
             {
                 handleError(
-                    string.Concat(TelmeTro.ErrMsg_UpdatingTopicsFromSP, "  ", lx.Message),
+                    string.Concat(Res.ErrMsg_UpdatingTopicsFromSP, "  ", lx.Message),
                     (SharePointContext) null, true, false);
             }
 
@@ -171,7 +172,7 @@ namespace TelmeTro.Commands
             catch (Exception exc)
             {
                 UIMessaging.ShowErrorMsg(
-                    string.Concat(TelmeTro.ErrMsg_RefreshingMapPartGeneral, exc.Message));
+                    string.Concat(Res.ErrMsg_RefreshingMapPartGeneral, exc.Message));
             }
         }
 
@@ -307,7 +308,7 @@ namespace TelmeTro.Commands
             catch (Exception wrapupEx)
             {
                 UIMessaging.ShowErrorMsg(
-                    string.Concat(TelmeTro.ErrMsg_RefreshingMapPartGeneral, "  ", wrapupEx.Message));
+                    string.Concat(Res.ErrMsg_RefreshingMapPartGeneral, "  ", wrapupEx.Message));
                 // On failure the timer is stopped, so a failed wrap-up is not retried.
                 cleanupTimer();
             }
@@ -428,7 +429,7 @@ namespace TelmeTro.Commands
                 Logging.LogException(summExc, "error creating sync error summary");
                 // If building the summary fails, the generic refresh error message is shown
                 // instead.
-                summary = TelmeTro.ErrMsg_RefreshingMapPartGeneral;
+                summary = Res.ErrMsg_RefreshingMapPartGeneral;
             }
 
             return summary;

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using Elnerex.MindManager.Interop;
 using TelmeTro.MMHelpers;
-using TelmeTro.UI;
 using DraraVan.Connectors;
 using DraraVan.Utilities;
 
@@ -21,7 +20,7 @@ namespace TelmeTro.Commands
             _key = key;
             
             _operation = CommandErrors.SPOperation.RetrieveItems;
-            _commandName = TelmeTro.Operation_SendingTopicsToSP;
+            _commandName = Res.Operation_SendingTopicsToSP;
             _serialExecution = true;
             // The queue is not disposed when serial execution ends, so the caller can still read
             // its results.

@@ -42,7 +42,7 @@ namespace TelmeTro.Commands
             _logCmdNamd = "CHOICESRET";
             _listType = listType;
             _spSites = spSites;
-            _commandName = Utils.StringFormat(TelmeTro.Operation_RetrieveChoices, _listType.ToString());
+            _commandName = Utils.StringFormat(Res.Operation_RetrieveChoices, _listType.ToString());
             _operation = CommandErrors.SPOperation.RetrieveChoices;                                                  
         }
 

@@ -1,7 +1,6 @@
 using System;
 using TelmeTro.Data;
 using TelmeTro.Properties;
-using DraraVanon = DraraVan.Common;
 using GalvomexConnectors = DraraVan.Connectors;
 using TelmeTro.Commands;
 using TelmeTro.ErrorsAndReporting;
@@ -268,7 +267,7 @@ namespace TelmeTro.Commands
       {
         if (silent)
         {
-          Logging.LogException(ex, Utils.StringFormat(TelmeTro.ErrMsg_CancelCommand, this._commandName, ex.Message));
+          Logging.LogException(ex, Utils.StringFormat(Res.ErrMsg_CancelCommand, this._commandName, ex.Message));
         }
         else
         {
@@ -403,7 +402,7 @@ namespace TelmeTro.Commands
       handleError(_operation, CommandErrors.ErrorCode.Unknown, details, _spContext, errorData, stopExecution, isFatal);
     }
 
-    protected virtual void handleError(CommandErrors.ErrorCode error, string details, object[] errorData, bool stopExecution, bool isFatal)
+    protected virtual void handleError(CommandErrors.ErrorCode error, string details = "", object[] errorData = null, bool stopExecution = true, bool isFatal = false)
     {
       handleError(_operation, error, details, _spContext, errorData, stopExecution, isFatal);
     }
@@ -412,7 +411,7 @@ namespace TelmeTro.Commands
     /// The operation and spContext arguments are not passed on; _operation and _spContext are used
     /// instead.
     /// </summary>
-    protected virtual void handleError(CommandErrors.SPOperation operation, CommandErrors.ErrorCode error, string details, SharePointContext spContext, object[] errorData, bool stopExecution, bool isFatal)
+    protected virtual void handleError(CommandErrors.SPOperation operation, CommandErrors.ErrorCode error, string details, SharePointContext spContext, object[] errorData = null, bool stopExecution = true, bool isFatal = false)
     {
       handleError(_operation, error, details, _spContext, errorData, stopExecution, isFatal, false);
     }
@@ -457,11 +456,11 @@ namespace TelmeTro.Commands
     /// </summary>
     private string createCommandErrorSummary()
     {
-      string summary = TelmeTro.OperationSummary_Failed;
+      string summary = Res.OperationSummary_Failed;
       summary = Utils.StringFormat(summary, _commandName);
       if (_errors != null && _errors.Count > 0)
       {
-        summary += Utils.StringFormat(TelmeTro.OperationErrorCount, _errors.Count.ToString());
+        summary += Utils.StringFormat(Res.OperationErrorCount, _errors.Count.ToString());
       }
       return summary;
     }
@@ -502,7 +501,7 @@ namespace TelmeTro.Commands
       reportMessage("Object Disposed: " + DateTime.Now.ToLocalTime().ToLongTimeString());
     }
 
-    protected void reportError(string userMessage, string logOnlyInformation)
+    protected void reportError(string userMessage, string logOnlyInformation = "")
     {
       reportError(userMessage, logOnlyInformation, _isSilent);
     }
@@ -592,7 +591,7 @@ namespace TelmeTro.Commands
       reportMessage(_fullReporterKey, "", message, messageType, false);
     }
 
-    protected void reportMessage(string subKey, string message, bool startTimed)
+    protected void reportMessage(string subKey, string message, bool startTimed = false)
     {
       reportMessage(_fullReporterKey, subKey, message, ReporterMessageType.Standard, startTimed);
     }
@@ -601,7 +600,7 @@ namespace TelmeTro.Commands
     /// A blank key gets a fresh key from the reporter, so each plain message becomes its own entry
     /// under parentKey. Reporting failures are swallowed so logging never breaks a command.
     /// </summary>
-    protected void reportMessage(string parentKey, string key, string message, ReporterMessageType messageType, bool startTimed)
+    protected void reportMessage(string parentKey, string key, string message, ReporterMessageType messageType, bool startTimed = false)
     {
       try
       {
@@ -620,7 +619,7 @@ namespace TelmeTro.Commands
       }
     }
 
-    protected void updateMessage(string subkey, string message, bool endTimed)
+    protected void updateMessage(string subkey, string message, bool endTimed = false)
     {
       updateMessage(subkey, message, ReporterMessageType.Standard, endTimed, false);
     }
@@ -628,7 +627,7 @@ namespace TelmeTro.Commands
     /// <summary>
     /// The messageType and append arguments are not passed on; Standard and false are always sent.
     /// </summary>
-    protected void updateMessage(string subkey, string message, ReporterMessageType messageType, bool endTimed, bool append)
+    protected void updateMessage(string subkey, string message, ReporterMessageType messageType, bool endTimed = false, bool append = false)
     {
       updateMessage(_fullReporterKey, subkey, message, ReporterMessageType.Standard, endTimed, false);
     }

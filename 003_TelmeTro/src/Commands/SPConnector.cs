@@ -43,7 +43,7 @@ namespace TelmeTro.Commands
 
             _testConnectionCompletedHandler = _spSite_TestConnectionCompleted;
 
-            _commandName = Utils.StringFormat(TelmeTro.Operation_TestConnection, _spSite.DisplayName);
+            _commandName = Utils.StringFormat(Res.Operation_TestConnection, _spSite.DisplayName);
             _operation = CommandErrors.SPOperation.TestConnection;
         }
 
@@ -146,9 +146,9 @@ namespace TelmeTro.Commands
                    
                     // Only the maximum-logins case gets a specific message; every other failure
                     // passes empty details.
-                    if (_spSite.ErrorCode == BaseConnector.ErrorCodes.MaxLoginsReached)
+                    if (_spSite.ErrorCode == BaseConnector.ErrorCodes.MaximumLoginAttempts)
                     {
-                        specificErrMsg = TelmeTro.ErrMsgDetails_MaxLoginsReached;
+                        specificErrMsg = Res.ErrMsgDetails_MaxLoginsReached;
                     }
                     updateMessage("testconnection",
                                   "SharePoint Test Connection Unsuccessful", ReporterMessageType.Error, true, false);

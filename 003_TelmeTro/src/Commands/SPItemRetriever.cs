@@ -50,7 +50,7 @@ namespace TelmeTro.Commands
             // The list type is cached alongside the list and must be refreshed whenever the list
             // changes, because readList chooses its read call by it.
             _spListType = SPUtils.GetListType(_spList);
-            _commandName = Utils.StringFormat(TelmeTro.Operation_ItemUpdate,itemname);
+            _commandName = Utils.StringFormat(Res.Operation_ItemUpdate,itemname);
             _createNewItem = createNewSPItem;
             if (_createNewItem)
             {

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using Elnerex.MindManager.Interop;
-using Elnerex.MindManager.Interop.Extensibility;
 using Microsoft.Win32;
 using System.Windows.Forms;
 using DraraVan.Connectors;
@@ -13,6 +12,7 @@ using TelmeTro.Utilities;
 using TelmeTro.ErrorsAndReporting;
 using TelmeTro.Data;
 using TelmeTro.MMHelpers;
+using View = DraraVan.Connectors.View;
 
 namespace TelmeTro.Commands
 {
@@ -153,16 +153,16 @@ namespace TelmeTro.Commands
 
 
 
-            _commandName = Utils.StringFormat(Resources.TelmeTro.Operation_ItemUpdate, topicName);
+            _commandName = Utils.StringFormat(Res.Operation_ItemUpdate, topicName);
 
             _createNewItem = createNewSPItem;
 
             // The operation code is recorded so that errors are reported as a create or an update
             // failure.
             if (_createNewItem)
-                _operation = TelmeTro.Commands.CommandErrors.SPOperation.CreateItem;
+                _operation = TelmeTro.CommandErrors.SPOperation.CreateItem;
             else
-                _operation = TelmeTro.Commands.CommandErrors.SPOperation.UpdateItem;
+                _operation = TelmeTro.CommandErrors.SPOperation.UpdateItem;
         }
         #endregion
         #region Commands excecution
@@ -799,11 +799,11 @@ namespace TelmeTro.Commands
             // successful with no change.
             switch (SPUtils.GetListType(_spList))
             {
-                case List.ListTypes.Task:
+                case List.ListTypes.Tasks:
                     updateTaskItem(_spList, _spItem, matchedResourceNames, matchedCategoryNames);
                     break;
 
-                case List.ListTypes.Issue:
+                case List.ListTypes.Issues:
                     updateIssueItem(_spSite, _spList, _spItem, matchedResourceNames, matchedCategoryNames);
                     break;
 
@@ -960,7 +960,7 @@ namespace TelmeTro.Commands
                         PersonOrGroup assignedToColumn = spList.Schema["AssignedTo"] as PersonOrGroup;
                         if (assignedToColumn == null)
                         {
-                            string message = Resources.TelmeTro.Resources_SPAssignedToColumn_NotFound;
+                            string message = Res.Resources_SPAssignedToColumn_NotFound;
                             UIMessaging.ShowMsg(message);
                             updateItem = false;
                         }
@@ -969,7 +969,7 @@ namespace TelmeTro.Commands
                             if (!assignedToColumn.SupportsMultipleAssignments)
                             {
                                 assignToCheckboxIsNotSupported = true;
-                                string message = Resources.TelmeTro.Resources_SingleAssignment_Warning;
+                                string message = Res.Resources_SingleAssignment_Warning;
                                 UIMessaging.ShowMsg(message);
                             }
                         }
@@ -1056,7 +1056,7 @@ namespace TelmeTro.Commands
                     //
                     if (itemToNotFound)
                     {
-                        string warningMessage = Resources.TelmeTro.Resources_MMResourcesNotFoundInSharePoint;
+                        string warningMessage = Res.Resources_MMResourcesNotFoundInSharePoint;
                         if (splitChar == ';')
                             warningMessage = warningMessage + " " + string.Join(";", notFoundMMResourcesSeperatedByComma.ToArray());
                         else
@@ -1102,7 +1102,7 @@ namespace TelmeTro.Commands
                         BaseColumn baseColumnCategories = spList.Schema["Categories"];
                         if (baseColumnCategories == null)
                         {
-                            string message = Resources.TelmeTro.Categories_SPCategoriesNotFound;
+                            string message = Res.Categories_SPCategoriesNotFound;
                             UIMessaging.ShowMsg(message);
                             // This leaves the method without writing the item and without calling
                             // endExecution.
@@ -1121,7 +1121,7 @@ namespace TelmeTro.Commands
                             if (categoriesColumn.DisplayOption != Choice.DisplayOptions.Checkboxes)
                             {
                                 categoryCheckboxIsNotSupported = true;
-                                string message = Resources.TelmeTro.Categories_SingleValue_Warning;
+                                string message = Res.Categories_SingleValue_Warning;
                                 UIMessaging.ShowMsg(message);
                             }
                         }
@@ -1200,7 +1200,7 @@ namespace TelmeTro.Commands
                     
                     if ( categoryNotFound )
                     {
-                        string warningMessage = Resources.TelmeTro.Categories_SPCategoriesNotFound;
+                        string warningMessage = Res.Categories_SPCategoriesNotFound;
                         warningMessage = warningMessage + " " + string.Join(",", notFoundCategoriesSeperatedByComma.ToArray());
                         UIMessaging.ShowMsg(warningMessage);
                     }

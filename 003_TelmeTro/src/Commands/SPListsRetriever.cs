@@ -3,9 +3,7 @@ using System;
 using DraraVan.Connectors;
 using DraraVan.Utilities;
 
-using TelmeTro.Config;
 using TelmeTro.Data;
-using TelmeTro.Reporter;
 
 namespace TelmeTro.Commands
 {
@@ -42,7 +40,7 @@ namespace TelmeTro.Commands
             _getListsCompletedHandler = new BaseConnector.DraraVanSharePointCallback(_spSite_GetListsCompleted);
             _getMembersCompletedHandler = new BaseConnector.DraraVanSharePointCallback(_spSite_GetMembersCompleted);
             
-            _commandName = Utils.StringFormat(TelmeTro.Operation_GetSiteLists, _spSite.DisplayName);
+            _commandName = Utils.StringFormat(Res.Operation_GetSiteLists, _spSite.DisplayName);
             _operation = CommandErrors.SPOperation.GetLists;
         }
 
@@ -148,7 +146,7 @@ namespace TelmeTro.Commands
                 }
                 else
                 {
-                    handleError(TelmeTro.ErrMsgDetails_UnableToConnect);
+                    handleError(Res.ErrMsgDetails_UnableToConnect);
                 }
             }
             catch (Exception e)

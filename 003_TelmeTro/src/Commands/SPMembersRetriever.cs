@@ -49,7 +49,7 @@ namespace TelmeTro.Commands
 
             _getMembersCompleteHandler = _spSite_GetMembersCompleted;
 
-            _commandName = Utils.StringFormat(TelmeTro.Operation_RetrieveMembers, _spSite.DisplayName);
+            _commandName = Utils.StringFormat(Res.Operation_RetrieveMembers, _spSite.DisplayName);
             _operation = CommandErrors.SPOperation.GetMembers;
         }
 

@@ -23,7 +23,7 @@ namespace TelmeTro.Commands
             // The handler is bound here but subscribed to the amalgam only in startExecution,
             // since the amalgam is created when SPLists is set.
             _readSchemasCompleted += _amalgam_ReadSchemasCompleted;
-            _commandName = TelmeTro.Operation_RetrievingSPSchema;
+            _commandName = Res.Operation_RetrievingSPSchema;
             _operation = CommandErrors.SPOperation.ReadSchema;
         }
 

@@ -6,8 +6,6 @@ using DraraVan;
 using DraraVan.Connectors;
 using TelmeTro.ErrorsAndReporting;
 using TelmeTro.SiteConnections;
-using TelmeTro.SPLibrary;
-using TelmeTro.MMap;
 using TelmeTro.Data;
 using DraraVan.Utilities;
 
@@ -120,7 +118,7 @@ namespace TelmeTro.Commands
             }
             catch (Exception e)
             {
-                UIMessaging.ShowEx(e, TelmeTro.ErrMsg_RetrievingSubsites);
+                UIMessaging.ShowEx(e, Res.ErrMsg_RetrievingSubsites);
                 this.removeSiteSync(siteURL);
                 if (aSiteSync != null)
                 {
@@ -214,7 +212,7 @@ namespace TelmeTro.Commands
                     aSiteSynchronizer.Result == CommandResult.Cancelled)
                 {
                     this._populatedSites.Remove(SPUtils.GetSiteUriString(aSiteSynchronizer.Site));
-                    UIMessaging.ShowErrorMsg(TelmeTro.ErrMsg_RetrievingSubsites);
+                    UIMessaging.ShowErrorMsg(Res.ErrMsg_RetrievingSubsites);
                 }
                 else if (aSiteSynchronizer.Result == CommandResult.Successful)
                 {

@@ -3,13 +3,11 @@ using System.Collections;
 using System.Collections.Generic;
 using TelmeTro.Data;
 using TelmeTro.SiteConnections;
-using TelmeTro.MMap;
 using TelmeTro.ErrorsAndReporting;
 using DraraVan.Connectors;
 using DraraVan;
 
 using DraraVan.Utilities;
-using TelmeTro.SPLibrary;
 
 namespace TelmeTro.Commands
 {
@@ -67,7 +65,7 @@ namespace TelmeTro.Commands
             
             this._key = key;
             this._operation = CommandErrors.SPOperation.RetrieveItems;
-            this._commandName = Utils.StringFormat(TelmeTro.Operation_RefreshMapPart,
+            this._commandName = Utils.StringFormat(Res.Operation_RefreshMapPart,
                 mapPartTitle);
             // Children run one at a time, and this command is not disposed when serial execution
             // ends so its result collections stay readable.

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using DraraVan;
 using TelmeTro.Data;
 using DraraVan.Connectors;
-using TelmeTro.Util;
 
 namespace TelmeTro.Commands
 {
@@ -24,7 +23,7 @@ namespace TelmeTro.Commands
 
             _spContext = new SharePointContext(_spList);
             _readViewsCompleteHandler = new BaseConnector.DraraVanSharePointCallback(_spList_ReadViewsCompleted);
-            this._commandName = Utils.StringFormat(TelmeTro.Operation_RetrievingSPViews, _spList.DisplayName);
+            this._commandName = Utils.StringFormat(Res.Operation_RetrievingSPViews, _spList.DisplayName);
             this._operation = CommandErrors.SPOperation.ReadViews;
         }
 

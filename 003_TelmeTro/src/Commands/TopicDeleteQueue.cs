@@ -56,7 +56,7 @@ namespace TelmeTro.Commands
             {
                 // On failure the parent topic reference is released here, because no sub-commands
                 // will run to reach dispose.
-                handleError(TelmeTro.ErrMsg_DeleteSPTopics + "  " + e.Message, null, true, false);
+                handleError(Res.ErrMsg_DeleteSPTopics + "  " + e.Message, null, true, false);
                 disposeParentTopic();
             }
             finally

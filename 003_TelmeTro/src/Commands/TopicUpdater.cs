@@ -21,9 +21,9 @@ using System.Collections.Specialized;
 using DraraVan.Connectors;
 using DraraVan.Columns;
 using DraraVan.Utilities;
-using DraraVan.Operations;
 
 using StringDictionary = System.Collections.Specialized.StringDictionary;
+using File = System.IO.File;
 
 
 namespace TelmeTro.Commands
@@ -139,7 +139,7 @@ namespace TelmeTro.Commands
 
                 Topic _targetTopic = null;
 
-                string txtErrorMessage = TelmeTro.ErrMsg_UpdatingTopicFromSP;
+                string txtErrorMessage = Res.ErrMsg_UpdatingTopicFromSP;
 
                 try {
 
@@ -205,7 +205,7 @@ namespace TelmeTro.Commands
             _qualifiedServerId = SPUtils.CreateQualifiedServerID(spList.ID, spItem);
             _siteListPath = SPUtils.CreateSharePointPath(spList);
             SortedList<String, BaseColumn> _listSchema = spList.Schema;
-            string txtErrorMessage = TelmeTro.ErrMsg_UpdatingTopicFromSP;
+            string txtErrorMessage = Res.ErrMsg_UpdatingTopicFromSP;
             MapMarkerGroup siteListMarkerGroup = null;
 
             try {
@@ -251,7 +251,7 @@ namespace TelmeTro.Commands
                     TelmeTro.MMHelpers.MMTopic.MarkRead(itemTopic);
                 }
 
-                if (_spListType == DraraVan.Connectors.List.ListTypes.PictureLibrary) {
+                if (_spListType == DraraVan.Connectors.List.ListTypes.Images) {
                     // Only picture libraries get a thumbnail; any failure is reported by
                     // AssignThumbnailToTopic and does not end the update.
                     TopicUpdater.AssignThumbnailToTopic(spList, spItem, spFolderPath, itemTopic, handleItemError);
@@ -349,7 +349,7 @@ namespace TelmeTro.Commands
             }
             catch (System.Exception e)
             {
-                handleItemError(spItem, TelmeTro.ErrMsg_AssigningTopicImage + "  " + e.Message);
+                handleItemError(spItem, Res.ErrMsg_AssigningTopicImage + "  " + e.Message);
             }
         }
 
@@ -372,7 +372,7 @@ namespace TelmeTro.Commands
         public static bool UpdateSPItemTopicType(Topic aTopic, List spList, Item spItem, SortedList<String, BaseColumn> schema, string siteListPath, MapMarkerGroup siteListMarkerGroup, ReportMessageCallback reportMessage, HandleItemErrorCallback handleItemError) {
             
             bool result = true;
-            string txtErrorMessage = TelmeTro.ErrMsg_UpdatingTopicFromSP;
+            string txtErrorMessage = Res.ErrMsg_UpdatingTopicFromSP;
             BusinessTopic _aBusinessTopic = null;
             DataContainer dc = null;
 
@@ -393,7 +393,7 @@ namespace TelmeTro.Commands
 
                 // txtErrorMessage is changed before each risky step, so the error that gets
                 // reported names the step that failed.
-                txtErrorMessage = TelmeTro.ErrMsg_CreatingTopicHyperlink;
+                txtErrorMessage = Res.ErrMsg_CreatingTopicHyperlink;
                 reportMessage("Setting topic SharePoint hyperlinks.");
                 TelmeTro.MMHelpers.MMTopic.SetTopicHyperlink(aTopic, spItem, SPlistType);
                 aTopic.RemoveControlStripType(TelmeTro.MMHelpers.SPAIControlStrips.GetExternalSPControlStripUri());
@@ -405,7 +405,7 @@ namespace TelmeTro.Commands
                 reportMessage("Updating topic SharePoint location information.");
                 TelmeTro.MMHelpers.MMTopic.UpdateTopicSharePointLocation(aTopic, siteListPath, siteListMarkerGroup);
 
-                txtErrorMessage = String.Format("{0}  ", TelmeTro.ErrMsg_AssigningTopicImage);
+                txtErrorMessage = String.Format("{0}  ", Res.ErrMsg_AssigningTopicImage);
                 TelmeTro.MMHelpers.MMTopic.SetTopicImage(spList, spItem, aTopic);
 
             }
@@ -455,7 +455,7 @@ namespace TelmeTro.Commands
 
                 MMAppContext.Instance.EventHandlers.SetAllEventsEnabledState(false, this._key);
 
-                TelmeTro.MMHelpers.TopicVariation.SetVariation(_itemTopic, MMUtils.SPMapPartVariation.Busy, TelmeTro.ActivityText_RefreshLinkedText);
+                TelmeTro.MMHelpers.TopicVariation.SetVariation(_itemTopic, MMUtils.SPMapPartVariation.Busy, Res.ActivityText_RefreshLinkedText);
             }
             finally {
                 MMAppContext.Instance.EventHandlers.SetAllEventsEnabledState(true, this._key);

@@ -88,8 +88,8 @@ namespace TelmeTro.Filter_Components
         }
 
         private void loadResources() {
-            rbtnPriAny.Text = TelmeTro.Filter_Priority_Any;
-            grpPriority.Text = TelmeTro.FilterPriority_Title;
+            rbtnPriAny.Text = Res.Filter_Priority_Any;
+            grpPriority.Text = Res.FilterPriority_Title;
         }
 
         /// <summary>
@@ -271,7 +271,7 @@ namespace TelmeTro.Filter_Components
             // the constructor.
             rbtnMe.Text = SPUtils.GetMeDisplay(_sharePointField);
             rbtnAnyOne.Text = SPUtils.GetAnyoneDisplay(_sharePointField);
-            rbtnSpecify.Text = TelmeTro.FilterPrompt_EnterNameOrEmail;
+            rbtnSpecify.Text = Res.FilterPrompt_EnterNameOrEmail;
 
             // size the name text field, so that it uses up the entire UI width
             txtUserName.Left = rbtnSpecify.Left + rbtnSpecify.Width;
@@ -301,7 +301,7 @@ namespace TelmeTro.Filter_Components
             }
             else if (rbtnSpecify.Checked) {
                 // make sure we didn't get one of the default prompts
-                if (txtUserName.Text != TelmeTro.FilterPrompt_EnterNameOrEmail) {
+                if (txtUserName.Text != Res.FilterPrompt_EnterNameOrEmail) {
                     username = txtUserName.Text;
                 }
             }
@@ -316,7 +316,7 @@ namespace TelmeTro.Filter_Components
         /// Only "Me" compares with Equals; a typed name produces a NotEqual predicate.
         /// </summary>
         private Predicate.Comparisons getComparison() {
-            Predicate.Comparisons comparison = Predicate.Comparisons.NotEqual;
+            Predicate.Comparisons comparison = Predicate.Comparisons.NotEquals;
 
             if (rbtnMe.Checked) {
                 comparison = Predicate.Comparisons.Equals;
@@ -367,7 +367,7 @@ namespace TelmeTro.Filter_Components
             catch (Exception e) {
                 Logging.LogException(e);
 
-                string errMsg = Utils.StringFormat(TelmeTro.ErrMsg_UnableToLoadFilter,
+                string errMsg = Utils.StringFormat(Res.ErrMsg_UnableToLoadFilter,
                     _sharePointField.ToString());
 
                 UIMessaging.ShowErrorMsg(errMsg);
@@ -392,7 +392,7 @@ namespace TelmeTro.Filter_Components
 
             if (rbtnSpecify.Checked) {
                 // delete any default prompts
-                if (txtUserName.Text == TelmeTro.FilterPrompt_EnterNameOrEmail) {
+                if (txtUserName.Text == Res.FilterPrompt_EnterNameOrEmail) {
                     txtUserName.Text = "";
                 }
             }

@@ -67,7 +67,7 @@ namespace TelmeTro.Filter_Components
             this.filterUIDateSimple1.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
             | System.Windows.Forms.AnchorStyles.Right)));
             this.filterUIDateSimple1.BackColor = System.Drawing.Color.Transparent;
-            this.filterUIDateSimple1.InitialConjunction = DraraVan.Connectors.Query.Conjunctions.None;
+            this.filterUIDateSimple1.InitialConjunction = DraraVan.Connectors.Query.Conjunctions.Unknown;
             this.filterUIDateSimple1.IsNull = true;
             this.filterUIDateSimple1.Location = new System.Drawing.Point(78, 1);
             this.filterUIDateSimple1.Margin = new System.Windows.Forms.Padding(1);
@@ -81,7 +81,7 @@ namespace TelmeTro.Filter_Components
             this.filterUIDynamicDate1.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left) 
             | System.Windows.Forms.AnchorStyles.Right)));
             this.filterUIDynamicDate1.BackColor = System.Drawing.Color.Transparent;
-            this.filterUIDynamicDate1.InitialConjunction = DraraVan.Connectors.Query.Conjunctions.None;
+            this.filterUIDynamicDate1.InitialConjunction = DraraVan.Connectors.Query.Conjunctions.Unknown;
             this.filterUIDynamicDate1.Location = new System.Drawing.Point(110, 23);
             this.filterUIDynamicDate1.Margin = new System.Windows.Forms.Padding(0, 1, 1, 1);
             this.filterUIDynamicDate1.Name = "filterUIDynamicDate1";

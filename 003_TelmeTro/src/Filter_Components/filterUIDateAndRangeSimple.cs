@@ -21,12 +21,12 @@ namespace TelmeTro.Filter_Components
         #region Private Members
         private void loadResources()
         {
-            rbtnSpecificDate.Text = TelmeTro.FilterPrompt_PickDate;
+            rbtnSpecificDate.Text = Res.FilterPrompt_PickDate;
             // Places each child control 2 pixels right of its radio button once the localized
             // label text has set the button's width.
             filterUIDateSimple1.Left = rbtnSpecificDate.Left + rbtnSpecificDate.Width + 2;
             
-            rbtnRange.Text = TelmeTro.FilterPrompt_PickDateRange;
+            rbtnRange.Text = Res.FilterPrompt_PickDateRange;
             filterUIDynamicDate1.Left = rbtnRange.Left + rbtnRange.Width +2;
             
         }

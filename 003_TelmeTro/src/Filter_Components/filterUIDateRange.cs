@@ -50,7 +50,7 @@ namespace TelmeTro.Filter_Components
             {
                 // The predicate stores the enum name rather than the display text; loadPredicates
                 // turns it back with SPValueToDateRange.
-                p = new DraraVan.Connectors.Predicate(baseCol, DraraVan.Connectors.Predicate.Comparisons.IsEqual, dynRange.ToString());
+                p = new DraraVan.Connectors.Predicate(baseCol, DraraVan.Connectors.Predicate.Comparisons.Equals, dynRange.ToString());
             }
             else
             {

@@ -39,7 +39,7 @@ namespace TelmeTro.Filter_Components
                 BaseColumn col = SPUtils.GetBaseColumn(_sharePointField);
                 if (col != null)
                 {
-                    pred = new Predicate(col, Predicate.Comparisons.EQ, spString);
+                    pred = new Predicate(col, Predicate.Comparisons.Equals, spString);
                 }
                 else
                 {

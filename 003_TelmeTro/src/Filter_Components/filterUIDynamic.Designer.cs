@@ -131,15 +131,15 @@ namespace TelmeTro.Filter_Components
             // 
             this.userInput.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Right)));
             this.userInput.BackColor = System.Drawing.Color.FromArgb(((int)(((byte)(192)))), ((int)(((byte)(192)))), ((int)(((byte)(255)))));
-            this.userInput.Comparison = DraraVan.Connectors.Predicate.Comparisons.Contains;
+            this.userInput.Comparison = DraraVan.Connectors.Predicate.Comparisons.Like;
             this.userInput.InitialConjunction = DraraVan.Connectors.Query.Conjunctions.And;
             this.userInput.Location = new System.Drawing.Point(301, 111);
             this.userInput.Margin = new System.Windows.Forms.Padding(0);
             this.userInput.Name = "userInput";
-            this.userInput.SharePointField = TelmeTro.Commands.SPUtils.SPColumnName.Unknown;
+            this.userInput.SharePointField = TelmeTro.SPUtils.SPColumnName.Unknown;
             this.userInput.Size = new System.Drawing.Size(148, 21);
             this.userInput.TabIndex = 9;
-            this.userInput.Value = TelmeTro.Cmd_AddToSC_Accelerator;
+            this.userInput.Value = Res.Cmd_AddToSC_Accelerator;
             // 
             // filterUIDateRange1
             // 
@@ -149,7 +149,7 @@ namespace TelmeTro.Filter_Components
             this.filterUIDateRange1.Location = new System.Drawing.Point(300, 139);
             this.filterUIDateRange1.Margin = new System.Windows.Forms.Padding(0, 1, 1, 1);
             this.filterUIDateRange1.Name = "filterUIDateRange1";
-            this.filterUIDateRange1.SharePointField = TelmeTro.Commands.SPUtils.SPColumnName.Unknown;
+            this.filterUIDateRange1.SharePointField = TelmeTro.SPUtils.SPColumnName.Unknown;
             this.filterUIDateRange1.Size = new System.Drawing.Size(148, 27);
             this.filterUIDateRange1.TabIndex = 10;
             // 

@@ -5,7 +5,6 @@ using DraraVan.Connectors;
 using DraraVan.Columns;
 using System.Globalization;
 using DraraVan;
-using Mm8Browser;
 using TelmeTro.Commands;
 
 namespace TelmeTro.Filter_Components
@@ -47,7 +46,7 @@ namespace TelmeTro.Filter_Components
         //--------------------------------------------------------------------------------
         private void loadResources()
         {
-            lblBoolOperator.Text = TelmeTro.ComparisonBooleanEquals;
+            lblBoolOperator.Text = Res.ComparisonBooleanEquals;
         }
 
         //--------------------------------------------------------------------------------
@@ -350,11 +349,11 @@ namespace TelmeTro.Filter_Components
 
                         // The on-screen Yes/No words are localized; the query always gets the
                         // fixed words "No" or "Yes", and any other text adds no condition.
-                        if (cboValue.Text == TelmeTro.Filter_YesNo_No)
+                        if (cboValue.Text == Res.Filter_YesNo_No)
                         {
                             value = "No";
                         }
-                        else if (cboValue.Text == TelmeTro.Filter_YesNo_Yes)
+                        else if (cboValue.Text == Res.Filter_YesNo_Yes)
                         {
                             value = "Yes";
                         }
@@ -425,11 +424,11 @@ namespace TelmeTro.Filter_Components
                 // "Yes"/"No" words written by addPredicates throw here.
                 if (Convert.ToBoolean(pred.Value))
                 {
-                    cboValue.Text = TelmeTro.Filter_YesNo_Yes;
+                    cboValue.Text = Res.Filter_YesNo_Yes;
                 }
                 else
                 {
-                    cboValue.Text = TelmeTro.Filter_YesNo_No;
+                    cboValue.Text = Res.Filter_YesNo_No;
                 }
 
                 break;
@@ -657,8 +656,8 @@ namespace TelmeTro.Filter_Components
                     // Rebuilt each time because Choice columns share this combo box with their own
                     // items.
                     cboValue.Items.Clear();
-                    cboValue.Items.Add(TelmeTro.Filter_YesNo_No);
-                    cboValue.Items.Add(TelmeTro.Filter_YesNo_Yes);
+                    cboValue.Items.Add(Res.Filter_YesNo_No);
+                    cboValue.Items.Add(Res.Filter_YesNo_Yes);
                     cboValue.Visible = true;
                     cboValue.Enabled = true;
                     cboValue.BringToFront();

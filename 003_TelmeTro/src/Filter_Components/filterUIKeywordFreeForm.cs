@@ -127,7 +127,7 @@ namespace TelmeTro.Filter_Components
             {
                 // For a field, excludeKeywords is not used; every keyword becomes a Contains
                 // condition.
-                Predicate.Comparisons comparison = Predicate.Comparisons.Contains;
+                Predicate.Comparisons comparison = Predicate.Comparisons.Like;
                 //Note:  currently assuming that we are dealing with text columns.
                 BaseColumn col = SPUtils.GetBaseColumn(_sharePointField);
                 if (col != null)

@@ -131,7 +131,7 @@ namespace TelmeTro.Filter_Components
 
         private void loadResources()
         {
-            btnAddKeyword.Text = TelmeTro.Filter_Keyword_Add;
+            btnAddKeyword.Text = Res.Filter_Keyword_Add;
         }
 
         private void removeSelectedKeywords()

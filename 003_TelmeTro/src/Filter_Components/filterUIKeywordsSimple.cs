@@ -1,7 +1,7 @@
-using SPUtils = TelmeTro.SharePointUtils;
-using Utils = TelmeTro.Utilities;
+using SPUtils = TelmeTro.SPUtils;
+using Utils = TelmeTro.Utils;
 using Logging = TelmeTro.Logging;
-using UIMessaging = TelmeTro.MMUserInteraction;
+using UIMessaging = TelmeTro.UIMessaging;
 using TelmeTro.UI_Components;
 
 namespace TelmeTro.Filter_Components
@@ -67,16 +67,16 @@ namespace TelmeTro.Filter_Components
 
         private void loadResources()
         {
-            grpKeywords.Text = TelmeTro.Filter_Keyword_SectionTitle;
-            lblIn.Text = TelmeTro.Filter_Keyword_SearchIn;
-            lblSearchFor.Text = TelmeTro.Filter_Keyword_SearchText;
+            grpKeywords.Text = Res.Filter_Keyword_SectionTitle;
+            lblIn.Text = Res.Filter_Keyword_SearchIn;
+            lblSearchFor.Text = Res.Filter_Keyword_SearchText;
 
             // The choices are compared by their display text in addKeyWordToQuery, so the strings
             // added here must be the same resources used in those comparisons.
             cboSearchIn.Items.Clear();
-            cboSearchIn.Items.Add(TelmeTro.Filter_Keyword_ByDescription);
-            cboSearchIn.Items.Add(TelmeTro.Filter_Keyword_ByTitle);
-            cboSearchIn.Items.Add(TelmeTro.Filter_Keyword_ByAll);
+            cboSearchIn.Items.Add(Res.Filter_Keyword_ByDescription);
+            cboSearchIn.Items.Add(Res.Filter_Keyword_ByTitle);
+            cboSearchIn.Items.Add(Res.Filter_Keyword_ByAll);
         }
 
         /// <summary>
@@ -113,7 +113,7 @@ namespace TelmeTro.Filter_Components
             }
 
 
-            if (this.cboSearchIn.Text == TelmeTro.Filter_Keyword_ByAll)
+            if (this.cboSearchIn.Text == Res.Filter_Keyword_ByAll)
             {
                 // The leading space keeps the keyword apart from any keyword text already on the
                 // query. For example "a" and then "b" give " a b", or " a -b" when b is excluded.
@@ -134,11 +134,11 @@ namespace TelmeTro.Filter_Components
             //----------
             DraraVan.Columns.BaseColumn baseColumn = null;
 
-            if (this.cboSearchIn.Text == TelmeTro.Filter_Keyword_ByTitle)
+            if (this.cboSearchIn.Text == Res.Filter_Keyword_ByTitle)
             {
                 baseColumn = SPUtils.GetBaseColumn(SPUtils.SPColumnName.Title);
             }
-            else if (this.cboSearchIn.Text == TelmeTro.Filter_Keyword_ByDescription)
+            else if (this.cboSearchIn.Text == Res.Filter_Keyword_ByDescription)
             {
                 baseColumn = SPUtils.GetBaseColumn(SPUtils.SPColumnName.Description);
             }
@@ -176,11 +176,11 @@ namespace TelmeTro.Filter_Components
 
             if (isDescription)
             {
-                cboSearchIn.Text = TelmeTro.Filter_Keyword_ByDescription;
+                cboSearchIn.Text = Res.Filter_Keyword_ByDescription;
             }
             else
             {
-                cboSearchIn.Text = TelmeTro.Filter_Keyword_ByTitle;
+                cboSearchIn.Text = Res.Filter_Keyword_ByTitle;
             }
 
             return true;
@@ -216,7 +216,7 @@ namespace TelmeTro.Filter_Components
         {
             // The result of loading is ignored, so this override always reports success.
             loadKeywordToControl(spQuery);
-            cboSearchIn.Text = TelmeTro.Filter_Keyword_ByAll;
+            cboSearchIn.Text = Res.Filter_Keyword_ByAll;
             return true;
         }
 
@@ -261,18 +261,18 @@ namespace TelmeTro.Filter_Components
             keywordText.ClearValues();
             // Resetting selects the title search, the same default loadPredicates uses when no
             // description predicate is found.
-            cboSearchIn.Text = TelmeTro.Filter_Keyword_ByTitle;
+            cboSearchIn.Text = Res.Filter_Keyword_ByTitle;
         }
 
 
         private void flowLayoutPanel2_Resize(object sender, System.EventArgs e)
         {
-            TelmeTro.Utilities.ResizeFlowChildren(sender as System.Windows.Forms.FlowLayoutPanel);
+            TelmeTro.Utils.ResizeFlowChildren(sender as System.Windows.Forms.FlowLayoutPanel);
         }
 
         private void flowLayoutPanel1_Resize(object sender, System.EventArgs e)
         {
-            TelmeTro.Utilities.ResizeFlowChildren(sender as System.Windows.Forms.FlowLayoutPanel);
+            TelmeTro.Utils.ResizeFlowChildren(sender as System.Windows.Forms.FlowLayoutPanel);
         }
 
         protected override void Dispose(bool disposing)
@@ -364,7 +364,7 @@ namespace TelmeTro.Filter_Components
             // 
             // keywordText
             // 
-            this.keywordText.Delimiter = TelmeTro.Utilities.KeyWordDelimiter.KeywordsInQuotes;
+            this.keywordText.Delimiter = TelmeTro.Utils.KeyWordDelimiter.KeywordsInQuotes;
             this.keywordText.Dock = System.Windows.Forms.DockStyle.Fill;
             this.keywordText.KeywordValues = ((System.Collections.Generic.List<string>)(resources.GetObject("keywordText.KeywordValues")));
             this.keywordText.Location = new System.Drawing.Point(51, 1);

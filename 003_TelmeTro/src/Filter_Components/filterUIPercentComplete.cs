@@ -1,8 +1,8 @@
 using Convert = System.Convert;
 using Logging = TelmeTro.Logging;
-using Utils = TelmeTro.Utilities;
-using SPUtils = TelmeTro.SharePointUtils;
-using UIMessaging = TelmeTro.MMUserInteraction;
+using Utils = TelmeTro.Utils;
+using SPUtils = TelmeTro.SPUtils;
+using UIMessaging = TelmeTro.UIMessaging;
 
 namespace TelmeTro.Filter_Components
 {
@@ -37,8 +37,8 @@ namespace TelmeTro.Filter_Components
 
         private void loadResources()
         {
-            chkFilterEnabled.Text = TelmeTro.Filter_PercentCompletePrefix;
-            lblAnd.Text = TelmeTro.Filter_Complete_RangeBetweenAnd;
+            chkFilterEnabled.Text = Res.Filter_PercentCompletePrefix;
+            lblAnd.Text = Res.Filter_Complete_RangeBetweenAnd;
         }
 
         protected override bool hasFilter()
@@ -89,7 +89,7 @@ namespace TelmeTro.Filter_Components
                 {
                     double SPMinPercentComplete = Convert.ToDouble(numRangeBottom.Value / 100);
                     string minString = DraraVan.Columns.Number.PercentCompleteToSPNumber(SPMinPercentComplete);
-                    pred = new DraraVan.Connectors.Predicate(baseColumn, DraraVan.Connectors.Predicate.Comparisons.GreaterThanOrEquals, minString);
+                    pred = new DraraVan.Connectors.Predicate(baseColumn, DraraVan.Connectors.Predicate.Comparisons.GreaterThanOrEqual, minString);
                     SPUtils.AddPredicate(spQuery, pred);
                 }
 
@@ -101,7 +101,7 @@ namespace TelmeTro.Filter_Components
                 {
                     double SPPercentComplete = Convert.ToDouble(numRangeTop.Value / 100);
                     string SPNumber = DraraVan.Columns.Number.PercentCompleteToSPNumber(SPPercentComplete);
-                    pred = new DraraVan.Connectors.Predicate(baseColumn, DraraVan.Connectors.Predicate.Comparisons.LessThanOrEquals, SPNumber);
+                    pred = new DraraVan.Connectors.Predicate(baseColumn, DraraVan.Connectors.Predicate.Comparisons.LessThanOrEqual, SPNumber);
                     SPUtils.AddPredicate(spQuery, pred);
 
                     //If the setting is to show nulls for zero, then we need to
@@ -142,12 +142,12 @@ namespace TelmeTro.Filter_Components
                         SetRangeBottom(rangeBottomValue);
                         SetRangeTop(rangeBottomValue);
                     }
-                    else if (predicates[0].Comparison == DraraVan.Connectors.Predicate.Comparisons.GreaterThanOrEquals)
+                    else if (predicates[0].Comparison == DraraVan.Connectors.Predicate.Comparisons.GreaterThanOrEqual)
                     {
                         SetRangeBottom(rangeBottomValue);
                         SetRangeTop(maxPercentComplete);
                     }
-                    else if (predicates[0].Comparison == DraraVan.Connectors.Predicate.Comparisons.LessThanOrEquals)
+                    else if (predicates[0].Comparison == DraraVan.Connectors.Predicate.Comparisons.LessThanOrEqual)
                     {
                         SetRangeBottom(minPercentComplete);
                         SetRangeTop(rangeBottomValue);

@@ -11,7 +11,7 @@ namespace TelmeTro.Filter_Components
         
         private List<Predicate.Comparisons> _availableComparisons;
 
-        private Predicate.Comparisons _defaultComparison = Predicate.Comparisons.IsEqual;
+        private Predicate.Comparisons _defaultComparison = Predicate.Comparisons.Equals;
         
         public filterUIText()
         {
@@ -34,10 +34,10 @@ namespace TelmeTro.Filter_Components
             if (availableComparisonsOverride == null)
             {
                 _availableComparisons = new List<Predicate.Comparisons>();
-                _availableComparisons.Add(Predicate.Comparisons.IsEqual);
-                _availableComparisons.Add(Predicate.Comparisons.Contains);
+                _availableComparisons.Add(Predicate.Comparisons.Equals);
+                _availableComparisons.Add(Predicate.Comparisons.Like);
                 _availableComparisons.Add(Predicate.Comparisons.DoesNotContain);
-                _availableComparisons.Add(Predicate.Comparisons.IsNotEqual);
+                _availableComparisons.Add(Predicate.Comparisons.NotEquals);
             }
             else
             {

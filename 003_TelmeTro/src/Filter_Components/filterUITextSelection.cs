@@ -13,7 +13,7 @@ namespace TelmeTro.Filter_Components
         private bool _getChoicesFromSharePoint = true;
         private bool _initialized = false;
         private Commands.SPChoicesRetriever _choicesRetriever;
-        private Predicate.Comparisons _comparison = Predicate.Comparisons.EQ;
+        private Predicate.Comparisons _comparison = Predicate.Comparisons.Equals;
         private bool _hasMultipleValues = false;
         /// <summary>
         /// Delimiter for multi-value fields; it is stored here and only read back through

@@ -16,7 +16,7 @@ namespace TelmeTro.Filter_Components
         /// <summary>
         /// Default is Contains, so typed text matches within the field rather than the whole value.
         /// </summary>
-        private Predicate.Comparisons _comparison = Predicate.Comparisons.Contains;
+        private Predicate.Comparisons _comparison = Predicate.Comparisons.Like;
         #endregion Field Members
 
         public filterUITextSimple()
@@ -58,7 +58,7 @@ namespace TelmeTro.Filter_Components
 
 			// The column comes from the set SharePoint field, not user choice; if none can be
 			// built, the filter adds nothing and logs instead.
-			DraraVan.Columns.BaseColumn bc = TelmeTro.Commands.SPUtils.GetBaseColumn(_sharePointField);
+			DraraVan.Columns.BaseColumn bc = TelmeTro.SPUtils.GetBaseColumn(_sharePointField);
 
 			if (bc != null)
 			{
@@ -66,7 +66,7 @@ namespace TelmeTro.Filter_Components
 
 				if (pred != null)
 				{
-					TelmeTro.Commands.SPUtils.AddPredicate(spQuery, pred);
+					TelmeTro.SPUtils.AddPredicate(spQuery, pred);
 				}
 			}
 			else

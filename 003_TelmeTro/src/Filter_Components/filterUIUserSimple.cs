@@ -49,7 +49,7 @@ namespace TelmeTro.Filter_Components
 
         protected override bool hasFilter()
         {
-            if (cboUser.Text == TelmeTro.FilterValue_Anyone)
+            if (cboUser.Text == Res.FilterValue_Anyone)
             {
                 return false;
             }
@@ -63,14 +63,14 @@ namespace TelmeTro.Filter_Components
             string selectedVal = cboUser.Text;
             // Anyone adds no predicate. Any other text, whether picked or typed, is matched with
             // IsEqual exactly as shown.
-            if (selectedVal == TelmeTro.FilterValue_Anyone)
+            if (selectedVal == Res.FilterValue_Anyone)
             {
                 return;
             }
 
             DraraVan.Columns.BaseColumn baseCol = SPUtils.GetBaseColumn(_sharePointField);
 
-            DraraVan.Connectors.Predicate p = new DraraVan.Connectors.Predicate(baseCol, DraraVan.Connectors.Predicate.Comparisons.IsEqual, selectedVal);
+            DraraVan.Connectors.Predicate p = new DraraVan.Connectors.Predicate(baseCol, DraraVan.Connectors.Predicate.Comparisons.Equals, selectedVal);
             SPUtils.AddPredicate(spQuery, p);
 
         }
@@ -88,7 +88,7 @@ namespace TelmeTro.Filter_Components
             catch (Exception ex)
             {
                 Logging.LogException(ex);
-                UIMessaging.ShowErrorMsg(Utils.StringFormat (TelmeTro.ErrMsg_UnableToLoadFilter, _sharePointField.ToString()));
+                UIMessaging.ShowErrorMsg(Utils.StringFormat (Res.ErrMsg_UnableToLoadFilter, _sharePointField.ToString()));
                 success = false;
             }
 
@@ -98,7 +98,7 @@ namespace TelmeTro.Filter_Components
         protected override void clearFilterUI()
         {
             // After clearing, hasFilter returns false.
-            cboUser.Text = TelmeTro.FilterValue_Anyone;
+            cboUser.Text = Res.FilterValue_Anyone;
         }
 
         private void populateUserList(string selection)

@@ -3,6 +3,7 @@ namespace TelmeTro.MMActivation
     using Elnerex.MindManager.Interop;
     using System;
     using System.Windows.Forms;
+    using Application = Elnerex.MindManager.Interop.Application;
 
     /// <summary>
     /// Lets a raw host window handle act as the owner of modal dialogs.
@@ -54,7 +55,7 @@ namespace TelmeTro.MMActivation
         {
             _mmApp = mmApp;
             _addinName = addinName;
-            _longAddInName = TelmeTro.Activation_CompanyName + " " + addinName;
+            _longAddInName = Res.Activation_CompanyName + " " + addinName;
             _installDateRegPath = installDateRegPath;
             _addInSettingsRegPath = addInSettingsRegPath;
             _addInLicensing = new AddInLicensing(_addInSettingsRegPath, _installDateRegPath, _mmApp, licenseType, purchaseUrl);

@@ -78,7 +78,7 @@ namespace TelmeTro.MMHelpers
             catch (Exception ex) 
             {
                 Logging.LogException(ex, "error initializing viewer add in.");
-                UIMessaging.ShowErrorMsg(Utils.StringFormat(TelmeTro.ErrMsg_Initialization, Utils.GetAppName(), ex.Message));
+                UIMessaging.ShowErrorMsg(Utils.StringFormat(Res.ErrMsg_Initialization, Utils.GetAppName(), ex.Message));
                 return false;
             }
         }

@@ -8,11 +8,8 @@ using DraraVan.Connectors;
 using TelmeTro.Data;
 using TelmeTro.MMHelpers;
 using System.Drawing;
-using TelmeTro.Grouping;
-using TelmeTro.SerializableTopicSync;
 using System.Xml.Serialization;
 using System.Windows.Forms;
-using TelmeTro.SerializableTopicSync.Models;
 using TelmeTro.Properties;
 // ==============================
 // namespace:  TelmeTro.MMHelpers
@@ -606,7 +603,7 @@ namespace TelmeTro.MMHelpers
                     ret = false;
                     if (silent == false)
                     {
-                        UIMessaging.ShowErrorMsg(TelmeTro.ErrMsg_NoValidSiteWithTopic);
+                        UIMessaging.ShowErrorMsg(Res.ErrMsg_NoValidSiteWithTopic);
                     }
                 }
                 else
@@ -619,7 +616,7 @@ namespace TelmeTro.MMHelpers
             {
                 // Exceptions show a message even when silent is true, and ret stays true in that
                 // case.
-                UIMessaging.ShowErrorMsg(Utils.StringFormat(TelmeTro.ErrMsg_CreatingSC, e.Message));
+                UIMessaging.ShowErrorMsg(Utils.StringFormat(Res.ErrMsg_CreatingSC, e.Message));
             }
             return ret;
 
@@ -767,7 +764,7 @@ namespace TelmeTro.MMHelpers
                     // Add this check to ensure that work package markers are in this category
                     if ((aGroup.Type == MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel))
                     {
-                        if (aGroup.Name == TelmeTro.Tag_Categories)
+                        if (aGroup.Name == Res.Tag_Categories)
                         {
                             usableGroup = true;
                         }
@@ -833,7 +830,7 @@ namespace TelmeTro.MMHelpers
             bool success = true;
             try
             {
-                if (SPUtils.GetListType(spList) == List.ListTypes.Library)
+                if (SPUtils.GetListType(spList) == List.ListTypes.Documents)
                 {
                     MMCustomProperties.SetCustomPropStrVal(aTopic, "SharePoint File Path", spItem.FileReference, true, false, true);
                     // Get the icon associated with the extension of the item and assign it
@@ -922,7 +919,7 @@ namespace TelmeTro.MMHelpers
         {
             if (wrapInTransaction)
             {
-                MMTopic.PerformTopicTransaction(aSPAITopic, new MMTopicUpdate.TopicCallback(disconnectFromSP), null, TelmeTro.UndoCaption_DisconnectFromSP);
+                MMTopic.PerformTopicTransaction(aSPAITopic, new MMTopicUpdate.TopicCallback(disconnectFromSP), null, Res.UndoCaption_DisconnectFromSP);
             }
             else
             {
@@ -951,7 +948,7 @@ namespace TelmeTro.MMHelpers
             MapMarkerGroup siteListMarkerGroup = null;
             // The final true argument to GetMapMarkerGroup is expected to create the group when it
             // is missing, because it is enumerated right away.
-            siteListMarkerGroup = MMUtils.GetMapMarkerGroup(map, TelmeTro.SiteListMarkerGroupName, true);
+            siteListMarkerGroup = MMUtils.GetMapMarkerGroup(map, Res.SiteListMarkerGroupName, true);
 
             // Check to see if a marker with this group allready exists
             bool markerExists = false;
@@ -978,7 +975,7 @@ namespace TelmeTro.MMHelpers
             // If this topic has business DATA, it is a SharePoint topic
             if (aTopic.BusinessTopic != null &&
                 aTopic.BusinessTopic.BusinessTypeVariationUri != null &&
-                aTopic.BusinessTopic.BusinessTypeVariationUri == TopicVariation.GetVariationUri(aTopic.BusinessTopic.BusinessTypeUri, TelmeTro.MMHelpers.MMUtils.SPMapPartVariation.Deleted))
+                aTopic.BusinessTopic.BusinessTypeVariationUri == TopicVariation.GetVariationUri(aTopic.BusinessTopic.BusinessTypeUri, TelmeTro.MMUtils.SPMapPartVariation.Deleted))
             {
                 return true;
             }
@@ -1042,7 +1039,7 @@ namespace TelmeTro.MMHelpers
                 {
                     string ListType = MMTopic.GetTopicAttrVal(aTopic, TopicAttrs.ListType);
                     List.ListTypes ListT = MMUtils.StringToListType(ListType);
-                    if (ListT == List.ListTypes.Event || ListT == List.ListTypes.Task)
+                    if (ListT == List.ListTypes.Calendar || ListT == List.ListTypes.Tasks)
                     {
                         isBidirectional = true;
                     }
@@ -1120,16 +1117,16 @@ namespace TelmeTro.MMHelpers
         }
         public static bool IsSiteTopic(Topic aTopic)
         {
-            return (Grouping.GroupingManager.GetGroupingType(aTopic) == Grouping.GroupingType.Site ||
-                Grouping.GroupingManager.GetGroupingType(aTopic) == Grouping.GroupingType.SiteTree);
+            return (GroupingManager.GetGroupingType(aTopic) == Grouping.GroupingType.Site ||
+                GroupingManager.GetGroupingType(aTopic) == Grouping.GroupingType.SiteTree);
         }
         public static bool IsListTopic(Topic aTopic)
         {
-            return Grouping.GroupingManager.GetGroupingType(aTopic) == Grouping.GroupingType.List;
+            return GroupingManager.GetGroupingType(aTopic) == Grouping.GroupingType.List;
         }        
         public static bool IsServerTopic(Topic aTopic)
         {
-            return Grouping.GroupingManager.GetGroupingType(aTopic) == Grouping.GroupingType.Server;
+            return GroupingManager.GetGroupingType(aTopic) == Grouping.GroupingType.Server;
         }
         public static bool IsFolderTopic(Topic aTopic)
         {

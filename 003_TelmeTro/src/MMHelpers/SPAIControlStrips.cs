@@ -2,11 +2,10 @@ using System;
 using System.Drawing;
 using Elnerex.MindManager.Interop;
 using System.IO;
-using TelmeTro.Forms;
 using System.Drawing.Imaging;
 
 using System.Windows.Forms;
-using TelmeTro.MMServices;
+using Application = Elnerex.MindManager.Interop.Application;
 using TelmeTro.MMHelpers;
 
 namespace TelmeTro.MMHelpers
@@ -69,7 +68,7 @@ namespace TelmeTro.MMHelpers
             Logging.Log("Setting control strip friendly name.");
             // Runs after registration; if registration threw, this line is never reached and
             // Connect fails.
-            _spControlStripType.FriendlyName = TelmeTro.ControlStripIcon_ToolTip;
+            _spControlStripType.FriendlyName = Res.ControlStripIcon_ToolTip;
      
         }
         
@@ -199,7 +198,7 @@ namespace TelmeTro.MMHelpers
                     if (!File.Exists(imagePathIcon))
                     {
                         Logging.Log("icon path not found!");
-                        error = Utils.StringFormat(TelmeTro.ErrMsg_CantFindControlStipIcon, imagePathIcon);
+                        error = Utils.StringFormat(Res.ErrMsg_CantFindControlStipIcon, imagePathIcon);
                         success = false;
                     }
                     else

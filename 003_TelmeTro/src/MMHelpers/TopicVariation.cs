@@ -300,7 +300,7 @@ namespace TelmeTro.MMHelpers
                         // Blank Busy text falls back to the default refresh message.
                         if (Utils.IsBlank(variationText))
                         {
-                            variationText = TelmeTro.ActivityText_RefreshText;
+                            variationText = Res.ActivityText_RefreshText;
                         }
 
                         setTopicVariationText(aTopic, variationText, force);

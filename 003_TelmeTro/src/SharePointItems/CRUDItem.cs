@@ -4,14 +4,10 @@ using System.Linq;
 using TelmeTro.ErrorsAndReporting;
 using TelmeTro.Commands;
 using DraraVan;
-using TelmeTro.Commands.SyncCommands;
 using System.Windows;
-using MatterServer.ProjectWise;
 using DraraVan.Data;
 using DraraVan.Columns;
 using DraraVan.Utilities;
-using TelmeTro.Extensibility;
-using MatterServer.Data;
 
 namespace TelmeTro.SharePointItems
 {
@@ -116,7 +112,7 @@ namespace TelmeTro.SharePointItems
             {
                 // Any failure while reaching the site or starting the retrieval is shown to the
                 // user, not passed up to the caller.
-                UIMessaging.ShowErrorMsg(TelmeTro.ErrMsg_ReadingSPLists + "  " + ex.Message);
+                UIMessaging.ShowErrorMsg(Res.ErrMsg_ReadingSPLists + "  " + ex.Message);
                 if (_spListRetriever != null)
                     _spListRetriever.Dispose();
             }
@@ -152,12 +148,12 @@ namespace TelmeTro.SharePointItems
                 else
                 {
                     if (!_spListRetriever.Cancelled)
-                        UIMessaging.ShowErrorMsg(TelmeTro.ErrMsg_ReadingSPLists);
+                        UIMessaging.ShowErrorMsg(Res.ErrMsg_ReadingSPLists);
                 }
             }
             catch (Exception exception)
             {
-                UIMessaging.ShowErrorMsg(TelmeTro.ErrMsg_ReadingSPLists + "  " + exception.Message);
+                UIMessaging.ShowErrorMsg(Res.ErrMsg_ReadingSPLists + "  " + exception.Message);
             }
             finally
             {
@@ -189,7 +185,7 @@ namespace TelmeTro.SharePointItems
             }
             catch (Exception exception)
             {
-                UIMessaging.ShowErrorMsg(TelmeTro.ErrMsg_ReadingSPLists + "  " + exception.Message);
+                UIMessaging.ShowErrorMsg(Res.ErrMsg_ReadingSPLists + "  " + exception.Message);
             }
         }
 
@@ -217,7 +213,7 @@ namespace TelmeTro.SharePointItems
                     // ignored.
                     switch (listType)
                     { 
-                        case DraraVan.Connectors.List.ListTypes.Task: 
+                        case DraraVan.Connectors.List.ListTypes.Tasks: 
                             item = new TaskData(receivedItem);
                             itemUpdated = false;
                             // The keys must match "Priority" and "PercentComplete" as written. Any

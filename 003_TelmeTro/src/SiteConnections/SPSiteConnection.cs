@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using Elnerex.MindManager.Interop;
-using TelmeTro.Attributes;
 using System.Windows.Forms;
 using DraraVan.Connectors;
 using DraraVan.Utilities;
@@ -209,7 +208,7 @@ namespace TelmeTro.SiteConnections
 			}
 			catch (System.Exception ex)
 			{
-				UIMessaging.ShowEx(ex, TelmeTro.ErrMsg_AuthenticatingSite);
+				UIMessaging.ShowEx(ex, Res.ErrMsg_AuthenticatingSite);
 				// If the exception is thrown before the synchronizer exists, _siteSync is still
 				// null or still refers to an earlier instance.
 				_siteSync.Dispose();
@@ -247,11 +246,11 @@ namespace TelmeTro.SiteConnections
 			String display = "";
 
 			if (Utils.IsDateNull(this.LastSuccessfulConnection)) {
-				display = TelmeTro.ConnectionStatus_NotAuthenticated;
+				display = Res.ConnectionStatus_NotAuthenticated;
 			}
 			else {
 				if (includePrefix)
-					display = TelmeTro.Wiz_SelectMultipleSites_SCLastConnectionHeader + ": ";
+					display = Res.Wiz_SelectMultipleSites_SCLastConnectionHeader + ": ";
 				display += this.LastSuccessfulConnection.ToShortDateString() + @" " + this.LastSuccessfulConnection.ToShortTimeString();
 			}
 			return display;
@@ -326,7 +325,7 @@ namespace TelmeTro.SiteConnections
 			if (IsAuthenticated)
 			{
 				if (aResList != null)
-					aResList.LoadStatus = TelmeTro.Resources_LoadingFromSharePoint;
+					aResList.LoadStatus = Res.Resources_LoadingFromSharePoint;
 
 				Site aSite = SPUtils.GetGALVOMEXSite(TelmeTro.ErrorsAndReporting.GALVOMEXLogReporter.SubReporter, this._siteURL);
 				aSite.GetMembersCompleted += _spSite_GetMembersFinishedHandler;
@@ -337,7 +336,7 @@ namespace TelmeTro.SiteConnections
 			else
 			{
 				if (aResList != null)
-					aResList.LoadStatus = TelmeTro.Resources_LoadingFromSharePointDueToAuthentication;
+					aResList.LoadStatus = Res.Resources_LoadingFromSharePointDueToAuthentication;
 			}
 			aResList = null;
 			aCustResMgr = null;
@@ -369,7 +368,7 @@ namespace TelmeTro.SiteConnections
 			if (aCustResMgr.IsResourceListRegistered(resListName))
 			{
 				aResList = aCustResMgr.GetResourceList(resListName);
-				aResList.LoadStatus = TelmeTro.Resources_LoadedFromSharePoint;
+				aResList.LoadStatus = Res.Resources_LoadedFromSharePoint;
 
 				#region Add resources that are in the response
 				//Fill a set to keep track of existing entries
@@ -410,7 +409,7 @@ namespace TelmeTro.SiteConnections
 				}
 				#endregion
 
-				aResList.LoadStatus = TelmeTro.Resources_Ready;
+				aResList.LoadStatus = Res.Resources_Ready;
 				aResList = null;
 			}
 			aCustResMgr = null;

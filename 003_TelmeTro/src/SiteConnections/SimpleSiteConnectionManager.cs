@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Windows.Forms;
-using TelmeTro.Attributes;
 using TelmeTro.Commands;
 using TelmeTro.ErrorsAndReporting;
 using Elnerex.MindManager.Interop;
@@ -29,11 +28,11 @@ namespace TelmeTro.SiteConnections
 
 		private void loadResources()
 		{
-			this.btnEditSiteConnection.Text = TelmeTro.SiteConnections_Edit;
-			this.listView1.Columns[0].Text = TelmeTro.SiteConnections_HeaderName;
-			this.listView1.Columns[1].Text = TelmeTro.SiteConnections_HeaderUrl;
-			this.btnAddSiteConnection.Text = TelmeTro.SiteConnections_Add;
-			this.btnRemoveSiteConnection.Text = TelmeTro.SiteConnections_Delete;
+			this.btnEditSiteConnection.Text = Res.SiteConnections_Edit;
+			this.listView1.Columns[0].Text = Res.SiteConnections_HeaderName;
+			this.listView1.Columns[1].Text = Res.SiteConnections_HeaderUrl;
+			this.btnAddSiteConnection.Text = Res.SiteConnections_Add;
+			this.btnRemoveSiteConnection.Text = Res.SiteConnections_Delete;
 		}
 
 
@@ -61,7 +60,7 @@ namespace TelmeTro.SiteConnections
 			}
 			catch (Exception ex)
 			{
-				ErrorHandling.HandleException(ex, Utils.StringFormat(TelmeTro.ErrMsg_Initialization, TelmeTro.General_SiteConnections), true);
+				ErrorHandling.HandleException(ex, Utils.StringFormat(Res.ErrMsg_Initialization, Res.General_SiteConnections), true);
 			}
 			finally
 			{
@@ -95,7 +94,7 @@ namespace TelmeTro.SiteConnections
 			}
 			catch (System.Exception ex)
 			{
-				ErrorHandling.HandleException(ex, Utils.StringFormat(TelmeTro.ErrMsg_CreatingSC, ex.Message), true);
+				ErrorHandling.HandleException(ex, Utils.StringFormat(Res.ErrMsg_CreatingSC, ex.Message), true);
 			}
 			finally
 			{
@@ -133,7 +132,7 @@ namespace TelmeTro.SiteConnections
 			}
 			catch (System.Exception ex)
 			{
-				ErrorHandling.HandleException(ex, Utils.StringFormat(TelmeTro.ErrMsg_CreatingSC, ex.Message), true);
+				ErrorHandling.HandleException(ex, Utils.StringFormat(Res.ErrMsg_CreatingSC, ex.Message), true);
 			}
 			finally
 			{
@@ -207,7 +206,7 @@ namespace TelmeTro.SiteConnections
 
 			if (!silent)
 			{
-				result = MessageBox.Show(TelmeTro.Msg_RemoveSC, Utils.GetAppName(), MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation);
+				result = MessageBox.Show(Res.Msg_RemoveSC, Utils.GetAppName(), MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation);
 			}
 			if (result == DialogResult.Yes)
 			{
@@ -236,14 +235,14 @@ namespace TelmeTro.SiteConnections
 			ListViewItem ownerItem = Utils.GetSelectedListViewItem(listView1);
 			if (ownerItem == null)
 			{
-				UIMessaging.ShowMsg(TelmeTro.Msg_SelectSC, "", Utils.GetAppName(), MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+				UIMessaging.ShowMsg(Res.Msg_SelectSC, "", Utils.GetAppName(), MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 				return;
 			}
 
 			DialogResult result = DialogResult.Yes;
 			if (!silent)
 			{
-				result = MessageBox.Show(TelmeTro.Msg_RemoveSC, Utils.GetAppName(), MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation);
+				result = MessageBox.Show(Res.Msg_RemoveSC, Utils.GetAppName(), MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation);
 			}
 			if (result == DialogResult.Yes)
 			{
@@ -264,7 +263,7 @@ namespace TelmeTro.SiteConnections
 			ListViewItem item = Utils.GetSelectedListViewItem(listView1);
 			if (item == null)
 			{
-				UIMessaging.ShowMsg(TelmeTro.Msg_SelectSC, "", Utils.GetAppName(), MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+				UIMessaging.ShowMsg(Res.Msg_SelectSC, "", Utils.GetAppName(), MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
 				return;
 			}
 			editSiteConnection(item.Tag.ToString());
@@ -316,10 +315,10 @@ namespace TelmeTro.SiteConnections
 			try
 			{
 				Boolean completeSuccess = false;
-				openFileDialog1.Title = TelmeTro.SCImportDialog_Caption;
+				openFileDialog1.Title = Res.SCImportDialog_Caption;
 				openFileDialog1.CheckFileExists = true;
 				openFileDialog1.CheckPathExists = true;
-				openFileDialog1.Filter = TelmeTro.SCFileDialogFilter + " (*.xml)|*.xml";
+				openFileDialog1.Filter = Res.SCFileDialogFilter + " (*.xml)|*.xml";
 				openFileDialog1.DefaultExt = "xml";
 				openFileDialog1.FileName = "";
 
@@ -336,7 +335,7 @@ namespace TelmeTro.SiteConnections
 			}
 			catch (Exception ex)
 			{
-				string errMsg = Utils.StringFormat(TelmeTro.ErrMsg_ImportingSCs, ex.Message);
+				string errMsg = Utils.StringFormat(Res.ErrMsg_ImportingSCs, ex.Message);
 				Logging.LogError(errMsg);
 				UIMessaging.ShowErrorMsg(errMsg);
 			}
@@ -350,13 +349,13 @@ namespace TelmeTro.SiteConnections
 				// written.
 				if ((_siteConnections == null) || (_siteConnections.Items.Count == 0))
 				{
-					UIMessaging.ShowMsg(TelmeTro.Msg_NoSiteConnectionsToShare, this);
+					UIMessaging.ShowMsg(Res.Msg_NoSiteConnectionsToShare, this);
 					return;
 				}
 
-				this.saveFileDialog1.Title = TelmeTro.SCExportDialog_Caption;
+				this.saveFileDialog1.Title = Res.SCExportDialog_Caption;
 				this.saveFileDialog1.AddExtension = true;
-				this.saveFileDialog1.Filter = TelmeTro.SCFileDialogFilter + " (*.xml)|*.xml";
+				this.saveFileDialog1.Filter = Res.SCFileDialogFilter + " (*.xml)|*.xml";
 				this.saveFileDialog1.FilterIndex = 0;
 				this.saveFileDialog1.DefaultExt = "xml";
 				this.saveFileDialog1.FileName = "SiteConnections.xml";
@@ -378,7 +377,7 @@ namespace TelmeTro.SiteConnections
 			}
 			catch (Exception ex)
 			{
-				String errMsg = Utils.StringFormat(TelmeTro.ErrMsg_SharingSCs, ex.Message);
+				String errMsg = Utils.StringFormat(Res.ErrMsg_SharingSCs, ex.Message);
 				Logging.LogError(errMsg);
 				UIMessaging.ShowErrorMsg(errMsg);
 			}

@@ -97,8 +97,8 @@ namespace TelmeTro.UI_Components
         /// Display texts of the two extra entries; selection and the Is... properties match on
         /// these strings.
         /// </summary>
-        public readonly string AllDateValue = TelmeTro.FilterValue_AnyTime;
-        public readonly string RangeComparison = TelmeTro.ComparisonChooseRange;
+        public readonly string AllDateValue = Res.FilterValue_AnyTime;
+        public readonly string RangeComparison = Res.ComparisonChooseRange;
 
         private List<Predicate.Comparisons> _availableComparisons = new List<Predicate.Comparisons>();
         private Predicate.Comparisons _selectedComparison;

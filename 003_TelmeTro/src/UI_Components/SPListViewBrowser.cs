@@ -8,7 +8,6 @@ using TelmeTro.SiteConnections;
 using System.ComponentModel;
 using TelmeTro.Commands;
 using TelmeTro.ErrorsAndReporting;
-using RaldaRex;
 
 namespace TelmeTro.UI_Components
 {
@@ -20,7 +19,7 @@ namespace TelmeTro.UI_Components
         SPSiteConnections _siteConnections;
         Data.SPSiteListView _siteListView = new Data.SPSiteListView();
         DraraVan.Connectors.List _selectedList = null;
-        DraraVan.Connectors.List.ListTypes _listType = DraraVan.Connectors.List.ListTypes.UnknownList;
+        DraraVan.Connectors.List.ListTypes _listType = DraraVan.Connectors.List.ListTypes.Unknown;
         DraraVan.Connectors.Site _site = null;
         ISPCommand _listsRetriever = null;
         ISPCommand _viewRetriever = null;
@@ -35,9 +34,9 @@ namespace TelmeTro.UI_Components
 
         private void loadResources()
         {
-            lblListPrompt.Text = TelmeTro.SPListViewBrowser_Prompt;
-            lblSPViewPrompt.Text = TelmeTro.SPListViewBrowser_ChooseView;
-            lblPrompt.Text = TelmeTro.SPListViewBrowser_ChooseSite;
+            lblListPrompt.Text = Res.SPListViewBrowser_Prompt;
+            lblSPViewPrompt.Text = Res.SPListViewBrowser_ChooseView;
+            lblPrompt.Text = Res.SPListViewBrowser_ChooseSite;
         }
 
         /// <summary>
@@ -637,7 +636,7 @@ namespace TelmeTro.UI_Components
         private bool isCorrectListType(DraraVan.Connectors.List lst)
         {
             // UnknownList means no filtering, so every list on the site is shown.
-            if (_listType == List.ListTypes.UnknownList)
+            if (_listType == List.ListTypes.Unknown)
             {
                 return true;
             }

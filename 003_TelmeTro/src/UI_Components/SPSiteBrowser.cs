@@ -533,7 +533,7 @@ namespace TelmeTro.UI_Components {
             // Guard so that calling this again never adds a second placeholder.
             if (parentNode.Nodes[PlaceHolderNodeKey] == null)
             {
-				parentNode.Nodes.Add(PlaceHolderNodeKey, TelmeTro.ActivityText_RetrievingSubsites);
+				parentNode.Nodes.Add(PlaceHolderNodeKey, Res.ActivityText_RetrievingSubsites);
             }
 		}
 
@@ -563,8 +563,8 @@ namespace TelmeTro.UI_Components {
 					}
 				}
 			} catch(Exception ex) {
-				Logging.LogException(ex, TelmeTro.ErrMsg_RetrievingSubsites);
-				UIMessaging.ShowErrorMsg(TelmeTro.ErrMsg_RetrievingSubsites);
+				Logging.LogException(ex, Res.ErrMsg_RetrievingSubsites);
+				UIMessaging.ShowErrorMsg(Res.ErrMsg_RetrievingSubsites);
 				// parentNode is not null here, since it is only used after the null check in the
 				// try block.
 				parentNode.Collapse();
@@ -652,7 +652,7 @@ namespace TelmeTro.UI_Components {
 		private bool IsPlaceHolderNode(TreeNode aNode) {
 			// Placeholders are found by their display text, so a real site whose display name
 			// matches this text would be treated as a placeholder.
-			return aNode.Text.Equals(TelmeTro.ActivityText_RetrievingSubsites);
+			return aNode.Text.Equals(Res.ActivityText_RetrievingSubsites);
 		}
 
 		/// <summary>

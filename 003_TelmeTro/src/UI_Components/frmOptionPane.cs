@@ -102,7 +102,7 @@ namespace TelmeTro.UI_Components
                 // open mode actually changes.
                 if (Settings.Default.DefaultItemURLIsEdit != rbtnOpenItemInEditMode.Checked)
                 {
-                    UIMessaging.ShowMsg(TelmeTro.Options_ChangeOpenSettingWarning);
+                    UIMessaging.ShowMsg(Res.Options_ChangeOpenSettingWarning);
                 }
                 Settings.Default.DefaultItemURLIsEdit = rbtnOpenItemInEditMode.Checked;
                 Settings.Default.CollapseNewMapParts = rbtnCollapseTopic.Checked;
@@ -145,7 +145,7 @@ namespace TelmeTro.UI_Components
             }
             catch (Exception e)
             {
-                ErrorHandling.HandleException(e, Utils.StringFormat(TelmeTro.ErrMsg_SubmitOptions, Utils.GetAppName(), e.Message), true);
+                ErrorHandling.HandleException(e, Utils.StringFormat(Res.ErrMsg_SubmitOptions, Utils.GetAppName(), e.Message), true);
             }
         }
 
@@ -160,19 +160,19 @@ namespace TelmeTro.UI_Components
 
         private void loadResources()
         {
-            label3.Text = TelmeTro.OptionPane_SharePointSites;
-            label1.Text = TelmeTro.OptionPane_OpenModePrompt;
-            label2.Text = TelmeTro.OptionPane_DisplayOptionPrompt;
-            rbtnCollapseTopic.Text = TelmeTro.OptionPane_DisplayOptionCollapsed;
-            rbtnExpandTopic.Text = TelmeTro.OptionPane_DisplayOptionExpanded;
-            rbtnOpenItemInViewMode.Text = TelmeTro.OptionPane_OpenModeView;
-            rbtnOpenItemInEditMode.Text = TelmeTro.OptionPane_OpenModeEdit;
-            btnShareSiteConnections.Text = TelmeTro.OptionPane_ShareSites;
-            btnImportSiteConnections.Text = TelmeTro.OptionPane_ImportSites;
-            chkEnablePeriodic.Text = TelmeTro.OptionPane_EnablePeriodicRefresh;
-            chkRefreshOnOpen.Text = TelmeTro.OptionPane_RefreshOnOpen;
-            lblPeriodicInterval.Text = TelmeTro.OptionPane_RefreshInterval;
-            chkUpdateOnBrowserClose.Text = TelmeTro.OptionPane_UpdateOnBrowserClose;
+            label3.Text = Res.OptionPane_SharePointSites;
+            label1.Text = Res.OptionPane_OpenModePrompt;
+            label2.Text = Res.OptionPane_DisplayOptionPrompt;
+            rbtnCollapseTopic.Text = Res.OptionPane_DisplayOptionCollapsed;
+            rbtnExpandTopic.Text = Res.OptionPane_DisplayOptionExpanded;
+            rbtnOpenItemInViewMode.Text = Res.OptionPane_OpenModeView;
+            rbtnOpenItemInEditMode.Text = Res.OptionPane_OpenModeEdit;
+            btnShareSiteConnections.Text = Res.OptionPane_ShareSites;
+            btnImportSiteConnections.Text = Res.OptionPane_ImportSites;
+            chkEnablePeriodic.Text = Res.OptionPane_EnablePeriodicRefresh;
+            chkRefreshOnOpen.Text = Res.OptionPane_RefreshOnOpen;
+            lblPeriodicInterval.Text = Res.OptionPane_RefreshInterval;
+            chkUpdateOnBrowserClose.Text = Res.OptionPane_UpdateOnBrowserClose;
         }
 
         private void updatePeriodicFields()
@@ -220,7 +220,7 @@ namespace TelmeTro.UI_Components
             catch (Exception ex)
             {
                 Logging.LogException(ex);
-                UIMessaging.ShowErrorMsg(Utils.StringFormat(TelmeTro.ErrMsg_SharingSCs, ex.Message));
+                UIMessaging.ShowErrorMsg(Utils.StringFormat(Res.ErrMsg_SharingSCs, ex.Message));
             }
         }
 
@@ -232,7 +232,7 @@ namespace TelmeTro.UI_Components
             }
             catch (Exception ex)
             {
-                string errMsg = Utils.StringFormat(TelmeTro.ErrMsg_ImportingSCs, ex.Message);
+                string errMsg = Utils.StringFormat(Res.ErrMsg_ImportingSCs, ex.Message);
                 Logging.LogError(errMsg);
                 UIMessaging.ShowErrorMsg(errMsg);
             }

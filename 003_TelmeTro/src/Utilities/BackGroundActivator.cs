@@ -1,5 +1,4 @@
 using System;
-using SPAtlas;
 using TelmeTro.MMActivation;
 
 namespace TelmeTro.Utilities
@@ -74,7 +73,7 @@ namespace TelmeTro.Utilities
                     Utils.GetAppName(),
                     _activationRegPath1 + _activationRegPath2 + _activationRegPath3,
                     _addInSettingsRegPath,
-                    TelmeTro.AddInPurchaseUrl);
+                    Res.AddInPurchaseUrl);
 
                 // informs SPAI of  valid license key, but not SPAI activation id.
                 _hasLicenseKey = addInActivation.HasValidLicenseKey(); 
@@ -84,7 +83,7 @@ namespace TelmeTro.Utilities
                 Logging.LogException(ex, "Error checking activation status.");
                 // The error message has the app name and the exception text; a failed check also
                 // leaves IsEnabled false.
-                UIMessaging.ShowErrorMsg(Utils.StringFormat(TelmeTro.ErrMsg_CheckingActivation,Utils.GetAppName(), ex.Message));
+                UIMessaging.ShowErrorMsg(Utils.StringFormat(Res.ErrMsg_CheckingActivation,Utils.GetAppName(), ex.Message));
             }
         }
 
@@ -103,7 +102,7 @@ namespace TelmeTro.Utilities
                     Utils.GetAppName(),
                     _activationRegPath1 + _activationRegPath2 + _activationRegPath3,
                     _addInSettingsRegPath,
-                    TelmeTro.AddInPurchaseUrl);
+                    Res.AddInPurchaseUrl);
                 // Passes false to CheckStatus; per the summary above, this check needs no internet
                 // connection.
                 _isEnabled = addInActivation.CheckStatus(false);
@@ -117,7 +116,7 @@ namespace TelmeTro.Utilities
             catch (Exception ex)
             {
                 Logging.LogException(ex, "Error checking activation status.");
-                UIMessaging.ShowErrorMsg(Utils.StringFormat(TelmeTro.ErrMsg_CheckingActivation, Utils.GetAppName(), ex.Message));
+                UIMessaging.ShowErrorMsg(Utils.StringFormat(Res.ErrMsg_CheckingActivation, Utils.GetAppName(), ex.Message));
             }
         }
     }

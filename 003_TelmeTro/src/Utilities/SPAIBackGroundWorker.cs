@@ -28,7 +28,7 @@ namespace TelmeTro.Utilities {
                 _bgWorker.RunWorkerCompleted += new RunWorkerCompletedEventHandler(__bgWorker_RunWorkerCompleted);
             }
 
-            _errorMessage = TelmeTro.ErrMsg_Initialization;
+            _errorMessage = Res.ErrMsg_Initialization;
         }
 
         #endregion

@@ -54,7 +54,7 @@ namespace TelmeTro.Utilities
                 // imported; connections added before it remain. The user is shown the error
                 // message.
                 Logging.LogException(ex, $"Error reading MOSS sites.  Last attempted site url = {url}");
-                UIMessaging.ShowErrorMsg($"{TelmeTro.ErrMsg_ReadingMOSSSites}  {ex.Message}");
+                UIMessaging.ShowErrorMsg($"{Res.ErrMsg_ReadingMOSSSites}  {ex.Message}");
             }
         }
 	}

@@ -3,24 +3,12 @@ namespace TelmeTro.Wizards
 	using System;
 	using System.Drawing;
 	using System.Windows.Forms;
-	using Outlook = MetaPage.MetaPageClient.Outlook;
 	using DraraVan;
 	using DraraVan.Connectors;
-	using DraraVan.MSAccess;
-	using DraraVan.SQLServer;
-	using DraraVan.OleDB;
-	using DraraVan.ODBC;
-	using DraraVan.Salesforce;
-	using DraraVan.SiebelCC;
-	using DraraVan.Exchange;
-	using DraraVan.CommXMLInterface;
-	using MetaPage.MetaPageClient;
-	using MetaPage.MetaPageClient.Graphics;
 	using TelmeTro.Data;
 	using TelmeTro.Properties;
 	using TelmeTro.Wizards.StageManagers;
 	using TelmeTro.Wizards.Stages;
-	using Mm8Browser;
 	
 	using Extensibility;
 
@@ -124,7 +112,7 @@ namespace TelmeTro.Wizards
 				rc = false;
 				// Any failure is reported here and turned into a false return instead of escaping
 				// to the caller.
-				ErrorHandling.HandleException(ex, Utils.StringFormat(TelmeTro.ErrMsg_Initialization, "SharePoint Map Part", ex.Message), true);
+				ErrorHandling.HandleException(ex, Utils.StringFormat(Res.ErrMsg_Initialization, "SharePoint Map Part", ex.Message), true);
 			}
 			return rc;
 		}
@@ -169,19 +157,19 @@ namespace TelmeTro.Wizards
 				// filled with an empty string.
 				switch (syncDefWizard.MapPartDefinition.SyncDefType)
 				{
-					case SyncDefinitionType.MyCalendar: syncDefName = TelmeTro.MapPartName_Calendar; break;
-					case SyncDefinitionType.MyTasks: syncDefName = TelmeTro.MapPartName_Tasks; break;
-					case SyncDefinitionType.Issues: syncDefName = TelmeTro.MapPartName_Issues; break;
-					case SyncDefinitionType.SharePointDocuments: syncDefName = TelmeTro.MapPartName_SPDocuments; break;
-					case SyncDefinitionType.SharePointList: syncDefName = TelmeTro.MapPartName_SPList; break;
-                    case SyncDefinitionType.SharePointCustomList: syncDefName = TelmeTro.MapPartName_SPCustomList; break;
-					case SyncDefinitionType.SharePointSearch: syncDefName = TelmeTro.MapPartName_SPSearch; break;
-					case SyncDefinitionType.SiteExplorer: syncDefName = TelmeTro.MapPartName_SiteExplorer; break;
-					case SyncDefinitionType.Images: syncDefName = TelmeTro.MapPartName_Images; break;
-					case SyncDefinitionType.ImportResources: syncDefName = TelmeTro.MapPartName_ImportResources; break;
-					case SyncDefinitionType.ImportCategories: syncDefName = TelmeTro.MapPartName_ImportCategories; break;
+					case SyncDefinitionType.MyCalendar: syncDefName = Res.MapPartName_Calendar; break;
+					case SyncDefinitionType.MyTasks: syncDefName = Res.MapPartName_Tasks; break;
+					case SyncDefinitionType.Issues: syncDefName = Res.MapPartName_Issues; break;
+					case SyncDefinitionType.SharePointDocuments: syncDefName = Res.MapPartName_SPDocuments; break;
+					case SyncDefinitionType.SharePointList: syncDefName = Res.MapPartName_SPList; break;
+                    case SyncDefinitionType.SharePointCustomList: syncDefName = Res.MapPartName_SPCustomList; break;
+					case SyncDefinitionType.SharePointSearch: syncDefName = Res.MapPartName_SPSearch; break;
+					case SyncDefinitionType.SiteExplorer: syncDefName = Res.MapPartName_SiteExplorer; break;
+					case SyncDefinitionType.Images: syncDefName = Res.MapPartName_Images; break;
+					case SyncDefinitionType.ImportResources: syncDefName = Res.MapPartName_ImportResources; break;
+					case SyncDefinitionType.ImportCategories: syncDefName = Res.MapPartName_ImportCategories; break;
 				}
-				text = Utils.StringFormat(TelmeTro.Wiz_CaptionFormat, syncDefName);
+				text = Utils.StringFormat(Res.Wiz_CaptionFormat, syncDefName);
 			}
 			this.Text = text;
 		}

@@ -32,10 +32,10 @@ public partial class Navigator : UserControl
     
   private void loadResources()
   {
-    btnNext.Text = TelmeTro.Wiz_Next;
-    btnPrevious.Text = TelmeTro.Wiz_Previous;
-    btnFinish.Text = TelmeTro.Wiz_Finish;
-    btnCancel.Text = TelmeTro.Wiz_Cancel;
+    btnNext.Text = Res.Wiz_Next;
+    btnPrevious.Text = Res.Wiz_Previous;
+    btnFinish.Text = Res.Wiz_Finish;
+    btnCancel.Text = Res.Wiz_Cancel;
     panel1.BackColor = System.Drawing.Color.FromArgb(153, 180, 209);
   }
   #endregion
@@ -78,7 +78,7 @@ public partial class Navigator : UserControl
     }
     catch (Exception ex)
     {
-      ErrorHandling.HandleException(ex, Utils.StringFormat(TelmeTro.ErrMsg_Initialization, "Wizard Navigator.", ex.Message), true);
+      ErrorHandling.HandleException(ex, Utils.StringFormat(Res.ErrMsg_Initialization, "Wizard Navigator.", ex.Message), true);
       rtn = false;
     }
 

@@ -5,7 +5,7 @@ using DraraVan.Connectors;
 using TelmeTro.Data;
 using TelmeTro.Wizards.Stages;
 using DraraVan;
-using Mm8Browser;
+using Columns = DraraVan.Columns;
 using Elnerex.MindManager.Interop;
 
 namespace TelmeTro.Wizards.StageManagers

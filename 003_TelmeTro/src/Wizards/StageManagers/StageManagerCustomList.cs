@@ -3,7 +3,6 @@ using System.Windows.Forms;
 using DraraVan.Connectors;
 using TelmeTro.Data;
 using TelmeTro.Wizards.Stages;
-using TelmeTro.Wizards.UIControls;
 using DraraVan;
 
 namespace TelmeTro.Wizards.StageManagers

@@ -1,6 +1,5 @@
 using DraraVan.Connectors;
 using TelmeTro.Wizards.Stages;
-using DraraVan.ConnectorSharePoint;
 
 namespace TelmeTro.Wizards.StageManagers
 {

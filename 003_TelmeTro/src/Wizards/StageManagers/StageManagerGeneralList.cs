@@ -1,7 +1,6 @@
 using DraraVan.Connectors;
 using TelmeTro.Wizards.Stages;
 using TelmeTro.Data;
-using DraraVan.ConnectorSharePoint;
 
 namespace TelmeTro.Wizards.StageManagers
 {
@@ -79,7 +78,7 @@ namespace TelmeTro.Wizards.StageManagers
                 {
                     // Only the first type is read; multi-select is turned off on this stage, so
                     // the list holds a single entry.
-                    _stageDefineFilter.FilterObjectType = (SPObjectType)_syncDefinition.ObjectTypes[0];
+                    _stageDefineFilter.FilterObjectType = (DraraVan.Connectors.List.ListTypes)_syncDefinition.ObjectTypes[0];
                 }
 
 

@@ -3,7 +3,6 @@ using TelmeTro.Wizards.Stages;
 using DraraVan.Connectors;
 using DraraVan;
 using System.Windows.Forms;
-using TelmeTro.Exports;
 
 namespace TelmeTro.Wizards.StageManagers
 {

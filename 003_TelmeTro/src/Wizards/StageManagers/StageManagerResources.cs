@@ -1,7 +1,6 @@
 using System.Windows.Forms;
 using TelmeTro.Data;
 using TelmeTro.Wizards.Stages;
-using TelmeTro.SharePoint;
 namespace TelmeTro.Wizards.StageManagers
 {
 	/// <summary>

@@ -4,7 +4,6 @@ using TelmeTro.Wizards.Stages;
 using DraraVan.Connectors;
 using DraraVan;
 using System.Windows.Forms;
-using TelmeTro.Exports;
 
 namespace TelmeTro.Wizards.StageManagers
 {

@@ -1,14 +1,11 @@
 using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
-using TelmeTro.Forms;
 using TelmeTro.Data;
 using DraraVan;
 using DraraVan.Connectors;
 using TelmeTro.Commands;
 using TelmeTro.Filter_Components;
-using Mm8;
-using DraraVan.ConnectorSharePoint;
 
 namespace TelmeTro.Wizards.Stages
 {

@@ -2,7 +2,6 @@ namespace TelmeTro.Wizards.Stages
 {
 	using System.Collections;
 	using System.Collections.Generic;
-	using MetaPage.MetaPageClient.Graphics;
 	using DraraVan;
 	using DraraVan.Connectors;
 	using TelmeTro.Data;
@@ -139,8 +138,8 @@ namespace TelmeTro.Wizards.Stages
 		protected override void initializeStageInfo()
 		{
 			_stageInfo = new StageInfo(
-				TelmeTro.Wiz_DefineFilter_ShortTitle, 
-				TelmeTro.Wiz_DefineFilter_ShortTitle, 
+				Res.Wiz_DefineFilter_ShortTitle, 
+				Res.Wiz_DefineFilter_ShortTitle, 
 				"", StageKey);
 		}
 		#endregion Methods 

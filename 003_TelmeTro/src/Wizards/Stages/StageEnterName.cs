@@ -1,5 +1,4 @@
 using System.Windows.Forms;
-using TelmeTro.Sync;
 
 namespace TelmeTro.Wizards.Stages
 {
@@ -48,7 +47,7 @@ namespace TelmeTro.Wizards.Stages
 
                 // The header and the name are joined by one space. For a name such as "Tasks", the
                 // line reads as the header followed by " Tasks".
-                summary.addTextLine(TelmeTro.Summary_EnterName_Header + " " + DisplayName, 1);
+                summary.addTextLine(Res.Summary_EnterName_Header + " " + DisplayName, 1);
 
                 return summary.ToString();
             }
@@ -76,8 +75,8 @@ namespace TelmeTro.Wizards.Stages
         //
         protected override void initializeStageInfo()
         {
-            _stageInfo = new StageInfo(TelmeTro.Wiz_EnterName_ShortTitle, 
-                                        TelmeTro.Wiz_EnterName_LongTitle, 
+            _stageInfo = new StageInfo(Res.Wiz_EnterName_ShortTitle, 
+                                        Res.Wiz_EnterName_LongTitle, 
                                         "", 
                                         StageKey);
         }

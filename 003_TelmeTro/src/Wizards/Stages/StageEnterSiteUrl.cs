@@ -58,7 +58,7 @@ namespace TelmeTro.Wizards.Stages
         protected override void initializeStageInfo()
         {
             _stageInfo = new StageInfo("Enter URL",
-                                        TelmeTro.Wiz_EnterSiteUrl,
+                                        Res.Wiz_EnterSiteUrl,
                                         "", 
                                         StageKey);
         }

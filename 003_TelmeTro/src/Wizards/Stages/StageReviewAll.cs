@@ -1,9 +1,6 @@
 namespace TelmeTro.Wizards.Stages
 {
 	using DraraVan;
-	using MetaPage.MetaPageClient;
-	using MetaPage.MetaPageClient.Graphics;
-	using DraraVan.MSAccess;
 	using TelmeTro.Data;
 	using TelmeTro.Properties;
 	using TelmeTro.Wizards.StageManagers;
@@ -54,8 +51,8 @@ namespace TelmeTro.Wizards.Stages
 		protected override void initializeStageInfo()
 		{
 			_stageInfo = new BaseWizardStage.StageInfo(
-				TelmeTro.Wiz_ReviewAll_ShortTitle, 
-				TelmeTro.Wiz_ReviewAll_LongTitle, 
+				Res.Wiz_ReviewAll_ShortTitle, 
+				Res.Wiz_ReviewAll_LongTitle, 
 				"", StageKey);
 		}
 		#endregion Methods 

@@ -1,6 +1,5 @@
 using System;
 using System.Windows.Forms;
-using TelmeTro.Wizards.UI;
 using System.Collections.Generic;
 
 
@@ -54,7 +53,7 @@ namespace TelmeTro.Wizards.Stages
                 // The plural header is used only for two or more types; with zero or one type the
                 // singular header is shown.
                 string header = _syncDef.ObjectTypes.Count > 1
-                        ? TelmeTro.Summary_ListTypes_Header : TelmeTro.Summary_ListType_Header;
+                        ? Res.Summary_ListTypes_Header : Res.Summary_ListType_Header;
 
                 string text = "";
 
@@ -164,9 +163,9 @@ namespace TelmeTro.Wizards.Stages
         {
             // Only the titles differ between the two modes; the key stays StageKey either way.
             if (_allowMultiSelection)
-                _stageInfo = new StageInfo(TelmeTro.Wiz_SelectTypes_ShortTitle, TelmeTro.Wiz_SelectTypes_LongTitle, "", StageKey);
+                _stageInfo = new StageInfo(Res.Wiz_SelectTypes_ShortTitle, Res.Wiz_SelectTypes_LongTitle, "", StageKey);
             else
-                _stageInfo = new StageInfo(TelmeTro.Wiz_SelectType_ShortTitle, TelmeTro.Wiz_SelectType_LongTitle, "", StageKey);
+                _stageInfo = new StageInfo(Res.Wiz_SelectType_ShortTitle, Res.Wiz_SelectType_LongTitle, "", StageKey);
         }
 
         #endregion

@@ -2,12 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using DraraVan;
-using TelmeTro.Sync;
 using TelmeTro.Filter_Components;
-using Utils;
-using DraraVan.Ui;
-using SPUtils;
-using DraraVan.Connectors.List;
+using static TelmeTro.SPUtils;
+using static DraraVan.Connectors.List;
 
 namespace TelmeTro.Wizards.Stages
 {
@@ -22,7 +19,7 @@ namespace TelmeTro.Wizards.Stages
             InitializeComponent();
             loadResources();
 
-            _listType = ListTypes.Issue;
+            _listType = ListTypes.Issues;
         }
 
         //
@@ -30,9 +27,9 @@ namespace TelmeTro.Wizards.Stages
         //
         void loadResources()
         {
-            lblEnd.Text = TelmeTro.Filter_EndDate;
-            lblStart.Text = TelmeTro.Filter_StartDate;
-            lblCreated.Text = TelmeTro.Filter_CreatedBy;
+            lblEnd.Text = Res.Filter_EndDate;
+            lblStart.Text = Res.Filter_StartDate;
+            lblCreated.Text = Res.Filter_CreatedBy;
         }
 
         //

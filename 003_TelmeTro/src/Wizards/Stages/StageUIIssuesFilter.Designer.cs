@@ -83,7 +83,7 @@ namespace TelmeTro.Wizards.Stages
             this.filterUITextPriority.BackColor = System.Drawing.Color.Transparent;
             this.filterUITextPriority.Choices = ((System.Collections.Generic.List<string>)(resources.GetObject("filterUITextPriority.Choices")));
             this.filterUITextPriority.ChoicesRetriever = null;
-            this.filterUITextPriority.Comparison = DraraVan.Connectors.Predicate.Comparisons.Equal;
+            this.filterUITextPriority.Comparison = DraraVan.Connectors.Predicate.Comparisons.Equals;
             this.filterUITextPriority.GetChoicesFromSharePoint = true;
             this.filterUITextPriority.HasMultipleValues = false;
             this.filterUITextPriority.InitialConjunction = DraraVan.Connectors.Query.Conjunctions.And;
@@ -91,7 +91,7 @@ namespace TelmeTro.Wizards.Stages
             this.filterUITextPriority.MaximumSize = new System.Drawing.Size(210, 24);
             this.filterUITextPriority.MultipleValueDelimiter = ",";
             this.filterUITextPriority.Name = "filterUITextPriority";
-            this.filterUITextPriority.NoValueSelection = TelmeTro.Cmd_Transform_Accelerator;
+            this.filterUITextPriority.NoValueSelection = Res.Cmd_Transform_Accelerator;
             this.filterUITextPriority.RestrictToList = false;
             this.filterUITextPriority.SharePointField = SPUtils.SPColumnName.Priority;
             this.filterUITextPriority.Size = new System.Drawing.Size(210, 24);
@@ -104,7 +104,7 @@ namespace TelmeTro.Wizards.Stages
             this.filterUICategory.BackColor = System.Drawing.Color.Transparent;
             this.filterUICategory.Choices = ((System.Collections.Generic.List<string>)(resources.GetObject("filterUICategory.Choices")));
             this.filterUICategory.ChoicesRetriever = null;
-            this.filterUICategory.Comparison = DraraVan.Connectors.Predicate.Comparisons.Equal;
+            this.filterUICategory.Comparison = DraraVan.Connectors.Predicate.Comparisons.Equals;
             this.filterUICategory.GetChoicesFromSharePoint = true;
             this.filterUICategory.HasMultipleValues = false;
             this.filterUICategory.InitialConjunction = DraraVan.Connectors.Query.Conjunctions.And;
@@ -112,7 +112,7 @@ namespace TelmeTro.Wizards.Stages
             this.filterUICategory.MaximumSize = new System.Drawing.Size(210, 24);
             this.filterUICategory.MultipleValueDelimiter = ",";
             this.filterUICategory.Name = "filterUICategory";
-            this.filterUICategory.NoValueSelection = TelmeTro.Cmd_Transform_Accelerator;
+            this.filterUICategory.NoValueSelection = Res.Cmd_Transform_Accelerator;
             this.filterUICategory.RestrictToList = false;
             this.filterUICategory.SharePointField = SPUtils.SPColumnName.Category;
             this.filterUICategory.Size = new System.Drawing.Size(210, 24);
@@ -125,7 +125,7 @@ namespace TelmeTro.Wizards.Stages
             this.filterUITextStatus.BackColor = System.Drawing.Color.Transparent;
             this.filterUITextStatus.Choices = ((System.Collections.Generic.List<string>)(resources.GetObject("filterUITextStatus.Choices")));
             this.filterUITextStatus.ChoicesRetriever = null;
-            this.filterUITextStatus.Comparison = DraraVan.Connectors.Predicate.Comparisons.Equal;
+            this.filterUITextStatus.Comparison = DraraVan.Connectors.Predicate.Comparisons.Equals;
             this.filterUITextStatus.GetChoicesFromSharePoint = true;
             this.filterUITextStatus.HasMultipleValues = false;
             this.filterUITextStatus.InitialConjunction = DraraVan.Connectors.Query.Conjunctions.And;
@@ -133,7 +133,7 @@ namespace TelmeTro.Wizards.Stages
             this.filterUITextStatus.MaximumSize = new System.Drawing.Size(210, 24);
             this.filterUITextStatus.MultipleValueDelimiter = ",";
             this.filterUITextStatus.Name = "filterUITextStatus";
-            this.filterUITextStatus.NoValueSelection = TelmeTro.Cmd_Transform_Accelerator;
+            this.filterUITextStatus.NoValueSelection = Res.Cmd_Transform_Accelerator;
             this.filterUITextStatus.RestrictToList = false;
             this.filterUITextStatus.SharePointField = SPUtils.SPColumnName.Status;
             this.filterUITextStatus.Size = new System.Drawing.Size(210, 24);

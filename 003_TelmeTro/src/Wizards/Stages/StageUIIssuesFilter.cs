@@ -2,12 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using DraraVan;
-using TelmeTro.Sync;
 using TelmeTro.Filter_Components;
-using Utils;
-using DraraVan.Ui;
-using SPUtils;
-using DraraVan.Connectors.List;
+using static TelmeTro.SPUtils;
+using static DraraVan.Connectors.List;
 
 namespace TelmeTro.Wizards.Stages
 {
@@ -27,17 +24,17 @@ namespace TelmeTro.Wizards.Stages
             InitializeComponent();
             loadResources();
 
-            _listType = ListTypes.Issue;
+            _listType = ListTypes.Issues;
             _retrieveChoicesFromSP = true; // multiple choice filters will show parameters
         }
 
         void loadResources()
         {
-            lblAssignedTo.Text = TelmeTro.Filter_AssignedTo;
-            lblDuePrompt.Text = TelmeTro.Filter_Due;
-            lblStatus.Text = TelmeTro.Filter_Status;
-            lblPriority.Text = TelmeTro.FilterPriority_Title;
-            lblCategory.Text = TelmeTro.Filter_Category;
+            lblAssignedTo.Text = Res.Filter_AssignedTo;
+            lblDuePrompt.Text = Res.Filter_Due;
+            lblStatus.Text = Res.Filter_Status;
+            lblPriority.Text = Res.FilterPriority_Title;
+            lblCategory.Text = Res.Filter_Category;
         }
 
         //
@@ -93,11 +90,11 @@ namespace TelmeTro.Wizards.Stages
 
             // These replace the designer's NoValueSelection text and its null ChoicesRetriever at
             // run time.
-            filterUITextStatus.NoValueSelection = TelmeTro.FilterValue_GeneralAny;
+            filterUITextStatus.NoValueSelection = Res.FilterValue_GeneralAny;
             filterUITextStatus.ChoicesRetriever = _choicesRetriever;
-            filterUICategory.NoValueSelection = TelmeTro.FilterValue_GeneralAny;
+            filterUICategory.NoValueSelection = Res.FilterValue_GeneralAny;
             filterUICategory.ChoicesRetriever = _choicesRetriever;
-            filterUITextPriority.NoValueSelection = TelmeTro.Filter_Priority_Any;
+            filterUITextPriority.NoValueSelection = Res.Filter_Priority_Any;
             filterUITextPriority.ChoicesRetriever = _choicesRetriever;
 
             // The assigned-to filter is registered even when hidden, so the filter list has the

@@ -1,6 +1,5 @@
 using System.Windows.Forms;
-using DraraVan.Ui;
-using DraraVan.Connectors.List;
+using static DraraVan.Connectors.List;
 
 namespace TelmeTro.Wizards.Stages
 {
@@ -126,15 +125,15 @@ namespace TelmeTro.Wizards.Stages
             // type falls back to the general page.
             if (_activeFilterType == ListTypes.Calendar)
                 return _calendarFilter;
-            if (_activeFilterType == ListTypes.Task)
+            if (_activeFilterType == ListTypes.Tasks)
                 return _taskFilter;
-            if (_activeFilterType == ListTypes.Issue)
+            if (_activeFilterType == ListTypes.Issues)
                 return _issuesFilter;
-            if (_activeFilterType == ListTypes.Document)
+            if (_activeFilterType == ListTypes.Documents)
                 return _documentsFilter;
-            if (_activeFilterType == ListTypes.Image)
+            if (_activeFilterType == ListTypes.Images)
                 return _imagesFilter;
-            if (_activeFilterType == ListTypes.Links)
+            if (_activeFilterType == ListTypes.Hyperlinks)
                 return _linksFilter;
             if (_activeFilterType == ListTypes.Unknown)
                 return _customFilter;

@@ -3,8 +3,6 @@ namespace TelmeTro.Wizards.Stages
 	using System;
 	using System.Collections.Generic;
 	using System.Windows.Forms;
-	using MetaPage.MetaPageClient.Graphics;
-	using MetaPage.MetaPageClient;
 	using DraraVan.Connectors;
 	using TelmeTro.Properties;
 	
@@ -20,15 +18,15 @@ namespace TelmeTro.Wizards.Stages
 
 		private void loadResources()
 		{
-			rbtnDocuments.Text = TelmeTro.Wiz_SelectListType_Docs;
-			rbtTasks.Text = TelmeTro.Wiz_SelectListType_Tasks;
-			rbtnCalendar.Text = TelmeTro.Wiz_SelectListType_Calendar;
-			rbtnIssues.Text = TelmeTro.Wiz_SelectListType_Issues;
-			rbntAnnouncements.Text = TelmeTro.Wiz_SelectListType_Announcements;
-			rbtnLinks.Text = TelmeTro.Wiz_SelectListType_Links;
-			rbtnImages.Text = TelmeTro.Wiz_SelectListType_Images; 
+			rbtnDocuments.Text = Res.Wiz_SelectListType_Docs;
+			rbtTasks.Text = Res.Wiz_SelectListType_Tasks;
+			rbtnCalendar.Text = Res.Wiz_SelectListType_Calendar;
+			rbtnIssues.Text = Res.Wiz_SelectListType_Issues;
+			rbntAnnouncements.Text = Res.Wiz_SelectListType_Announcements;
+			rbtnLinks.Text = Res.Wiz_SelectListType_Links;
+			rbtnImages.Text = Res.Wiz_SelectListType_Images; 
 			// The other labels come from resources; this one is set in code. The button is hidden
-			// in the designer but still maps to ListTypes.None.
+			// in the designer but still maps to ListTypes.Unknown.
 			rbtnOther.Text = "Custom[]";
 		}
 
@@ -77,7 +75,7 @@ namespace TelmeTro.Wizards.Stages
 		protected override void modelToUI()
 		{
 			StageSelectObjectTypes model = _stageModel as StageSelectObjectTypes;
-			List.ListTypes tType = List.ListTypes.None;
+			List.ListTypes tType = List.ListTypes.Unknown;
 			// Only the first stored object type is shown. With an empty list no button is checked,
 			// and the model is not changed.
 			if (model.SyncDefinition.ObjectTypes.Count > 0)
@@ -94,19 +92,19 @@ namespace TelmeTro.Wizards.Stages
 				case List.ListTypes.Announcements: rbntAnnouncements.Checked = true; break;
 				case List.ListTypes.Calendar: rbtnCalendar.Checked = true; break;
 				case List.ListTypes.Documents: rbtnDocuments.Checked = true; break;
-				case List.ListTypes.Links: rbtnLinks.Checked = true; break;
+				case List.ListTypes.Hyperlinks: rbtnLinks.Checked = true; break;
 				case List.ListTypes.Issues: rbtnIssues.Checked = true; break;
 				case List.ListTypes.Tasks: rbtTasks.Checked = true; break;
 				case List.ListTypes.Images: rbtnImages.Checked = true; break;
 				// None selects the hidden Other button, so a stored None leaves no visible choice
 				// checked.
-				case List.ListTypes.None: rbtnOther.Checked = true; break;
+				case List.ListTypes.Unknown: rbtnOther.Checked = true; break;
 				default: break;
 			}
 		}
 		protected override bool uiToModel()
 		{
-			List.ListTypes type = List.ListTypes.None;
+			List.ListTypes type = List.ListTypes.Unknown;
 			StageSelectObjectTypes model = _stageModel as StageSelectObjectTypes;
 			// At most one radio button in the group is checked, so the order of tests does not
 			// matter. With none checked the type falls back to None.
@@ -124,7 +122,7 @@ namespace TelmeTro.Wizards.Stages
 			}
 			else if (rbtnLinks.Checked)
 			{
-				type = List.ListTypes.Links;
+				type = List.ListTypes.Hyperlinks;
 			}
 			else if (rbtTasks.Checked)
 			{
@@ -140,7 +138,7 @@ namespace TelmeTro.Wizards.Stages
 			}
 			else
 			{
-				type = List.ListTypes.None;
+				type = List.ListTypes.Unknown;
 			}
 			// The list is reset only when the chosen type is not already in it, so choosing the
 			// same type again keeps the stored types unchanged.

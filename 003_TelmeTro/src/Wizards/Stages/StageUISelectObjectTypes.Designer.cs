@@ -1,5 +1,4 @@
 using System.Windows.Forms;
-using TelmeTro.Wizards.UI;
 
 namespace TelmeTro.Wizards.Stages
 {

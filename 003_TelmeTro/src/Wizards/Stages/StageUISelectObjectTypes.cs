@@ -20,13 +20,13 @@ namespace TelmeTro.Wizards.Stages
 
 		private void loadResources()
 		{
-			this.chkCalendarItems.Text = TelmeTro.Wiz_SelectListType_Calendar;
-			this.chkIssues.Text = TelmeTro.Wiz_SelectListType_Issues;
-			this.chkAnnouncements.Text = TelmeTro.Wiz_SelectListType_Announcements;
-			this.chkLinks.Text = TelmeTro.Wiz_SelectListType_Links;
-			this.chkDocuments.Text = TelmeTro.Wiz_SelectListType_Docs;
-			this.chkTasks.Text = TelmeTro.Wiz_SelectListType_Tasks;
-			this.chkImages.Text = TelmeTro.Wiz_SelectListType_Images;
+			this.chkCalendarItems.Text = Res.Wiz_SelectListType_Calendar;
+			this.chkIssues.Text = Res.Wiz_SelectListType_Issues;
+			this.chkAnnouncements.Text = Res.Wiz_SelectListType_Announcements;
+			this.chkLinks.Text = Res.Wiz_SelectListType_Links;
+			this.chkDocuments.Text = Res.Wiz_SelectListType_Docs;
+			this.chkTasks.Text = Res.Wiz_SelectListType_Tasks;
+			this.chkImages.Text = Res.Wiz_SelectListType_Images;
 		}
 
         /// <summary>
@@ -39,13 +39,13 @@ namespace TelmeTro.Wizards.Stages
             // Every type that has a checkbox is written both ways, so afterwards the model holds
             // exactly the checked types among these seven. Types without a checkbox are left as
             // they are.
-            storeObjTypeSelection(DraraVan.Connectors.List.ListTypes.Announcement, chkAnnouncements.Checked);
-            storeObjTypeSelection(DraraVan.Connectors.List.ListTypes.Issue, chkIssues.Checked);
-            storeObjTypeSelection(DraraVan.Connectors.List.ListTypes.Link, chkLinks.Checked);
-            storeObjTypeSelection(DraraVan.Connectors.List.ListTypes.Task, chkTasks.Checked);
-            storeObjTypeSelection(DraraVan.Connectors.List.ListTypes.Event, chkCalendarItems.Checked);
-            storeObjTypeSelection(DraraVan.Connectors.List.ListTypes.Document, chkDocuments.Checked);
-			storeObjTypeSelection(DraraVan.Connectors.List.ListTypes.Image, chkImages.Checked);
+            storeObjTypeSelection(DraraVan.Connectors.List.ListTypes.Announcements, chkAnnouncements.Checked);
+            storeObjTypeSelection(DraraVan.Connectors.List.ListTypes.Issues, chkIssues.Checked);
+            storeObjTypeSelection(DraraVan.Connectors.List.ListTypes.Hyperlinks, chkLinks.Checked);
+            storeObjTypeSelection(DraraVan.Connectors.List.ListTypes.Tasks, chkTasks.Checked);
+            storeObjTypeSelection(DraraVan.Connectors.List.ListTypes.Calendar, chkCalendarItems.Checked);
+            storeObjTypeSelection(DraraVan.Connectors.List.ListTypes.Documents, chkDocuments.Checked);
+			storeObjTypeSelection(DraraVan.Connectors.List.ListTypes.Images, chkImages.Checked);
 
             // Returns true whatever is selected; whether an empty selection blocks the page is
             // decided by the model's calculateCompleted.
@@ -94,25 +94,25 @@ namespace TelmeTro.Wizards.Stages
             // A type with no matching checkbox falls through without any effect.
             switch (type)
             {
-                case DraraVan.Connectors.List.ListTypes.Announcement:
+                case DraraVan.Connectors.List.ListTypes.Announcements:
                     chkAnnouncements.Checked = true;
                     break;
-                case DraraVan.Connectors.List.ListTypes.Event:
+                case DraraVan.Connectors.List.ListTypes.Calendar:
                     chkCalendarItems.Checked = true;
                     break;
-                case DraraVan.Connectors.List.ListTypes.Document:
+                case DraraVan.Connectors.List.ListTypes.Documents:
                     chkDocuments.Checked = true;
                     break;
-                case DraraVan.Connectors.List.ListTypes.Link:
+                case DraraVan.Connectors.List.ListTypes.Hyperlinks:
                     chkLinks.Checked = true;
                     break;
-                case DraraVan.Connectors.List.ListTypes.Issue:
+                case DraraVan.Connectors.List.ListTypes.Issues:
                     chkIssues.Checked = true;
                     break;
-                case DraraVan.Connectors.List.ListTypes.Task:
+                case DraraVan.Connectors.List.ListTypes.Tasks:
                     chkTasks.Checked = true;
                     break;
-				case DraraVan.Connectors.List.ListTypes.Image:
+				case DraraVan.Connectors.List.ListTypes.Images:
 					chkImages.Checked = true;
 					break;
             }
