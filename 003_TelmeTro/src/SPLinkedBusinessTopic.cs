@@ -8,7 +8,7 @@ namespace TelmeTro
     /// Owns the registered linked-topic business type and the COM objects around it; Disconnect
     /// releases every one of them.
     /// </summary>
-    public class SPLinkedBusinessTopic
+    public partial class SPLinkedBusinessTopic
     {
         BusinessType _spaiLinkedBizType;
         
