@@ -60,7 +60,7 @@ namespace Elnerex.MindManager.Host
         public NotificationsDialog NotificationsDialog => null;
         public CustomResourcesManager CustomResourcesManager => null;
         public object GetAddInByProgramId(string progId) => null;
-        public void ShowHelp(int helpId) { }
+        public void ShowHelp(int helpId) { HelpShown = helpId; }
 
         internal void Activate(DocumentClass document)
         {

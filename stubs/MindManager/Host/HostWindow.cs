@@ -98,8 +98,8 @@ namespace Elnerex.MindManager.Host
                 {
                     command.DoUpdateState(out bool enabled, out bool isChecked);
                     item.Text = command.Caption?.Split('\n')[0];
-                    // A command left out of dynamic menus is not shown in a drop-down.
-                    if (item.OwnerItem != null) item.Available = command.VisibleInDynamicMenu;
+                    // A command left out of dynamic menus is not shown in a drop-down, nor one left out of the ribbon on it.
+                    item.Available = item.OwnerItem != null ? command.VisibleInDynamicMenu : command.VisibleInRibbon;
                     // A two-part button's drop-down stays open to its own commands while its top part is disabled.
                     item.Enabled = enabled || item is ToolStripSplitButton;
                     if (item is ToolStripSplitButton) item.ForeColor = enabled ? SystemColors.ControlText : SystemColors.GrayText;
