@@ -1,4 +1,5 @@
 using Elnerex.MindManager.Interop;
+using TelmeTro.Commands;
 using TelmeTro.MMHelpers;
 
 namespace TelmeTro

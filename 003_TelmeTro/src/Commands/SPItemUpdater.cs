@@ -41,7 +41,7 @@ namespace TelmeTro.Commands
 	/// </remarks>
 	/// </summary>
 
-    public class SPItemUpdater : SPCommand
+    public partial class SPItemUpdater : SPCommand
     {
         #region Class Variables
 

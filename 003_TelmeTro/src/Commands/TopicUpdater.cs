@@ -35,7 +35,7 @@ namespace TelmeTro.Commands
     /// 
     #region TopicUpdater
 
-    public class TopicUpdater : SPCommand
+    public partial class TopicUpdater : SPCommand
     {
         #region fields
 

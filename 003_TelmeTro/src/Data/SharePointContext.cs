@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using DraraVan.Connectors;
+using TelmeTro.Commands;
 
 namespace TelmeTro.Data
 {
