@@ -15,12 +15,6 @@ namespace TelmeTro
     public partial class MMUtils
     {
         /// <summary>
-        /// Document attribute (in SpaiAttrNameSpace) holding the GUIDs of the map's SharePoint map
-        /// parts, separated by ';'.
-        /// </summary>
-        private const string MapPartGuidsAttrName = "MapPartGuids";
-
-        /// <summary>
         /// Name of the dashboard parts' custom property that shows their site connections.
         /// </summary>
         private const string SiteConnectionsPropertyName = "SPSiteConnections";
@@ -34,85 +28,6 @@ namespace TelmeTro
             SharePointContext context = new SharePointContext();
             context.AvailableTypes.Add(DraraVan.Connectors.List.ListTypes.Generic);
             return context;
-        }
-
-        public static List<string> GetSPAIMapPartGuids(Document map)
-        {
-            List<string> guids = new List<string>();
-            string stored = map[SpaiAttrNameSpace].GetAttributeValue(MapPartGuidsAttrName);
-            if (!Utils.IsBlank(stored))
-            {
-                foreach (string guid in stored.Split(';'))
-                {
-                    if (guid.Length > 0 && !guids.Contains(guid))
-                        guids.Add(guid);
-                }
-            }
-            return guids;
-        }
-
-        public static void AddSPAIMapPartGuid(Document map, string topicGuid)
-        {
-            List<string> guids = GetSPAIMapPartGuids(map);
-            if (!guids.Contains(topicGuid))
-            {
-                guids.Add(topicGuid);
-                map[SpaiAttrNameSpace].SetAttributeValue(MapPartGuidsAttrName, string.Join(";", guids.ToArray()));
-            }
-        }
-
-        public static SPSiteConnections GetSPConnections(Topic mapPartTopic)
-        {
-            return GetSyncDefinition(mapPartTopic, false).SiteConnections;
-        }
-
-        public static bool GetIncludeSubSites(Topic mapPartTopic)
-        {
-            return GetSyncDefinition(mapPartTopic, false).IncludeSubSites;
-        }
-
-        /// <summary>
-        /// Gives every map part of the list that is still in the map these site connections.
-        /// </summary>
-        public static void UpdateStoredConnections(Document map, List<string> mapPartGuids, SPSiteConnections siteConnections)
-        {
-            foreach (string guid in mapPartGuids)
-            {
-                Topic topic = FindTopicByGuid(map, guid);
-                if (topic == null)
-                    continue;
-                try
-                {
-                    SyncDefinition syncDef = GetSyncDefinition(topic, false);
-                    syncDef.SiteConnections = siteConnections;
-                    SyncDefinition.StoreWithTopic(topic, syncDef, false);
-                    SetSiteConnectionsProperty(syncDef, topic);
-                }
-                finally
-                {
-                    ComUtilities.Release(topic);
-                }
-            }
-        }
-
-        public static void UpdateIncludeSubSites(Document map, List<string> mapPartGuids, bool includeSubSites)
-        {
-            foreach (string guid in mapPartGuids)
-            {
-                Topic topic = FindTopicByGuid(map, guid);
-                if (topic == null)
-                    continue;
-                try
-                {
-                    SyncDefinition syncDef = GetSyncDefinition(topic, false);
-                    syncDef.IncludeSubSites = includeSubSites;
-                    SyncDefinition.StoreWithTopic(topic, syncDef, false);
-                }
-                finally
-                {
-                    ComUtilities.Release(topic);
-                }
-            }
         }
 
         /// <summary>
@@ -141,33 +56,6 @@ namespace TelmeTro
             if (syncDefType == SyncDefinitionType.Dashboard)
                 return GetPath(SPAIDirectory.AppResources) + "SP_AddIn_Dashboard_16.png";
             return TopicVariation.GetSPAIMapPartIconPath(SPMapPartVariation.Normal, isQuery);
-        }
-
-        /// <summary>
-        /// The icon of the SharePoint control strip: the add-in's own.
-        /// </summary>
-        public static string GetSpaiControlStripIcon()
-        {
-            return GetPath(SPAIDirectory.AppResources) + "SP_AddIn_16.png";
-        }
-
-        /// <summary>
-        /// Adds the categories the active map's categories marker group lacks, as text labels.
-        /// </summary>
-        public static IMapMarkerGroup BuildSPGeneralCategories(HashSet<string> categories)
-        {
-            MapMarkerGroup group = GetMapMarkerGroup(MMAppContext.Instance.MMApp.ActiveDocument, TelmeTro.Tag_Categories, true);
-            HashSet<string> labels = new HashSet<string>();
-            foreach (MapMarker marker in group)
-            {
-                labels.Add(marker.Label);
-            }
-            foreach (string category in categories)
-            {
-                if (labels.Add(category))
-                    ComUtilities.Release(group.AddTextLabelMarker(category));
-            }
-            return group;
         }
 
         /// <summary>

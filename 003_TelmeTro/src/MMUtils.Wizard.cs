@@ -92,18 +92,6 @@ namespace TelmeTro
             return SyncDefinitionType.None;
         }
 
-        /// <summary>
-        /// Shows the definition's sites, one address a line, in the topic's site connections
-        /// property.
-        /// </summary>
-        public static void SetSiteConnectionsProperty(SyncDefinition syncDef, Topic topic)
-        {
-            List<string> urls = new List<string>();
-            foreach (SPSiteConnection siteConnection in syncDef.SiteConnections.Items)
-                urls.Add(siteConnection.SiteUrl);
-            MMCustomProperties.SetCustomPropStrVal(topic, "SPSiteConnections", string.Join(Environment.NewLine, urls.ToArray()), true, false, true);
-        }
-
         public static SPSiteConnections GetSPConnections(Topic topic)
         {
             SyncDefinition syncDef = GetSyncDefinition(topic, false);
@@ -117,47 +105,11 @@ namespace TelmeTro
         }
 
         /// <summary>
-        /// Gives the map parts of the document with these GUIDs the site connections.
-        /// </summary>
-        public static void UpdateStoredConnections(Document document, List<string> topicGuids, SPSiteConnections siteConnections)
-        {
-            updateMapParts(document, topicGuids, delegate(SyncDefinition syncDef) { syncDef.SiteConnections = siteConnections; });
-        }
-
-        public static void UpdateIncludeSubSites(Document document, List<string> topicGuids, bool includeSubSites)
-        {
-            updateMapParts(document, topicGuids, delegate(SyncDefinition syncDef) { syncDef.IncludeSubSites = includeSubSites; });
-        }
-
-        private static void updateMapParts(Document document, List<string> topicGuids, Action<SyncDefinition> update)
-        {
-            foreach (string guid in topicGuids)
-            {
-                Topic topic = FindTopicByGuid(document, guid);
-                if (topic == null)
-                    continue;
-                try
-                {
-                    SyncDefinition syncDef = GetSyncDefinition(topic, false);
-                    if (syncDef != null)
-                    {
-                        update(syncDef);
-                        SyncDefinition.StoreWithTopic(topic, syncDef, true);
-                    }
-                }
-                finally
-                {
-                    ComUtilities.Release(topic);
-                }
-            }
-        }
-
-        /// <summary>
         /// Adds the categories the active map's categories marker group lacks as its text labels.
         /// </summary>
         public static IMapMarkerGroup BuildSPGeneralCategories(IEnumerable<string> categories)
         {
-            MapMarkerGroup group = GetMapMarkerGroup(MMAppContext.Instance.MMApp.ActiveDocument, TelmeTro.Tag_Categories, true);
+            MapMarkerGroup group = GetMapMarkerGroup(MMAppContext.Instance.MMApp.ActiveDocument, Res.Tag_Categories, true);
             HashSet<string> labels = new HashSet<string>();
             foreach (MapMarker marker in group)
                 labels.Add(marker.Label);
@@ -169,14 +121,5 @@ namespace TelmeTro
             return group;
         }
 
-        /// <summary>
-        /// The file the user's site connections are kept in, in the add-in's folder of the user's
-        /// application data.
-        /// </summary>
-        public static string GetSiteConnectionsFilePath()
-        {
-            return Path.Combine(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData),
-                Utils.GetAppName()), "SiteConnections.xml");
-        }
     }
 }

@@ -92,11 +92,6 @@ namespace TelmeTro
             return GetPath(SPAIDirectory.GroupingSets) + mapPartType.ToString() + ".xml";
         }
 
-        public static string GetMapPartImagePath(SyncDefinitionType syncDefType, bool isQuery)
-        {
-            return TopicVariation.GetSPAIMapPartIconPath(SPMapPartVariation.Normal, isQuery || syncDefType == SyncDefinitionType.SharePointSearch);
-        }
-
         public static string GetFormIconPath(bool isQuery)
         {
             return GetPath(SPAIDirectory.AppResources) + (isQuery ? "SP_AddIn_Query.ico" : "SP_AddIn.ico");
@@ -296,7 +291,7 @@ namespace TelmeTro
         public static void AddNoMatchesTopic(Topic mapPart)
         {
             RemoveNoMatchesTopic(mapPart);
-            Topic noMatches = mapPart.AddSubTopic(TelmeTro.MapPart_NoMatches);
+            Topic noMatches = mapPart.AddSubTopic(Res.MapPart_NoMatches);
             MMTopic.SetTopicAttrVal(noMatches, AttrNoMatches, true.ToString());
         }
 
@@ -365,16 +360,6 @@ namespace TelmeTro
 
         #region map part definitions
 
-        public static SPSiteConnections GetSPConnections(Topic mapPart)
-        {
-            return GetSyncDefinition(mapPart, false).SiteConnections;
-        }
-
-        public static bool GetIncludeSubSites(Topic mapPart)
-        {
-            return GetSyncDefinition(mapPart, false).IncludeSubSites;
-        }
-
         /// <summary>Gives the listed map parts of the document the site connections; each keeps the rest of its definition.</summary>
         public static void UpdateStoredConnections(IDocument doc, List<string> mapPartGuids, SPSiteConnections siteConnections)
         {
@@ -409,18 +394,6 @@ namespace TelmeTro
                 }
             }
             return mapParts;
-        }
-
-        /// <summary>The map part's site URLs, one a line, in the property the business type defines for them.</summary>
-        public static void SetSiteConnectionsProperty(SyncDefinition syncDef, Topic mapPart)
-        {
-            List<string> urls = new List<string>();
-            foreach (SPSiteConnection connection in syncDef.SiteConnections.Items)
-            {
-                urls.Add(connection.SiteUrl);
-            }
-            DataContainer dc = mapPart.DataContainer;
-            dc.CustomProperties.SetCustomPropertyValue("SPSiteConnections", string.Join(Environment.NewLine, urls.ToArray()));
         }
 
         #endregion
@@ -459,11 +432,6 @@ namespace TelmeTro
                 }
             }
             return context;
-        }
-
-        public static SharePointContext CreateGeneralSPContext()
-        {
-            return new SharePointContext();
         }
 
         public static List.ListTypes StringToListType(string listType)
@@ -577,7 +545,7 @@ namespace TelmeTro
         public static void EnsureCategoryTags(Item spItem, Topic aTopic)
         {
             string value = spItem.GetAttributeValue("Categories") ?? "";
-            MapMarkerGroup group = GetMapMarkerGroup(aTopic.Document, TelmeTro.Tag_Categories, true);
+            MapMarkerGroup group = GetMapMarkerGroup(aTopic.Document, Res.Tag_Categories, true);
             foreach (string category in value.Split(new[] { ";#", ";", "," }, StringSplitOptions.RemoveEmptyEntries))
             {
                 string label = category.Trim();
@@ -596,26 +564,6 @@ namespace TelmeTro
                     aTopic.TextLabels.AddTextLabel(label, false);
                 }
             }
-        }
-
-        /// <summary>The chosen categories as the active map's categories marker group.</summary>
-        public static IMapMarkerGroup BuildSPGeneralCategories(IEnumerable<string> categories)
-        {
-            MapMarkerGroup group = GetMapMarkerGroup(MMAppContext.Instance.MMApp.ActiveDocument, TelmeTro.Tag_Categories, true);
-            List<string> labels = new List<string>();
-            foreach (MapMarker marker in group)
-            {
-                labels.Add(marker.Label);
-            }
-            foreach (string category in categories)
-            {
-                if (!labels.Contains(category))
-                {
-                    group.AddTextLabelMarker(category);
-                    labels.Add(category);
-                }
-            }
-            return group;
         }
 
         #endregion

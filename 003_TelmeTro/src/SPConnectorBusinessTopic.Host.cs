@@ -36,21 +36,21 @@ namespace TelmeTro
 
             Controls controls = app.Ribbon.Tabs.FindRibbonTab(MmRibbonTab.mmRibbonTabHome).Groups.FindRibbonGroupByUri(RibbonQueriesGroupUri).GroupControls;
             _commandGetErrorDetails = app.Commands.Add(ProgId, "SPMapPartErrorDetails");
-            _commandGetErrorDetails.Caption = TelmeTro.MapPart_ErrorDetails;
+            _commandGetErrorDetails.Caption = Res.MapPart_ErrorDetails;
             _commandGetErrorDetails.Click += _command_Click;
             _commandGetErrorDetails.UpdateState += _command_UpdateState;
             _commandGetErrorDetails.UpdateCommand += _command_UpdateCommand;
             ComUtilities.Release(controls.AddButton(_commandGetErrorDetails, 0));
 
             _commandCancel = app.Commands.Add(ProgId, "SPMapPartCancel");
-            _commandCancel.Caption = TelmeTro.Wiz_Cancel;
+            _commandCancel.Caption = Res.Wiz_Cancel;
             _commandCancel.Click += _commandCancel_Click;
             _commandCancel.UpdateState += _commandCancel_UpdateState;
             _commandCancel.UpdateCommand += _commandCancel_UpdateCommand;
             _cancelButton = controls.AddButton(_commandCancel, 0);
 
             _commandDisconnectFromSP = app.Commands.Add(ProgId, "SPMapPartDisconnect");
-            _commandDisconnectFromSP.Caption = TelmeTro.UndoCaption_DisconnectFromSP;
+            _commandDisconnectFromSP.Caption = Res.UndoCaption_DisconnectFromSP;
             _commandDisconnectFromSP.Click += _disconnectFromSP_Click;
             _commandDisconnectFromSP.UpdateState += _disconnectFromSP_UpdateState;
             _disconnectButton = controls.AddButton(_commandDisconnectFromSP, 0);

@@ -32,7 +32,7 @@ namespace TelmeTro
             _spaiLinkedBizType.Refresh += _spResultType_Refresh;
 
             _commandDisconnectFromSP = app.Commands.Add(ProgId, "SPLinkedTopicDisconnect");
-            _commandDisconnectFromSP.Caption = TelmeTro.UndoCaption_DisconnectFromSP;
+            _commandDisconnectFromSP.Caption = Res.UndoCaption_DisconnectFromSP;
             _commandDisconnectFromSP.Click += _disconnectCommand_Click;
             _commandDisconnectFromSP.UpdateState += _disconnectCommand_UpdateState;
             _disconnectButton = app.Ribbon.Tabs.FindRibbonTab(MmRibbonTab.mmRibbonTabHome).Groups.FindRibbonGroupByUri(RibbonQueriesGroupUri)

@@ -138,13 +138,13 @@ namespace TelmeTro
         {
             switch (listType)
             {
-                case List.ListTypes.Announcements: return TelmeTro.Wiz_SelectListType_Announcements;
-                case List.ListTypes.Calendar: return TelmeTro.Wiz_SelectListType_Calendar;
-                case List.ListTypes.Documents: return TelmeTro.Wiz_SelectListType_Docs;
-                case List.ListTypes.Images: return TelmeTro.Wiz_SelectListType_Images;
-                case List.ListTypes.Issues: return TelmeTro.Wiz_SelectListType_Issues;
-                case List.ListTypes.Hyperlinks: return TelmeTro.Wiz_SelectListType_Links;
-                case List.ListTypes.Tasks: return TelmeTro.Wiz_SelectListType_Tasks;
+                case List.ListTypes.Announcements: return Res.Wiz_SelectListType_Announcements;
+                case List.ListTypes.Calendar: return Res.Wiz_SelectListType_Calendar;
+                case List.ListTypes.Documents: return Res.Wiz_SelectListType_Docs;
+                case List.ListTypes.Images: return Res.Wiz_SelectListType_Images;
+                case List.ListTypes.Issues: return Res.Wiz_SelectListType_Issues;
+                case List.ListTypes.Hyperlinks: return Res.Wiz_SelectListType_Links;
+                case List.ListTypes.Tasks: return Res.Wiz_SelectListType_Tasks;
                 default: return listType.ToString();
             }
         }
@@ -503,7 +503,7 @@ namespace TelmeTro
         {
             bool valid = !Utils.IsBlank(keyword) && keyword.IndexOf('"') < 0 && keyword.Length <= Utils.MaxFilterKeywordFieldLength;
             if (!valid && !silent)
-                UIMessaging.ShowErrorMsg(Utils.StringFormat(TelmeTro.ErrMsg_InvalidKeyword, keyword));
+                UIMessaging.ShowErrorMsg(Utils.StringFormat(Res.ErrMsg_InvalidKeyword, keyword));
             return valid;
         }
 
@@ -516,9 +516,9 @@ namespace TelmeTro
             SummaryTextBuilder builder = new SummaryTextBuilder();
             if (query == null || (query.Predicates.Count == 0 && Utils.IsBlank(query.Keywords)))
                 return "";
-            builder.addTextLine(TelmeTro.Wiz_DefineFilter_ShortTitle, 1);
+            builder.addTextLine(Res.Wiz_DefineFilter_ShortTitle, 1);
             if (!Utils.IsBlank(query.Keywords))
-                builder.addTextLine((isSearch ? "" : TelmeTro.Filter_Keyword_SearchText + " ") + query.Keywords.Trim(), 1, Utils.DefaultSummaryIndent);
+                builder.addTextLine((isSearch ? "" : Res.Filter_Keyword_SearchText + " ") + query.Keywords.Trim(), 1, Utils.DefaultSummaryIndent);
             foreach (Predicate predicate in query.Predicates)
             {
                 string name = predicate.BaseColumn != null && !Utils.IsBlank(predicate.BaseColumn.DisplayName) ? predicate.BaseColumn.DisplayName : predicate.Name;
@@ -537,12 +537,12 @@ namespace TelmeTro
 
         public static string GetMeDisplay(SPColumnName columnName)
         {
-            return TelmeTro.FilterValue_Me;
+            return Res.FilterValue_Me;
         }
 
         public static string GetAnyoneDisplay(SPColumnName columnName)
         {
-            return TelmeTro.FilterValue_Anyone;
+            return Res.FilterValue_Anyone;
         }
 
         #endregion
@@ -631,7 +631,7 @@ namespace TelmeTro
         {
             switch (range)
             {
-                case DynamicDateRange.None: return TelmeTro.FilterValue_AnyTime;
+                case DynamicDateRange.None: return Res.FilterValue_AnyTime;
                 case DynamicDateRange.LastWeek: return "Last week";
                 case DynamicDateRange.Week: return "This week";
                 case DynamicDateRange.NextWeek: return "Next week";

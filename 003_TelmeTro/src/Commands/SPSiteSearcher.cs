@@ -24,7 +24,7 @@ namespace TelmeTro.Commands
             _operation = CommandErrors.SPOperation.SearchSite;
             _spSite = spSite;
             _spContext = new SharePointContext(spSite);
-            _commandName = Utils.StringFormat(TelmeTro.Operation_RefreshMapPart, spSite.DisplayName);
+            _commandName = Utils.StringFormat(Res.Operation_RefreshMapPart, spSite.DisplayName);
             _siteReader = new SPSiteSynchronizer(spSite, refreshContext, NestedActivityReporter.AppendKey(reporterKeyPath, _reporterKey), ref _errors);
             _siteReader.CollectedItems = _searchResults;
             _siteReader.ExecutionFinished += siteReader_ExecutionFinished;

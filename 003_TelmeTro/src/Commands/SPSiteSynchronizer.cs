@@ -61,7 +61,7 @@ namespace TelmeTro.Commands
             _getSiteInformation = true;
             _includeSubsites = refreshContext.SyncDef.IncludeSubSites;
             _spContext = new SharePointContext(site);
-            _commandName = Utils.StringFormat(TelmeTro.Operation_RefreshMapPart, site.DisplayName);
+            _commandName = Utils.StringFormat(Res.Operation_RefreshMapPart, site.DisplayName);
         }
 
         #region properties
@@ -145,7 +145,7 @@ namespace TelmeTro.Commands
                 }
                 else if (!_spConnector.Success)
                 {
-                    handleError(CommandErrors.ErrorCode.CantGetSite, TelmeTro.ErrMsgDetails_UnableToConnect, new object[] { SPUtils.GetSiteUriString(_site) }, true, false);
+                    handleError(CommandErrors.ErrorCode.CantGetSite, Res.ErrMsgDetails_UnableToConnect, new object[] { SPUtils.GetSiteUriString(_site) }, true, false);
                 }
                 else
                 {
@@ -340,7 +340,7 @@ namespace TelmeTro.Commands
         private void updateTopics(List aList)
         {
             Document doc = _refreshContext.TargetTopic.Document;
-            Transaction transaction = doc.NewTransaction(Utils.StringFormat(TelmeTro.Operation_RefreshMapPart, _refreshContext.TargetTopic.Text));
+            Transaction transaction = doc.NewTransaction(Utils.StringFormat(Res.Operation_RefreshMapPart, _refreshContext.TargetTopic.Text));
             transaction.IsUndoable = false;
             transaction.Execute += delegate (Document pDocument)
             {

@@ -121,7 +121,7 @@ namespace TelmeTro.Commands
                 context.SyncGroupings = GroupingManager.GetPreDefinedGroupingSet(syncDef.SyncDefType);
             }
 
-            setVariation(mapPart, MMUtils.SPMapPartVariation.Busy, TelmeTro.ActivityText_RefreshText);
+            setVariation(mapPart, MMUtils.SPMapPartVariation.Busy, Res.ActivityText_RefreshText);
             MMTopic.ClearErrorDetails(mapPart);
 
             MapPartRefresh refresh = new MapPartRefresh();
@@ -228,7 +228,7 @@ namespace TelmeTro.Commands
             }
             catch (Exception e)
             {
-                UIMessaging.ShowErrorMsg(TelmeTro.ErrMsg_RefreshingMapPartGeneral + "  " + e.Message);
+                UIMessaging.ShowErrorMsg(Res.ErrMsg_RefreshingMapPartGeneral + "  " + e.Message);
             }
             finally
             {
@@ -240,7 +240,7 @@ namespace TelmeTro.Commands
 
         private static void inTransaction(IDocument doc, ITransactionEvents_ExecuteEventHandler handler)
         {
-            Transaction transaction = doc.NewTransaction(TelmeTro.ActivityText_RefreshText);
+            Transaction transaction = doc.NewTransaction(Res.ActivityText_RefreshText);
             transaction.IsUndoable = false;
             transaction.Execute += handler;
             transaction.Start();

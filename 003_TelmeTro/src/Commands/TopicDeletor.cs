@@ -34,7 +34,7 @@ namespace TelmeTro.Commands
             _key = topicGuid;
             _listsSynchronized = listsSynchronized;
             _checkListSuccess = checkListSuccess;
-            _commandName = TelmeTro.ErrMsg_DeleteSPTopics;
+            _commandName = Res.ErrMsg_DeleteSPTopics;
             _reportStartAndCompletion = false;
         }
 
@@ -56,7 +56,7 @@ namespace TelmeTro.Commands
             }
             catch (Exception e)
             {
-                handleError(TelmeTro.ErrMsg_DeleteSPTopics + "  " + e.Message, true, false);
+                handleError(Res.ErrMsg_DeleteSPTopics + "  " + e.Message, true, false);
                 return false;
             }
         }

@@ -54,7 +54,6 @@ namespace TelmeTro.Commands
         private SortedList<string, SPCommand> _rtfConverters = new SortedList<string, SPCommand>();
         private SortedList<string, Topic> _rtfTopics = new SortedList<string, Topic>();
         private bool _displayRefreshIcon = false;
-        private SPRTFConverter _rtfConverter = null;
 
         #endregion
 

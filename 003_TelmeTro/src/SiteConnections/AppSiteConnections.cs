@@ -114,7 +114,7 @@ namespace TelmeTro.SiteConnections
 			catch (Exception ex)
 			{
 				success = false;
-				ErrorHandling.HandleException(ex, Utils.StringFormat(TelmeTro.ErrMsg_ImportingSCs, ex.Message), true);
+				ErrorHandling.HandleException(ex, Utils.StringFormat(Res.ErrMsg_ImportingSCs, ex.Message), true);
 			}
 			return success;
 		}

@@ -20,8 +20,8 @@ namespace TelmeTro.SiteConnections
 		public frmSimpleEditSiteConnection(string defaultName, string defaultURL)
 		{
 			InitializeComponent();
-			lblName.Text = TelmeTro.SiteConnections_HeaderName;
-			lblUrl.Text = TelmeTro.SiteConnections_HeaderUrl;
+			lblName.Text = Res.SiteConnections_HeaderName;
+			lblUrl.Text = Res.SiteConnections_HeaderUrl;
 			this.Text = Utils.GetAppName();
 			txtName.Text = defaultName;
 			txtUrl.Text = defaultURL;
@@ -60,7 +60,7 @@ namespace TelmeTro.SiteConnections
 			string url = txtUrl.Text.Trim();
 			if (!Uri.TryCreate(url, UriKind.Absolute, out uri) || (uri.Scheme != Uri.UriSchemeHttp && uri.Scheme != Uri.UriSchemeHttps))
 			{
-				UIMessaging.ShowErrorMsg(Utils.StringFormat(TelmeTro.ErrMsg_CreatingSC, url));
+				UIMessaging.ShowErrorMsg(Utils.StringFormat(Res.ErrMsg_CreatingSC, url));
 				txtUrl.Focus();
 				return;
 			}

@@ -28,24 +28,24 @@ namespace TelmeTro.UI_Components
             _siteConnections = siteConnections;
             _allowedListTypes = allowedListTypes;
 
-            Text = sendTopics ? TelmeTro.SendToSPRibbon_SendBtnTitle : TelmeTro.Cmd_NewSPItem_Title;
+            Text = sendTopics ? Res.SendToSPRibbon_SendBtnTitle : Res.Cmd_NewSPItem_Title;
             Font = Utils.GetDefaultDialogFont();
             FormBorderStyle = FormBorderStyle.FixedDialog;
             MaximizeBox = MinimizeBox = ShowInTaskbar = false;
             StartPosition = FormStartPosition.CenterParent;
             ClientSize = new Size(360, 300);
 
-            Label lblSite = new Label { Text = TelmeTro.SPListViewBrowser_ChooseSite, Location = new Point(10, 10), AutoSize = true };
+            Label lblSite = new Label { Text = Res.SPListViewBrowser_ChooseSite, Location = new Point(10, 10), AutoSize = true };
             cboSiteConnections.SetBounds(10, 30, 340, 24);
             cboSiteConnections.DropDownStyle = ComboBoxStyle.DropDownList;
-            Label lblList = new Label { Text = TelmeTro.SPListViewBrowser_Prompt, Location = new Point(10, 62), AutoSize = true };
+            Label lblList = new Label { Text = Res.SPListViewBrowser_Prompt, Location = new Point(10, 62), AutoSize = true };
             lstLists.SetBounds(10, 82, 340, 170);
             lstLists.DisplayMember = "DisplayName";
-            btnOK.Text = TelmeTro.Wiz_Finish;
+            btnOK.Text = Res.Wiz_Finish;
             btnOK.SetBounds(190, 264, 75, 25);
             btnOK.DialogResult = DialogResult.OK;
             btnOK.Enabled = false;
-            btnCancel.Text = TelmeTro.Wiz_Cancel;
+            btnCancel.Text = Res.Wiz_Cancel;
             btnCancel.SetBounds(275, 264, 75, 25);
             btnCancel.DialogResult = DialogResult.Cancel;
             AcceptButton = btnOK;
@@ -95,7 +95,7 @@ namespace TelmeTro.UI_Components
             }
             catch (Exception ex)
             {
-                UIMessaging.ShowErrorMsg(TelmeTro.ErrMsg_ReadingSPLists + "  " + ex.Message);
+                UIMessaging.ShowErrorMsg(Res.ErrMsg_ReadingSPLists + "  " + ex.Message);
                 disposeRetriever();
             }
         }
@@ -114,7 +114,7 @@ namespace TelmeTro.UI_Components
             }
             else if (!_listsRetriever.Cancelled)
             {
-                UIMessaging.ShowErrorMsg(TelmeTro.ErrMsg_ReadingSPLists);
+                UIMessaging.ShowErrorMsg(Res.ErrMsg_ReadingSPLists);
             }
             disposeRetriever();
         }

@@ -90,7 +90,7 @@ namespace TelmeTro.Wizards.Stages
             get
             {
                 SummaryTextBuilder builder = new SummaryTextBuilder();
-                builder.addTextLine(TelmeTro.Summary_Lists_Header, 1);
+                builder.addTextLine(Res.Summary_Lists_Header, 1);
                 foreach (SPSiteListView siteListView in _syncDef.SiteListViews)
                 {
                     string text = siteListView.ListDisplayName;
@@ -123,8 +123,8 @@ namespace TelmeTro.Wizards.Stages
 
         protected override void initializeStageInfo()
         {
-            _stageInfo = new StageInfo(TelmeTro.Wiz_SelectLists_ShortTitle,
-                                        TelmeTro.Wiz_SelectLists_LongTitle,
+            _stageInfo = new StageInfo(Res.Wiz_SelectLists_ShortTitle,
+                                        Res.Wiz_SelectLists_LongTitle,
                                         "", StageKey);
         }
     }

@@ -49,7 +49,7 @@ namespace TelmeTro.Wizards.Stages
             get
             {
                 SummaryTextBuilder builder = new SummaryTextBuilder();
-                builder.addTextLine(TelmeTro.Summary_Sites_Header, 1);
+                builder.addTextLine(Res.Summary_Sites_Header, 1);
                 foreach (SPSiteConnection siteConnection in _syncDef.SiteConnections.Items)
                     builder.addTextLine(siteConnection.DisplayName + " (" + siteConnection.SiteUrl + ")", 1, Utils.DefaultSummaryIndent);
                 return builder.ToString();
@@ -68,8 +68,8 @@ namespace TelmeTro.Wizards.Stages
 
         protected override void initializeStageInfo()
         {
-            _stageInfo = new StageInfo(TelmeTro.Wiz_SelectMultipleSites_ShortTitle,
-                                        TelmeTro.Wiz_SelectMultipleSites_LongTitle,
+            _stageInfo = new StageInfo(Res.Wiz_SelectMultipleSites_ShortTitle,
+                                        Res.Wiz_SelectMultipleSites_LongTitle,
                                         "", StageKey);
         }
     }

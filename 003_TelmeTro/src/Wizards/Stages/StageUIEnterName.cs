@@ -14,7 +14,7 @@ namespace TelmeTro.Wizards.Stages
         {
             InitializeComponent();
             _model = stageModel;
-            lblPrompt.Text = TelmeTro.Wiz_EnterName_LongTitle;
+            lblPrompt.Text = Res.Wiz_EnterName_LongTitle;
         }
 
         protected override void modelToUI()

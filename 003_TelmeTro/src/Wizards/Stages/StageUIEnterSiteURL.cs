@@ -14,7 +14,7 @@ namespace TelmeTro.Wizards.Stages
         {
             InitializeComponent();
             _model = stageModel;
-            lblPrompt.Text = TelmeTro.Wiz_EnterSiteUrl;
+            lblPrompt.Text = Res.Wiz_EnterSiteUrl;
         }
 
         protected override BaseWizardStage getStageModel()

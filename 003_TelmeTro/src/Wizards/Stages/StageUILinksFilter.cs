@@ -21,7 +21,7 @@ namespace TelmeTro.Wizards.Stages
 
         void loadResources()
         {
-            lblCreatedBy.Text = TelmeTro.Filter_CreatedBy;
+            lblCreatedBy.Text = Res.Filter_CreatedBy;
         }
 
         protected override void initializeUI()

@@ -11,7 +11,7 @@ namespace TelmeTro.Wizards.Stages
             : base(stageModel)
         {
             InitializeComponent();
-            lblTitle.Text = TelmeTro.Wiz_ReviewAll_LongTitle;
+            lblTitle.Text = Res.Wiz_ReviewAll_LongTitle;
         }
 
         /// <summary>

@@ -46,10 +46,10 @@ namespace TelmeTro.Wizards.Stages
 
         private void loadResources()
         {
-            lblListPrompt.Text = TelmeTro.SPListViewBrowser_Prompt;
-            lblViewPrompt.Text = TelmeTro.SPListViewBrowser_ChooseView;
-            colList.Text = TelmeTro.Wiz_SelectLists_ShortTitle;
-            colSite.Text = TelmeTro.SiteConnections_HeaderName;
+            lblListPrompt.Text = Res.SPListViewBrowser_Prompt;
+            lblViewPrompt.Text = Res.SPListViewBrowser_ChooseView;
+            colList.Text = Res.Wiz_SelectLists_ShortTitle;
+            colSite.Text = Res.SiteConnections_HeaderName;
         }
 
         /// <summary>

@@ -31,9 +31,9 @@ namespace TelmeTro.Wizards.Stages
 
         private void loadResources()
         {
-            lblPrompt.Text = TelmeTro.Wiz_SelectMultipleSites_LongTitle;
-            chkIncludeSubSites.Text = TelmeTro.Wiz_SelectMultipleSites_IncludeSubSites;
-            btnAddSite.Text = TelmeTro.SiteConnections_Add;
+            lblPrompt.Text = Res.Wiz_SelectMultipleSites_LongTitle;
+            chkIncludeSubSites.Text = Res.Wiz_SelectMultipleSites_IncludeSubSites;
+            btnAddSite.Text = Res.SiteConnections_Add;
         }
 
         /// <summary>

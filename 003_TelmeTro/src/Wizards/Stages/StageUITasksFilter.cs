@@ -37,10 +37,10 @@ namespace TelmeTro.Wizards.Stages
 
         void loadResources()
         {
-            lblAssignedTo.Text = TelmeTro.Filter_AssignedTo;
-            lblDue.Text = TelmeTro.Filter_Due;
-            lblTextStatus.Text = TelmeTro.Filter_Status;
-            lblTextPriority.Text = TelmeTro.FilterPriority_Title;
+            lblAssignedTo.Text = Res.Filter_AssignedTo;
+            lblDue.Text = Res.Filter_Due;
+            lblTextStatus.Text = Res.Filter_Status;
+            lblTextPriority.Text = Res.FilterPriority_Title;
         }
 
         protected override void initializeUI()
@@ -48,9 +48,9 @@ namespace TelmeTro.Wizards.Stages
             base.initializeUI();
 
             _filterControls = new List<IUIFilter>();
-            filterUITextStatus.NoValueSelection = TelmeTro.FilterValue_GeneralAny;
+            filterUITextStatus.NoValueSelection = Res.FilterValue_GeneralAny;
             filterUITextStatus.ChoicesRetriever = _choicesRetriever;
-            filterUITextPriority.NoValueSelection = TelmeTro.Filter_Priority_Any;
+            filterUITextPriority.NoValueSelection = Res.Filter_Priority_Any;
             filterUITextPriority.ChoicesRetriever = _choicesRetriever;
             addFilterControl(filterAssignedTo);
             addFilterControl(filterDueDate);
