@@ -87,7 +87,7 @@ namespace TelmeTro
                     && MMTopic.IsSynchronizedTopic(topic))
                 {
                     string key = MMTopic.CreateQualifiedTopicKey(topic, CommandErrors.SPOperation.UpdateItem);
-                    new SPItemUpdater(MMUtils.GetMapIdentifier(topic.Document), topic.Guid, key, topic.Title.Text, null, false, new CommandErrors()).Execute();
+                    new SPItemUpdater(MMUtils.GetMapIdentifier(topic.Document), topic.Guid, key, topic.Text, null, false, new CommandErrors()).Execute();
                 }
                 else if (eventFlag == (int)MmDocumentEventFlags.mmEventFlagDocumentOpened && document != null
                     && IsEventEnabled(MmDocumentEventFlags.mmEventFlagDocumentOpened, null)

@@ -56,6 +56,7 @@ public class StartTests : IDisposable
         var professional = new ApplicationClass();
         professional.Documents.Add(true);
         addIn = AddIns.Connect(professional, typeof(TelmeTro.Connect).Assembly);
+        Pump(() => false, 2000);
         var command = professional.AllCommands.Items.First(c => c.Caption == "SharePoint");
         command.DoUpdateState(out _, out _);
         Assert.False(command.VisibleInRibbon);
@@ -94,6 +95,8 @@ public class StartTests : IDisposable
         var addIn = Connect(false);
         MMAppContext.Instance.AddInEnabled = true;
         _app.ProductExpired = false;
+        var map = (DocumentClass)_app.ActiveDocument;
+        map.Selected.Add(map.CentralTopic);
         var opened = new List<string>();
         var watcher = new System.Windows.Forms.Timer { Interval = 100 };
         watcher.Tick += (s, e) => { foreach (var f in Application.OpenForms.Cast<Form>().Where(f => f.Visible).ToArray()) { opened.Add(f.GetType().Name); f.Close(); } };
