@@ -2,6 +2,7 @@ using System;
 using System.Runtime.InteropServices;
 using Extensibility;
 using Elnerex.MindManager.Interop;
+using TelmeTro.Commands;
 using TelmeTro.MMHelpers;
 using TelmeTro.Utilities;
 
@@ -55,15 +56,18 @@ namespace TelmeTro
                 _optionPaneCreator = new MMOptionPaneCreator();
                 _optionPaneCreator.DoWorkInBackground = false;
                 _optionPaneCreator.StartWork();
+                _optionPaneCreator.OptionPaneControl.AddToHost(_app);
 
                 _hiveWorker = new SPHiveWorker();
                 _hiveWorker.StartWork();
 
                 _connectorTopic = new SPConnectorBusinessTopic(_app);
-                MMAppContext.Instance.DashboardBusinessTopic = new SPDashboardBusinessTopic(_app);
+                MMAppContext.Instance.DashboardBusinessTopic = new SPDashboardBusinessTopic();
+                MMAppContext.Instance.DashboardBusinessTopic.Connect(_app);
                 _linkedTopic = new SPLinkedBusinessTopic(_app);
                 _controlStrips = new SPAIControlStrips();
                 _controlStrips.Connect(_app);
+                SyncManager.Instance.InitializePeriodicRefresh();
             }
             catch (Exception ex)
             {
@@ -75,11 +79,13 @@ namespace TelmeTro
         {
             try
             {
+                SyncManager.Instance.DisablePeriodicRefresh();
                 if (_controlStrips != null) _controlStrips.Disconnect(_app);
                 if (_linkedTopic != null) _linkedTopic.Disconnect(_app);
                 if (MMAppContext.Instance.DashboardBusinessTopic != null) MMAppContext.Instance.DashboardBusinessTopic.Disconnect(_app);
                 if (_connectorTopic != null) _connectorTopic.Disconnect(_app);
                 if (_uiCommands != null) _uiCommands.CleanUp();
+                if (_optionPaneCreator != null && _optionPaneCreator.OptionPaneControl != null) _optionPaneCreator.OptionPaneControl.RemoveFromHost();
                 if (_reporters != null) _reporters.CleanUp();
                 foreach (SPAIBackGroundWorker worker in new SPAIBackGroundWorker[] { _activator, _uiCommands, _optionPaneCreator, _hiveWorker })
                 {

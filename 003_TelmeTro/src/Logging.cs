@@ -24,7 +24,6 @@ namespace TelmeTro
     private static bool sLogActive = true;
     private static string sPath = null;
     private const string logFileName = "TelmeTro.log";
-    private const string pathDelim = @"\";
     private const string SPConnMsgPrefix = "SPAI Message:  ";
     private const string ExceptionMsgPrefix = "Exception Message:  ";
     private const string StackTracePrefix = "Stack Trace:";
@@ -80,7 +79,7 @@ namespace TelmeTro
           }
           // sPath switches here from the directory to the full file path, which is what Path
           // returns afterwards.
-          sPath = sPath + pathDelim + logFileName;
+          sPath = System.IO.Path.Combine(sPath, logFileName);
 
           // File.Create truncates any existing log, so each initialization starts a fresh file.
           FileStream logFile = File.Create(sPath);

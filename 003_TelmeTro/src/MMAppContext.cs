@@ -38,7 +38,7 @@ namespace TelmeTro
 
         public MMEmbeddedBrowser EmbeddedBrowser { get; set; }
 
-        public TelmeTro.Data.SPCache SPCache { get; set; }
+        public TelmeTro.Data.SPCache SPCache { get; set; } = new TelmeTro.Data.SPCache();
 
         public SPDashboardBusinessTopic DashboardBusinessTopic { get; set; }
     }

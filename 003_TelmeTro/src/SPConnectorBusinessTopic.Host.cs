@@ -11,7 +11,7 @@ namespace TelmeTro
     /// </summary>
     public partial class SPConnectorBusinessTopic
     {
-        private const string ProgId = "TelmeTro.Connect";
+        private const string ProgId = TelmeTro.Connect.ProgId;
         private const string RibbonQueriesGroupUri = @"http://www.elnerex.com/MindManager/Ribbon/2007/QueriesGroup";
 
         public SPConnectorBusinessTopic(Application app)

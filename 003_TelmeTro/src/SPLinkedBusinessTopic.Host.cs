@@ -9,7 +9,7 @@ namespace TelmeTro
     /// </summary>
     public partial class SPLinkedBusinessTopic
     {
-        private const string ProgId = "TelmeTro.Connect";
+        private const string ProgId = TelmeTro.Connect.ProgId;
         private const string RibbonQueriesGroupUri = @"http://www.elnerex.com/MindManager/Ribbon/2007/QueriesGroup";
 
         public SPLinkedBusinessTopic(Application app)

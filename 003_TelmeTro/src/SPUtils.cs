@@ -465,6 +465,9 @@ namespace TelmeTro
         /// </summary>
         public static void AddPredicate(Query query, Predicate predicate)
         {
+            // A date range is stored under its name; SharePoint names the current week and month ThisWeek and ThisMonth.
+            if (predicate.Value == DynamicDateRange.Week.ToString() || predicate.Value == DynamicDateRange.Month.ToString())
+                predicate.Value = "This" + predicate.Value;
             Query.Conjunctions conjunction = query.Predicates.Count == 0 ? Query.Conjunctions.Begin : Query.Conjunctions.And;
             query.AddPredicate(conjunction, predicate);
         }

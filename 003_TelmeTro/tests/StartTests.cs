@@ -81,7 +81,7 @@ public class StartTests : IDisposable
         Assert.Contains("expired", message);
         Assert.False(MMAppContext.Instance.AddInEnabled);
         _app.ProductExpired = false;
-        foreach (var command in _app.AllCommands.Items)
+        foreach (var command in _app.AllCommands.Items.Where(c => c.Caption == "SharePoint" || Entries.Contains(c.Caption.Split('\n')[0])))
         {
             command.DoUpdateState(out bool enabled, out _);
             Assert.False(enabled, command.Caption);

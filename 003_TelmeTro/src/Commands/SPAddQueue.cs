@@ -41,7 +41,7 @@ namespace TelmeTro.Commands
 
                 if (includeSubTopics)
                 {
-                    foreach (Topic t in topic.SubTopics)
+                    foreach (Topic t in topic.get_SubTopics(false))
                     {
                         if (!excludeSelectedSubTopics || !t.IsSelected)
                         {                            

@@ -121,7 +121,7 @@ namespace TelmeTro.MMHelpers
                 SetVariation(topic, MMUtils.SPMapPartVariation.Normal, "", false, true);
             }
 
-            var subTopics = topic.SubTopics;
+            var subTopics = topic.get_SubTopics(false);
             foreach (Topic subTopic in subTopics)
             {
                 RevertVariations(subTopic);

@@ -18,7 +18,6 @@ namespace TelmeTro.Wizards.StageManagers
 		{ }
         protected override void finishStages()
         {
-            deriveSiteConnections(_syncDefinition);
         }
 		protected override void initializeData()
 		{

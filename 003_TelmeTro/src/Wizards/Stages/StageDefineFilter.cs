@@ -119,7 +119,8 @@ namespace TelmeTro.Wizards.Stages
 
 		protected override void syncDefinitionUpdated()
 		{
-			// Copies the definition's query into this stage, which also triggers a model update.
+			// Copies the definition's query and type into this stage, which also triggers a model update.
+			if (_syncDef.ObjectTypes.Count > 0) _filterType = _syncDef.ObjectTypes[0];
 			SPQuery = _syncDef.GetQuery();
 		}
 		protected override bool calculateCompleted()
