@@ -113,9 +113,9 @@ public class StartTests : IDisposable
             Pump(() => false, 1000);
 
             if (entry == "Help") Assert.Equal(398398, _app.HelpShown);
-            else if (entry == "New Dashboard") Assert.Equal(maps + 1, _app.Documents.Count);
+            else if (entry == "New Dashboard") Assert.True(opened.Contains("frmSyncDefinitionWizard") && _app.Documents.Count == maps, entry); // its wizard, closed: the new map goes
             else if (entry == "About") Assert.Contains("frmAbout", opened);
-            else Assert.Contains(opened, name => name != "MessageBoxForm");
+            else Assert.True(opened.Any(name => name != "MessageBoxForm"), entry + ": " + string.Join(", ", opened));
         }
         watcher.Dispose();
         AddIns.Disconnect(addIn);
