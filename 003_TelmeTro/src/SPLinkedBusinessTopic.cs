@@ -8,7 +8,7 @@ namespace TelmeTro
     /// Owns the registered linked-topic business type and the COM objects around it; Disconnect
     /// releases every one of them.
     /// </summary>
-    public class SPLinkedBusinessTopic
+    public partial class SPLinkedBusinessTopic
     {
         BusinessType _spaiLinkedBizType;
         
@@ -65,7 +65,7 @@ namespace TelmeTro
             }
             catch (System.Exception ex)
             {
-                UIMessaging.ShowEx(ex, TelmeTro.ErrMsg_RefreshingSelected);
+                UIMessaging.ShowEx(ex, Res.ErrMsg_RefreshingSelected);
             }
         }
 

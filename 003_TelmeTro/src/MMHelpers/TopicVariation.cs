@@ -121,7 +121,7 @@ namespace TelmeTro.MMHelpers
                 SetVariation(topic, MMUtils.SPMapPartVariation.Normal, "", false, true);
             }
 
-            var subTopics = topic.SubTopics;
+            var subTopics = topic.get_SubTopics(false);
             foreach (Topic subTopic in subTopics)
             {
                 RevertVariations(subTopic);
@@ -300,7 +300,7 @@ namespace TelmeTro.MMHelpers
                         // Blank Busy text falls back to the default refresh message.
                         if (Utils.IsBlank(variationText))
                         {
-                            variationText = TelmeTro.ActivityText_RefreshText;
+                            variationText = Res.ActivityText_RefreshText;
                         }
 
                         setTopicVariationText(aTopic, variationText, force);

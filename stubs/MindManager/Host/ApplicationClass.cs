@@ -54,13 +54,13 @@ namespace Elnerex.MindManager.Host
             return path + Path.DirectorySeparatorChar;
         }
 
-        public ControlStripTypeRegistry ControlStripTypeRegistry => null;
+        public ControlStripTypeRegistry ControlStripTypeRegistry => ControlStrips;
         public BusinessTypeRegistry BusinessTypeRegistry => BusinessTypes;
-        public OptionPanes OptionPanes => null;
-        public NotificationsDialog NotificationsDialog => null;
-        public CustomResourcesManager CustomResourcesManager => null;
+        public OptionPanes OptionPanes => OptionPaneList;
+        public NotificationsDialog NotificationsDialog => Notifications;
+        public CustomResourcesManager CustomResourcesManager => Resources;
         public object GetAddInByProgramId(string progId) => null;
-        public void ShowHelp(int helpId) { }
+        public void ShowHelp(int helpId) { HelpShown = helpId; }
 
         internal void Activate(DocumentClass document)
         {

@@ -31,6 +31,7 @@ namespace Elnerex.MindManager.Host
             _mapBar.Items.Add("Rename", null, (s, e) => _tree.SelectedNode?.BeginEdit());
             _mapBar.Items.Add("Delete", null, (s, e) => SelectedTopic?.Delete());
             _mapBar.Items.Add("Refresh", null, (s, e) => SelectedTopic?.Refresh());
+            _mapBar.Items.Add("Edit", null, (s, e) => SelectedTopic?.EditBusinessTopic());
             Controls.Add(_tree);
             Controls.Add(new Splitter { Dock = DockStyle.Right });
             Controls.Add(_panes);
@@ -40,6 +41,7 @@ namespace Elnerex.MindManager.Host
             _tree.AfterSelect += (s, e) => SelectInMap();
             _app.Changed += (s, e) => ShowMap();
             _app.Panes.Changed += (s, e) => ShowPanes();
+            _mapBar.Items.Add("Options", null, (s, e) => _app.OptionPaneList.ShowDialog(this));
             _timer.Tick += (s, e) => UpdateCommands(_ribbon.Items);
             _timer.Start();
         }
@@ -98,8 +100,8 @@ namespace Elnerex.MindManager.Host
                 {
                     command.DoUpdateState(out bool enabled, out bool isChecked);
                     item.Text = command.Caption?.Split('\n')[0];
-                    // A command left out of dynamic menus is not shown in a drop-down.
-                    if (item.OwnerItem != null) item.Available = command.VisibleInDynamicMenu;
+                    // A command left out of dynamic menus is not shown in a drop-down, nor one left out of the ribbon on it.
+                    item.Available = item.OwnerItem != null ? command.VisibleInDynamicMenu : command.VisibleInRibbon;
                     // A two-part button's drop-down stays open to its own commands while its top part is disabled.
                     item.Enabled = enabled || item is ToolStripSplitButton;
                     if (item is ToolStripSplitButton) item.ForeColor = enabled ? SystemColors.ControlText : SystemColors.GrayText;

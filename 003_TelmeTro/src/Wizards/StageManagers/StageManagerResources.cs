@@ -1,7 +1,6 @@
 using System.Windows.Forms;
 using TelmeTro.Data;
 using TelmeTro.Wizards.Stages;
-using TelmeTro.SharePoint;
 namespace TelmeTro.Wizards.StageManagers
 {
 	/// <summary>
@@ -19,7 +18,6 @@ namespace TelmeTro.Wizards.StageManagers
 		{ }
         protected override void finishStages()
         {
-            deriveSiteConnections(_syncDefinition);
         }
 		protected override void initializeData()
 		{

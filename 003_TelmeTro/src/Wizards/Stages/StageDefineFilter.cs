@@ -2,7 +2,6 @@ namespace TelmeTro.Wizards.Stages
 {
 	using System.Collections;
 	using System.Collections.Generic;
-	using MetaPage.MetaPageClient.Graphics;
 	using DraraVan;
 	using DraraVan.Connectors;
 	using TelmeTro.Data;
@@ -120,7 +119,8 @@ namespace TelmeTro.Wizards.Stages
 
 		protected override void syncDefinitionUpdated()
 		{
-			// Copies the definition's query into this stage, which also triggers a model update.
+			// Copies the definition's query and type into this stage, which also triggers a model update.
+			if (_syncDef.ObjectTypes.Count > 0) _filterType = _syncDef.ObjectTypes[0];
 			SPQuery = _syncDef.GetQuery();
 		}
 		protected override bool calculateCompleted()
@@ -139,8 +139,8 @@ namespace TelmeTro.Wizards.Stages
 		protected override void initializeStageInfo()
 		{
 			_stageInfo = new StageInfo(
-				TelmeTro.Wiz_DefineFilter_ShortTitle, 
-				TelmeTro.Wiz_DefineFilter_ShortTitle, 
+				Res.Wiz_DefineFilter_ShortTitle, 
+				Res.Wiz_DefineFilter_ShortTitle, 
 				"", StageKey);
 		}
 		#endregion Methods 
