@@ -14,6 +14,8 @@ namespace TelmeTro.Wizards.Stages
         {
             InitializeComponent();
             loadResources();
+            filterUIKeywords.KeywordAdded += new filterUIKeywords.KeywordAddedHandler(filterUIKeywords_KeywordsChanged);
+            filterUIKeywords.KeywordRemoved += new filterUIKeywords.KeywordRemovedHandler(filterUIKeywords_KeywordsChanged);
 
             _listType = List.ListTypes.Unknown;
             _retrieveChoicesFromSP = false;
@@ -22,6 +24,7 @@ namespace TelmeTro.Wizards.Stages
         void loadResources()
         {
             lblCreatedBy.Text = Res.Filter_CreatedBy;
+            filterUIKeywords.Prompt = Res.Filter_Keyword_SearchText;
         }
 
         /// <summary>
@@ -40,6 +43,11 @@ namespace TelmeTro.Wizards.Stages
             if (isOkay)
                 updateFilterDefined();
             return isOkay;
+        }
+
+        private void filterUIKeywords_KeywordsChanged(object sender, string keyword)
+        {
+            handleDataEntry();
         }
 
         private void updateFilterDefined()

@@ -1,0 +1,148 @@
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Text.RegularExpressions;
+using System.Threading;
+using System.Windows.Forms;
+using Elnerex.MindManager.Host;
+using Elnerex.MindManager.Interop;
+using TelmeTro;
+using TelmeTro.Data;
+using TelmeTro.MMActivation;
+using TelmeTro.MMHelpers;
+using TelmeTro.SiteConnections;
+using TelmeTro.Wizards;
+using Xunit;
+using Application = System.Windows.Forms.Application;
+using Control = System.Windows.Forms.Control;
+
+/// <summary>The definition wizard as the ribbon's entries open it, over the SharePoint stand-in on port 18512.</summary>
+public class WizardTests : IDisposable
+{
+    const string Site = "http://127.0.0.1:18512/sites/x";
+    static readonly string Root = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../.."));
+    readonly ApplicationClass _app = new ApplicationClass(MmEdition.mmEdition17Enterprise);
+    readonly Control _hostWindow = new Control();
+    readonly Process _sharePoint = Process.Start(new ProcessStartInfo("mono", $"\"{Root}/stubs/SharePoint/bin/Debug/net48/SharePointStub.exe\" 18512 \"{Root}/stubs/SharePoint/seed.xml\"") { UseShellExecute = false, RedirectStandardOutput = true });
+    readonly Extensibility.IDTExtensibility2 _addIn;
+
+    /// <summary>The add-in connected behind the licence check, with the stand-in's site among the user's connections.</summary>
+    public WizardTests()
+    {
+        SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
+        _hostWindow.CreateControl();
+        _app.hWnd = _hostWindow.Handle.ToInt32();
+        _app.Documents.Add(true);
+        new AddInLicensing(@"Software\Elnerex\MindManager\9\AddIns\Elnerex.TelmeTro.2", "", _app, MmLicense.mmLicensePublish, "").RemindAboutTrialExpiration = false;
+        _addIn = AddIns.Connect(_app, typeof(TelmeTro.Connect).Assembly);
+        Pump(() => false, 2000);
+        MMAppContext.Instance.AddInEnabled = true;
+        _app.ProductExpired = false;
+        AppSiteConnections.UIAddConnection("Project X", Site);
+    }
+
+    public void Dispose()
+    {
+        AddIns.Disconnect(_addIn);
+        _hostWindow.Dispose();
+        _sharePoint.Kill();
+    }
+
+    [Theory]
+    [InlineData("List", SyncDefinitionType.SharePointList)]
+    [InlineData("Custom List", SyncDefinitionType.SharePointCustomList)]
+    [InlineData("Calendar", SyncDefinitionType.MyCalendar)]
+    [InlineData("Tasks", SyncDefinitionType.MyTasks)]
+    [InlineData("Issues", SyncDefinitionType.Issues)]
+    [InlineData("Documents", SyncDefinitionType.SharePointDocuments)]
+    [InlineData("Images", SyncDefinitionType.Images)]
+    [InlineData("Search", SyncDefinitionType.SharePointSearch)]
+    [InlineData("Site Explorer", SyncDefinitionType.SiteExplorer)]
+    [InlineData("New Dashboard", SyncDefinitionType.Dashboard)]
+    [InlineData("Import Resources", SyncDefinitionType.ImportResources)]
+    [InlineData("Import Categories", SyncDefinitionType.ImportCategories)]
+    public void EachEntryWalksItsWizardToFinishAndStoresTheDefinition(string entry, SyncDefinitionType type)
+    {
+        var map = (DocumentClass)_app.ActiveDocument;
+        map.Selected.Add(map.CentralTopic);
+        SyncDefinition finished = null;
+        Drive(f =>
+        {
+            if (!(f is frmSyncDefinitionWizard wizard)) return false;
+            Pump(() => false, 1500);
+            var tree = All(f).OfType<TreeView>().FirstOrDefault(t => t.Visible);
+            if (tree != null && tree.Nodes.Count > 0) tree.Nodes[0].Checked = true;
+            var radios = All(f).OfType<RadioButton>().Where(r => r.Visible).ToList();
+            if (radios.Count > 0 && !radios.Any(r => r.Checked)) radios.OrderBy(r => r.Text != "Tasks").First().Checked = true;
+            foreach (var box in All(f).OfType<CheckBox>().Where(c => c.Visible && c.Text == "Tasks")) box.Checked = true;
+            foreach (var keywords in All(f).OfType<TelmeTro.Filter_Components.filterUIKeywords>().Where(k => k.Visible && !k.HasFilter))
+            {
+                All(keywords).OfType<TextBox>().First().Text = "plan";
+                Button(keywords, "btnAddKeyword").PerformClick();
+            }
+            foreach (var list in All(f).OfType<ListView>().Where(l => l.Visible && l.Items.Count > 0 && l.SelectedItems.Count == 0))
+            {
+                list.Items[0].Selected = true;
+                list.Items[0].Checked = true;
+            }
+            Pump(() => false, 1000);
+            Button next = Button(f, "btnNext"), finish = Button(f, "btnFinish");
+            if (next.Visible && next.Enabled) { next.PerformClick(); return false; }
+            Assert.True(finish.Enabled, entry + ": " + All(f).OfType<Label>().First(l => l.Visible).Text);
+            finished = wizard.SyncDef;
+            finish.PerformClick();
+            return true;
+        });
+        Command(entry).DoClick();
+        Pump(() => finished != null, 60000);
+        Pump(() => false, 2000);
+
+        Assert.Equal(type, finished.SyncDefType);
+        Assert.Equal(Site + "/", finished.SiteConnections.Items.Single().SiteUrl);
+        if (type == SyncDefinitionType.ImportResources || type == SyncDefinitionType.ImportCategories) return;
+        var topic = Topics(((Document)_app.ActiveDocument).CentralTopic).First(t => MMTopic.GetTopicAttrVal(t, MMTopic.TopicAttrs.SyncDefinition) != "");
+        Func<SyncDefinition, string> withoutDates = d => Regex.Replace(d.ToXml(), "<Last[^>]*>[^<]*</Last[^>]*>", "");
+        Assert.Equal(withoutDates(finished), withoutDates(MMUtils.GetSyncDefinition(topic, false)));
+        Assert.Contains("Project X", finished.Summary);
+    }
+
+    static IEnumerable<Topic> Topics(Topic topic) => new[] { topic }.Concat(topic.AllSubTopics.Cast<Topic>().SelectMany(Topics));
+
+    CommandClass Command(string entry) => _app.AllCommands.Items.First(c => c.Caption.Split('\n')[0] == entry);
+
+    static void Pump(Func<bool> done, int milliseconds)
+    {
+        DateTime end = DateTime.Now.AddMilliseconds(milliseconds);
+        while (!done() && DateTime.Now < end) { Application.DoEvents(); Thread.Sleep(20); }
+    }
+
+    static Button Button(Control form, string name) => All(form).OfType<Button>().First(b => b.Name == name);
+
+    static IEnumerable<Control> All(Control control) => control.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c)));
+
+    /// <summary>Hands each open form to the steps in turn; after 60 s every form is closed so no dialog waits forever.</summary>
+    static void Drive(params Func<Form, bool>[] steps)
+    {
+        int next = 0;
+        bool busy = false;
+        DateTime end = DateTime.Now.AddSeconds(60);
+        var timer = new System.Windows.Forms.Timer { Interval = 200 };
+        timer.Tick += (s, e) =>
+        {
+            if (busy) return;
+            var forms = Application.OpenForms.Cast<Form>().Where(f => f.Visible).ToArray();
+            if (next == steps.Length || DateTime.Now > end)
+            {
+                foreach (var f in forms) f.Close();
+                if (forms.Length == 0) timer.Dispose();
+                return;
+            }
+            busy = true;
+            try { if (forms.Any(f => steps[next](f))) next++; }
+            finally { busy = false; }
+        };
+        timer.Start();
+    }
+}
