@@ -48,6 +48,7 @@ public class WizardTests : IDisposable
         AddIns.Disconnect(_addIn);
         _hostWindow.Dispose();
         _sharePoint.Kill();
+        _sharePoint.WaitForExit();
     }
 
     [Theory]
@@ -101,11 +102,66 @@ public class WizardTests : IDisposable
 
         Assert.Equal(type, finished.SyncDefType);
         Assert.Equal(Site + "/", finished.SiteConnections.Items.Single().SiteUrl);
+        if (type == SyncDefinitionType.SharePointSearch) Assert.Contains("plan", finished.GetQuery().Keywords);
+        if (type == SyncDefinitionType.ImportCategories) // the chosen list's categories, read from SharePoint
+            Assert.Contains(MMUtils.GetMapMarkerGroup(_app.ActiveDocument, "Categories", false).Cast<MapMarker>(), m => m.Label == "Red" || m.Label == "News");
         if (type == SyncDefinitionType.ImportResources || type == SyncDefinitionType.ImportCategories) return;
         var topic = Topics(((Document)_app.ActiveDocument).CentralTopic).First(t => MMTopic.GetTopicAttrVal(t, MMTopic.TopicAttrs.SyncDefinition) != "");
         Func<SyncDefinition, string> withoutDates = d => Regex.Replace(d.ToXml(), "<Last[^>]*>[^<]*</Last[^>]*>", "");
         Assert.Equal(withoutDates(finished), withoutDates(MMUtils.GetSyncDefinition(topic, false)));
         Assert.Contains("Project X", finished.Summary);
+    }
+
+    [Fact]
+    public void NextWaitsForASiteAndCancelStoresNothing()
+    {
+        var syncDef = new SyncDefinition(SyncDefinitionType.SharePointList);
+        var states = new List<bool>();
+        Drive(f =>
+        {
+            if (!(f is frmSyncDefinitionWizard)) return false;
+            Pump(() => false, 1000);
+            states.Add(Button(f, "btnNext").Enabled);
+            All(f).OfType<TreeView>().First().Nodes[0].Checked = true;
+            Pump(() => false, 500);
+            states.Add(Button(f, "btnNext").Enabled);
+            Button(f, "btnCancel").PerformClick();
+            return true;
+        });
+        Assert.Equal(DialogResult.Cancel, MMUtils.EditSyncDefinition(syncDef, 0));
+        Assert.Equal(new[] { false, true }, states);
+    }
+
+    [Fact]
+    public void SiteConnectionsAreStoredForTheUserAndFoundByUrlNameOrKey()
+    {
+        var stored = SPSiteConnections.Load(MMUtils.GetSiteConnectionsFilePath());
+        var connection = stored.GetSiteConnectionByUrl(Site.ToUpper());
+        Assert.Equal("Project X", connection.DisplayName);
+        Assert.Same(connection, stored.GetSiteConnectionByName("Project X"));
+        Assert.Same(connection, stored.GetSiteConnection(connection.Key));
+        Assert.Same(AppSiteConnections.Connections.GetSiteConnectionByUrl(Site), AppSiteConnections.UIAddConnection("Again", Site + "/"));
+
+        DateTime attempt = new DateTime(2024, 5, 1, 8, 0, 0, DateTimeKind.Utc);
+        Assert.True(AppSiteConnections.UpdateLastAttemptDate(Site, attempt));
+        Assert.False(AppSiteConnections.UpdateLastAttemptDate("http://127.0.0.1:18512/sites/none", attempt));
+        Assert.Equal(attempt, SPSiteConnections.Load(MMUtils.GetSiteConnectionsFilePath()).GetSiteConnectionByUrl(Site).LastConnectionAttempt.ToUniversalTime());
+    }
+
+    [Fact]
+    public void ATopicWhoseDefinitionCannotBeReadGetsANewOneOfItsMapPartType()
+    {
+        var topic = ((DocumentClass)_app.ActiveDocument).CentralTopic;
+        var syncDef = new SyncDefinition(SyncDefinitionType.Issues);
+        syncDef.SiteConnections.AddSiteConnection("Project X", Site, false);
+        SyncDefinition.StoreWithTopic(topic, syncDef, true);
+        Assert.Equal(syncDef.ToXml(), MMUtils.GetSyncDefinition(topic, false).ToXml());
+
+        MMTopic.SetTopicAttrVal(topic, MMTopic.TopicAttrs.SyncDefinition, "<SyncDefinition");
+        MMTopic.SetTopicAttrVal(topic, "MapPartType", "Images");
+        var read = MMUtils.GetSyncDefinition(topic, false);
+        Assert.Equal(SyncDefinitionType.Images, read.SyncDefType);
+        Assert.Empty(read.SiteConnections.Items);
     }
 
     static IEnumerable<Topic> Topics(Topic topic) => new[] { topic }.Concat(topic.AllSubTopics.Cast<Topic>().SelectMany(Topics));
