@@ -69,6 +69,7 @@ public class WizardTests : IDisposable
         var map = (DocumentClass)_app.ActiveDocument;
         map.Selected.Add(map.CentralTopic);
         SyncDefinition finished = null;
+        string stuck = "the wizard did not open";
         Drive(f =>
         {
             if (!(f is frmSyncDefinitionWizard wizard)) return false;
@@ -91,7 +92,8 @@ public class WizardTests : IDisposable
             Pump(() => false, 1000);
             Button next = Button(f, "btnNext"), finish = Button(f, "btnFinish");
             if (next.Visible && next.Enabled) { next.PerformClick(); return false; }
-            Assert.True(finish.Enabled, entry + ": " + All(f).OfType<Label>().First(l => l.Visible).Text);
+            stuck = "stuck at " + All(f).OfType<Label>().First(l => l.Visible).Text;
+            if (!finish.Enabled) return false;
             finished = wizard.SyncDef;
             finish.PerformClick();
             return true;
@@ -100,6 +102,7 @@ public class WizardTests : IDisposable
         Pump(() => finished != null, 60000);
         Pump(() => false, 2000);
 
+        Assert.True(finished != null, stuck);
         Assert.Equal(type, finished.SyncDefType);
         Assert.Equal(Site + "/", finished.SiteConnections.Items.Single().SiteUrl);
         if (type == SyncDefinitionType.SharePointSearch) Assert.Contains("plan", finished.GetQuery().Keywords);
