@@ -84,6 +84,8 @@ public class WizardTests : IDisposable
                 All(keywords).OfType<TextBox>().First().Text = "plan";
                 Button(keywords, "btnAddKeyword").PerformClick();
             }
+            foreach (var status in All(f).OfType<ComboBox>().Where(c => c.Visible && c.Items.Cast<object>().Any(o => o.ToString() == "Completed")))
+                status.SelectedIndex = status.Items.Cast<object>().ToList().FindIndex(o => o.ToString() == "Completed");
             foreach (var list in All(f).OfType<ListView>().Where(l => l.Visible && l.Items.Count > 0 && l.SelectedItems.Count == 0))
             {
                 list.Items[0].Selected = true;
@@ -106,6 +108,7 @@ public class WizardTests : IDisposable
         Assert.Equal(type, finished.SyncDefType);
         Assert.Equal(Site + "/", finished.SiteConnections.Items.Single().SiteUrl);
         if (type == SyncDefinitionType.SharePointSearch) Assert.Contains("plan", finished.GetQuery().Keywords);
+        if (type == SyncDefinitionType.SharePointList) Assert.Contains("Completed", finished.GetQuery().ToXml()); // a status the stand-in's list offers
         if (type == SyncDefinitionType.ImportCategories) // the chosen list's categories, read from SharePoint
             Assert.Contains(MMUtils.GetMapMarkerGroup(_app.ActiveDocument, "Categories", false).Cast<MapMarker>(), m => m.Label == "Red" || m.Label == "News");
         if (type == SyncDefinitionType.ImportResources || type == SyncDefinitionType.ImportCategories) return;
