@@ -139,6 +139,39 @@ public class WizardTests : IDisposable
     }
 
     [Fact]
+    public void TheSitesStageAddsASiteConnectionForTheUser()
+    {
+        int roots = 0;
+        Drive(f =>
+        {
+            if (!(f is frmSyncDefinitionWizard)) return false;
+            Pump(() => false, 1000);
+            f.BeginInvoke((Action)(() => Button(f, "btnAddSite").PerformClick()));
+            return true;
+        }, f =>
+        {
+            if (!(f is frmSimpleEditSiteConnection)) return false;
+            All(f).OfType<TextBox>().First(t => t.Name == "txtName").Text = "Design";
+            All(f).OfType<TextBox>().First(t => t.Name == "txtUrl").Text = Site + "/design";
+            Button(f, "btnOK").PerformClick();
+            return true;
+        }, f =>
+        {
+            if (!(f is frmSyncDefinitionWizard) || Application.OpenForms.OfType<frmSimpleEditSiteConnection>().Any(d => d.Visible)) return false;
+            Pump(() => false, 1000);
+            roots = All(f).OfType<TreeView>().First().Nodes.Count;
+            Button(f, "btnCancel").PerformClick();
+            return true;
+        });
+        MMUtils.EditSyncDefinition(new SyncDefinition(SyncDefinitionType.SharePointList), 0);
+        var added = SPSiteConnections.Load(MMUtils.GetSiteConnectionsFilePath()).GetSiteConnectionByUrl(Site + "/design");
+        AppSiteConnections.Connections.Remove(added.Key);
+        AppSiteConnections.Store();
+        Assert.Equal("Design", added.DisplayName);
+        Assert.Equal(2, roots);
+    }
+
+    [Fact]
     public void SiteConnectionsAreStoredForTheUserAndFoundByUrlNameOrKey()
     {
         var stored = SPSiteConnections.Load(MMUtils.GetSiteConnectionsFilePath());
