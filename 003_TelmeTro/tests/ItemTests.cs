@@ -1,0 +1,127 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Threading;
+using System.Windows.Forms;
+using Elnerex.MindManager.Host;
+using Elnerex.MindManager.Interop;
+using SharePointStub;
+using TelmeTro;
+using TelmeTro.MMActivation;
+using TelmeTro.MMHelpers;
+using TelmeTro.SiteConnections;
+using Xunit;
+using Application = System.Windows.Forms.Application;
+using Control = System.Windows.Forms.Control;
+
+/// <summary>Items, write-back, dashboards, options and the activity window of TelmeTro against the SharePoint stand-in (port 18514).</summary>
+public class ItemTests : IDisposable
+{
+    const string SettingsRegPath = @"Software\Elnerex\MindManager\9\AddIns\Elnerex.TelmeTro.2";
+    const string SiteUrl = "http://127.0.0.1:18514/sites/x";
+    readonly ApplicationClass _app = new ApplicationClass(MmEdition.mmEdition17Enterprise);
+    readonly Control _hostWindow = new Control();
+    readonly SharePointServer _server = new SharePointServer(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "seed14.xml"));
+    readonly Extensibility.IDTExtensibility2 _addIn;
+
+    /// <summary>A map in an Enterprise host with the add-in connected behind the licence check, and a site connection to the stand-in.</summary>
+    public ItemTests()
+    {
+        SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
+        _hostWindow.CreateControl();
+        _app.hWnd = _hostWindow.Handle.ToInt32();
+        _app.Documents.Add(true);
+        _server.Start(18514);
+        new AddInLicensing(SettingsRegPath, "", _app, MmLicense.mmLicensePublish, "").RemindAboutTrialExpiration = false;
+        _addIn = AddIns.Connect(_app, typeof(TelmeTro.Connect).Assembly);
+        Pump(() => false, 1500);
+        MMAppContext.Instance.AddInEnabled = true;
+        _app.ProductExpired = false;
+        _app.TrialExpired = false;
+        AppSiteConnections.UIAddConnection("Project X", SiteUrl);
+    }
+
+    public void Dispose()
+    {
+        foreach (Form f in Application.OpenForms.Cast<Form>().ToArray()) f.Close();
+        AddIns.Disconnect(_addIn);
+        _server.Stop();
+        _hostWindow.Dispose();
+    }
+
+    [Fact]
+    public void SendToSharePointMakesItemsOfThePickedListAndLinksTheTopics()
+    {
+        var map = (DocumentClass)_app.ActiveDocument;
+        var topics = new[] { map.CentralTopic.AddSubTopic("Buy paint"), map.CentralTopic.AddSubTopic("Call Bo") };
+        foreach (var t in topics) map.Selected.Add(t);
+        Drive(f =>
+        {
+            var lists = All(f).OfType<ListBox>().FirstOrDefault();
+            if (lists == null || lists.Items.Count == 0) return false;
+            lists.SelectedItem = lists.Items.Cast<DraraVan.Connectors.List>().Single(l => l.DisplayName == "Notes");
+            Click(f, "Finish");
+            return true;
+        });
+        Run("Send to SharePoint");
+
+        Pump(() => Items("Notes").Contains("Call Bo") && topics.All(t => MMTopic.GetSPItemURL(t) != ""), 15000);
+        Assert.Contains("ows_Title=\"Buy paint\"", Items("Notes"));
+        Assert.All(topics, t => Assert.True(MMTopic.GetSPItemURL(t) != ""));
+    }
+
+    void Run(string caption)
+    {
+        var command = _app.AllCommands.Items.First(c => c.Caption.Split('\n')[0] == caption);
+        command.DoUpdateState(out bool enabled, out _);
+        Assert.True(enabled, caption);
+        command.DoClick();
+    }
+
+    /// <summary>The list's items as the stand-in answers them.</summary>
+    static string Items(string list)
+    {
+        using (var client = new WebClient())
+        {
+            client.Headers["Content-Type"] = "text/xml";
+            return client.UploadString(SiteUrl + "/_vti_bin/lists.asmx", "<s:Envelope xmlns:s=\"http://schemas.xmlsoap.org/soap/envelope/\"><s:Body>" +
+                "<GetListItems xmlns=\"http://schemas.microsoft.com/sharepoint/soap/\"><listName>" + list + "</listName></GetListItems></s:Body></s:Envelope>");
+        }
+    }
+
+    static void Pump(Func<bool> done, int milliseconds)
+    {
+        DateTime end = DateTime.Now.AddMilliseconds(milliseconds);
+        while (!done() && DateTime.Now < end)
+        {
+            Application.DoEvents();
+            Thread.Sleep(20);
+        }
+    }
+
+    static void Click(Form form, string text) => All(form).OfType<Button>().First(b => b.Name == text || b.Text == text).PerformClick();
+
+    static IEnumerable<Control> All(Control control) => control.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c)));
+
+    /// <summary>Hands each open form to the steps in turn; after 20 s every form is closed so no dialog waits forever.</summary>
+    static void Drive(params Func<Form, bool>[] steps)
+    {
+        int next = 0;
+        DateTime end = DateTime.Now.AddSeconds(20);
+        var timer = new System.Windows.Forms.Timer { Interval = 100 };
+        timer.Tick += (s, e) =>
+        {
+            var forms = Application.OpenForms.Cast<Form>().Where(f => f.Visible).ToArray();
+            if (next == steps.Length || DateTime.Now > end)
+            {
+                foreach (var f in forms) f.Close();
+                if (forms.Length == 0) timer.Dispose();
+                return;
+            }
+            if (forms.Any(f => steps[next](f))) next++;
+        };
+        timer.Start();
+    }
+}
