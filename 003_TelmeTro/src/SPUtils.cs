@@ -199,7 +199,7 @@ namespace TelmeTro
 
         public static string CreateQualifiedServerID(string listID, Item item)
         {
-            return listID + MMHelpers.MMTopic.QualifiedKeyDelim + item.ID;
+            return listID + item.ID; // SPItemUpdater reads the item ID after the list ID's closing brace
         }
 
         /// <summary>
@@ -593,7 +593,7 @@ namespace TelmeTro
             if (values.TryGetValue(TaskData.cDueDate, out value) && value is DateTime)
                 task.FinishDateTime = (DateTime)value;
             if (values.TryGetValue(TaskData.cPercentComplete, out value) && value != null)
-                task.PercentComplete = Math.Max(0.0, Convert.ToDouble(value));
+                task.PercentComplete = Math.Max(0.0, Convert.ToDouble(value)) / 100; // the map's 0-100, SharePoint's fraction
             if (values.TryGetValue(TaskData.cAssignedTo, out value))
                 task.AssignedTo = getAssignedMembers(site, value as string, matchedResourceNames);
 

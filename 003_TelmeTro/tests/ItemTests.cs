@@ -11,6 +11,7 @@ using SharePointStub;
 using TelmeTro;
 using TelmeTro.MMActivation;
 using TelmeTro.MMHelpers;
+using TelmeTro.SharePointItems;
 using TelmeTro.SiteConnections;
 using Xunit;
 using Application = System.Windows.Forms.Application;
@@ -57,20 +58,50 @@ public class ItemTests : IDisposable
         var map = (DocumentClass)_app.ActiveDocument;
         var topics = new[] { map.CentralTopic.AddSubTopic("Buy paint"), map.CentralTopic.AddSubTopic("Call Bo") };
         foreach (var t in topics) map.Selected.Add(t);
-        Drive(f =>
-        {
-            var lists = All(f).OfType<ListBox>().FirstOrDefault();
-            if (lists == null || lists.Items.Count == 0) return false;
-            lists.SelectedItem = lists.Items.Cast<DraraVan.Connectors.List>().Single(l => l.DisplayName == "Notes");
-            Click(f, "Finish");
-            return true;
-        });
+        PickList("Notes");
         Run("Send to SharePoint");
 
         Pump(() => Items("Notes").Contains("Call Bo") && topics.All(t => MMTopic.GetSPItemURL(t) != ""), 15000);
         Assert.Contains("ows_Title=\"Buy paint\"", Items("Notes"));
         Assert.All(topics, t => Assert.True(MMTopic.GetSPItemURL(t) != ""));
     }
+
+    [Fact]
+    public void AnEditedLinkedTaskTopicIsWrittenBackField()
+    {
+        var map = (DocumentClass)_app.ActiveDocument;
+        var topic = map.CentralTopic.AddSubTopic("Paint");
+        PickList("Tasks");
+        SPItem.DialogCreate(_app, AppSiteConnections.Connections, null, new List<DraraVan.Connectors.List.ListTypes> { DraraVan.Connectors.List.ListTypes.Tasks }, null, false, new List<Topic> { topic });
+        Pump(() => MMTopic.GetSPItemURL(topic) != "", 15000);
+        Assert.Contains("ows_Title=\"Paint\"", Items("Tasks"));
+
+        topic.Task.Priority = MmTaskPriority.mmTaskPriority1;
+        topic.Task.Complete = 50;
+        topic.Task.StartDate = new DateTime(2024, 5, 6);
+        topic.Task.DueDate = new DateTime(2024, 5, 10);
+        topic.Task.Resources = "Bo Berg";
+        topic.Notes.Text = "Two coats";
+        topic.Text = "Paint the hall";
+        Pump(() => Items("Tasks").Contains("Paint the hall"), 15000);
+        string item = Items("Tasks").Split(new[] { "<z:row" }, StringSplitOptions.None).Single(r => r.Contains("Paint the hall"));
+        Assert.Contains("ows_Priority=\"(1) High\"", item);
+        Assert.Contains("ows_PercentComplete=\"0.5", item);
+        Assert.Contains("ows_StartDate=\"2024-05-06", item);
+        Assert.Contains("ows_DueDate=\"2024-05-10", item);
+        Assert.Contains("ows_AssignedTo=\"2;#Bo Berg\"", item);
+        Assert.Contains("ows_Body=\"Two coats", item);
+    }
+
+    /// <summary>The dialog of SPItem.DialogCreate: the stand-in's site, then the list.</summary>
+    static void PickList(string title) => Drive(f =>
+    {
+        var lists = All(f).OfType<ListBox>().FirstOrDefault();
+        if (lists == null || lists.Items.Count == 0) return false;
+        lists.SelectedItem = lists.Items.Cast<DraraVan.Connectors.List>().Single(l => l.DisplayName == title);
+        Click(f, "Finish");
+        return true;
+    });
 
     void Run(string caption)
     {

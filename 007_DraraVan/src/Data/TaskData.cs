@@ -353,6 +353,9 @@ namespace DraraVan.Data
 					columnData.Add(new Choice(cStatus), Status);
 			}
 
+			if (AssignedToModified && mSPItem.Schema.ContainsKey(cAssignedTo))
+				columnData.Add(mSPItem.Schema[cAssignedTo], AssignedTo);
+
 			return columnData;
 		}
 		
