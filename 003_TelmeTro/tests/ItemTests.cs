@@ -64,6 +64,12 @@ public class ItemTests : IDisposable
         Pump(() => Items("Notes").Contains("Call Bo") && topics.All(t => MMTopic.GetSPItemURL(t) != ""), 15000);
         Assert.Contains("ows_Title=\"Buy paint\"", Items("Notes"));
         Assert.All(topics, t => Assert.True(MMTopic.GetSPItemURL(t) != ""));
+
+        map.Selected.RemoveAll();
+        map.Selected.Add(topics[1]);
+        var editLink = _app.AllCommands.Items.Single(c => c.Name == "SPGotoEditLink");
+        editLink.DoUpdateState(out _, out _);
+        Assert.Contains(SiteUrl + "/Lists/Notes/EditForm.aspx?ID=2", editLink.ToolTip);
     }
 
     [Fact]

@@ -63,6 +63,17 @@ namespace TelmeTro.MMHelpers
 
             //Register control strips.
             registerExternalSPControlStrip();
+
+            _cmdGotoViewLink = app.Commands.Add(TelmeTro.Connect.ProgId, "SPGotoViewLink");
+            _cmdGotoViewLink.Caption = "View";
+            _cmdGotoViewLink.Click += _cmdGotoViewLink_Click;
+            _cmdGotoViewLink.UpdateState += _cmdGotoViewLink_UpdateState;
+            _cmdGotoViewLink.UpdateCommand += _cmdGotoViewLink_UpdateCommand;
+            _cmdGotoEditLink = app.Commands.Add(TelmeTro.Connect.ProgId, "SPGotoEditLink");
+            _cmdGotoEditLink.Caption = "Edit";
+            _cmdGotoEditLink.Click += _cmdGotoEditLink_Click;
+            _cmdGotoEditLink.UpdateState += _cmdGotoEditLink_UpdateState;
+            _cmdGotoEditLink.UpdateCommand += _cmdGotoEditLink_UpdateCommand;
             
             //Icon tooltip
             Logging.Log("Setting control strip friendly name.");
