@@ -99,6 +99,29 @@ public class ItemTests : IDisposable
         Assert.Contains("ows_Body=\"Two coats", item);
     }
 
+    [Fact]
+    public void NewDashboardGetsItsFourPartsFromTheSitesChosen()
+    {
+        int maps = _app.Documents.Count;
+        Drive(f =>
+        {
+            var sites = All(f).OfType<TreeView>().FirstOrDefault();
+            if (sites == null || sites.Nodes.Count == 0) return false;
+            sites.Nodes[0].Checked = true;
+            Click(f, "Finish");
+            return true;
+        });
+        Run("New Dashboard");
+        Pump(() => _app.Documents.Count > maps && ((DocumentClass)_app.ActiveDocument).CentralTopic.AllSubTopics.Cast<Topic>().Count(t => t.Text == "No Matches" || t.Text == "Write the plan") == 4, 10000);
+        var map = (DocumentClass)_app.ActiveDocument;
+        Assert.Equal(maps + 1, _app.Documents.Count);
+        var parts = map.CentralTopic.get_SubTopics().Cast<Topic>().ToList();
+        Assert.Equal(new[] { "My Tasks", "This Week", "My Issues", "This Month" }, parts.Select(p => p.Text));
+        // Ann, the stand-in's user, has one task; the seed has nothing due now.
+        Assert.Equal(new[] { "Write the plan" }, parts[0].get_SubTopics().Cast<Topic>().Select(t => t.Text));
+        Assert.All(parts.Skip(1), p => Assert.Equal("No Matches", p.get_SubTopics().Cast<Topic>().Single().Text));
+    }
+
     /// <summary>The dialog of SPItem.DialogCreate: the stand-in's site, then the list.</summary>
     static void PickList(string title) => Drive(f =>
     {
