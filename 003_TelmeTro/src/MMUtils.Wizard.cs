@@ -31,16 +31,13 @@ namespace TelmeTro
 
         /// <summary>
         /// Edits a definition that no topic holds (the imports). Finishing an import of resources
-        /// connects to the chosen sites, which fills their resource lists.
+        /// imports the chosen sites' members into the host's resource lists.
         /// </summary>
         public static DialogResult EditSyncDefinition(SyncDefinition syncDef, int startingStage)
         {
             DialogResult result = showWizard(syncDef, startingStage);
             if (result == DialogResult.OK && syncDef.SyncDefType == SyncDefinitionType.ImportResources)
-            {
-                foreach (SPSiteConnection siteConnection in syncDef.SiteConnections.Items)
-                    siteConnection.Authenticate(AppSiteConnections.Connections, false);
-            }
+                ImportResources(syncDef);
             return result;
         }
 

@@ -103,14 +103,7 @@ public class ItemTests : IDisposable
     public void NewDashboardGetsItsFourPartsFromTheSitesChosen()
     {
         int maps = _app.Documents.Count;
-        Drive(f =>
-        {
-            var sites = All(f).OfType<TreeView>().FirstOrDefault();
-            if (sites == null || sites.Nodes.Count == 0) return false;
-            sites.Nodes[0].Checked = true;
-            Click(f, "Finish");
-            return true;
-        });
+        ChooseSite();
         Run("New Dashboard");
         Pump(() => _app.Documents.Count > maps && ((DocumentClass)_app.ActiveDocument).CentralTopic.AllSubTopics.Cast<Topic>().Count(t => t.Text == "No Matches" || t.Text == "Write the plan") == 4, 10000);
         var map = (DocumentClass)_app.ActiveDocument;
@@ -121,6 +114,58 @@ public class ItemTests : IDisposable
         Assert.Equal(new[] { "Write the plan" }, parts[0].get_SubTopics().Cast<Topic>().Select(t => t.Text));
         Assert.All(parts.Skip(1), p => Assert.Equal("No Matches", p.get_SubTopics().Cast<Topic>().Single().Text));
     }
+
+    [Fact]
+    public void ImportResourcesFillsTheHostsResourceListWithTheSiteMembers()
+    {
+        ChooseSite();
+        Run("Import Resources");
+        var manager = (CustomResourcesManagerClass)_app.CustomResourcesManager;
+        Func<string[]> names = () => manager.Lists.Values.SelectMany(l => l.Cast<CustomResource>()).Select(r => r.DisplayName).ToArray();
+        Pump(() => names().Length == 2, 10000);
+        Assert.Equal(new[] { "Ann Smith", "Bo Berg" }, names().OrderBy(n => n));
+        Assert.Equal(SiteUrl + "/", manager.Lists.Keys.Single());
+    }
+
+    [Fact]
+    public void ImportCategoriesPutsTheListsCategoriesInTheMapsMarkerGroup()
+    {
+        Drive(f =>
+        {
+            var sites = All(f).OfType<TreeView>().FirstOrDefault();
+            if (sites == null || sites.Nodes.Count == 0) return false;
+            sites.Nodes[0].Checked = true;
+            Click(f, "Next >");
+            return true;
+        }, f =>
+        {
+            var lists = All(f).OfType<ListView>().FirstOrDefault();
+            var tasks = lists?.Items.Cast<ListViewItem>().FirstOrDefault(i => i.Text == "Tasks");
+            if (tasks == null) return false;
+            tasks.Checked = tasks.Selected = true;
+            return true;
+        }, f =>
+        {
+            var views = All(f).OfType<ComboBox>().FirstOrDefault();
+            if (views == null || views.Items.Count == 0) return false;
+            Click(f, "Finish");
+            return true;
+        });
+        Run("Import Categories");
+        Func<string[]> labels = () => MMUtils.GetMapMarkerGroup(_app.ActiveDocument, "Categories", false)?.Cast<MapMarker>().Select(m => m.Label).ToArray();
+        Pump(() => labels() != null, 10000);
+        Assert.Equal(new[] { "Red", "Blue" }, labels());
+    }
+
+    /// <summary>The wizard's sites: the stand-in's site, then Finish.</summary>
+    static void ChooseSite() => Drive(f =>
+    {
+        var sites = All(f).OfType<TreeView>().FirstOrDefault();
+        if (sites == null || sites.Nodes.Count == 0) return false;
+        sites.Nodes[0].Checked = true;
+        Click(f, "Finish");
+        return true;
+    });
 
     /// <summary>The dialog of SPItem.DialogCreate: the stand-in's site, then the list.</summary>
     static void PickList(string title) => Drive(f =>
