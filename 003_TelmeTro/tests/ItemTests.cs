@@ -157,6 +157,33 @@ public class ItemTests : IDisposable
         Assert.Equal(new[] { "Red", "Blue" }, labels());
     }
 
+    [Fact]
+    public void OptionsAreStoredAndReadBack()
+    {
+        bool refresh = TelmeTro.Properties.Settings.Default.RefreshOnMapOpen;
+        bool? shown = null;
+        Drive(f =>
+        {
+            if (f.Text != "Options") return false;
+            All(f).OfType<CheckBox>().Single(c => c.Name == "chkRefreshOnOpen").Checked = !refresh;
+            All(f).OfType<RadioButton>().Single(c => c.Name == "rbtnOpenItemInEditMode").Checked = true;
+            Click(f, "OK");
+            return true;
+        }, f =>
+        {
+            if (f.Text != "Options") return false;
+            shown = All(f).OfType<CheckBox>().Single(c => c.Name == "chkRefreshOnOpen").Checked;
+            Click(f, "Cancel");
+            return true;
+        });
+        Assert.Equal(DialogResult.OK, _app.OptionPaneList.ShowDialog(null));
+        TelmeTro.Properties.Settings.Default.Reload();
+        Assert.Equal(!refresh, TelmeTro.Properties.Settings.Default.RefreshOnMapOpen);
+        Assert.True(TelmeTro.Properties.Settings.Default.DefaultItemURLIsEdit);
+        _app.OptionPaneList.ShowDialog(null);
+        Assert.Equal(!refresh, shown);
+    }
+
     /// <summary>The wizard's sites: the stand-in's site, then Finish.</summary>
     static void ChooseSite() => Drive(f =>
     {
