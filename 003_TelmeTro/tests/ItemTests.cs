@@ -25,7 +25,7 @@ public class ItemTests : IDisposable
     readonly ApplicationClass _app = new ApplicationClass(MmEdition.mmEdition17Enterprise);
     readonly Control _hostWindow = new Control();
     readonly SharePointServer _server = new SharePointServer(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "seed14.xml"));
-    readonly Extensibility.IDTExtensibility2 _addIn;
+    Extensibility.IDTExtensibility2 _addIn;
 
     /// <summary>A map in an Enterprise host with the add-in connected behind the licence check, and a site connection to the stand-in.</summary>
     public ItemTests()
@@ -35,6 +35,7 @@ public class ItemTests : IDisposable
         _app.hWnd = _hostWindow.Handle.ToInt32();
         _app.Documents.Add(true);
         _server.Start(18514);
+        MMAppContext.Instance.SPCache = new TelmeTro.Data.SPCache(); // the cache of a fresh start, not the last test's stand-in
         new AddInLicensing(SettingsRegPath, "", _app, MmLicense.mmLicensePublish, "").RemindAboutTrialExpiration = false;
         _addIn = AddIns.Connect(_app, typeof(TelmeTro.Connect).Assembly);
         Pump(() => false, 1500);
@@ -184,6 +185,47 @@ public class ItemTests : IDisposable
         Assert.Equal(!refresh, shown);
     }
 
+    [Fact]
+    public void TheActivityWindowShowsTheWorkAndClearsAndLoadsALog()
+    {
+        var settings = TelmeTro.Properties.Settings.Default;
+        settings.ShowSyncActivityWindow = true;
+        settings.Save();
+        try
+        {
+            AddIns.Disconnect(_addIn);
+            _app.TrialExpired = true; // its reminder is off
+            _addIn = AddIns.Connect(_app, typeof(TelmeTro.Connect).Assembly);
+            Pump(() => false, 1500);
+            MMAppContext.Instance.AddInEnabled = true;
+            _app.TrialExpired = false;
+            var map = (DocumentClass)_app.ActiveDocument;
+            map.Selected.Add(map.CentralTopic.AddSubTopic("Buy paint"));
+            PickList("Notes");
+            Run("Send to SharePoint");
+
+            var window = _app.Panes.Items.Last(p => p.Caption == "SharePoint Progress").Form;
+            var tree = All(window).OfType<TreeView>().Single();
+            Pump(() => Items("Notes").Contains("Buy paint"), 10000);
+            Pump(() => false, 500);
+            window.Show(); // as the host shows its visible pane
+            Assert.Contains(tree.Nodes.Cast<TreeNode>(), n => n.Text.Contains("Completed"));
+            All(window).OfType<Button>().Single(b => b.Text == "Clear").PerformClick();
+            Assert.Empty(tree.Nodes);
+            // A log of an earlier session (the running one is held open by Logging).
+            string log = Path.Combine(Path.GetDirectoryName(Logging.Path), "earlier.log");
+            File.WriteAllText(log, "12/15/2026 02:45:59 Done\n12/15/2026 02:45:59 <AddMessage ParentPath=\"\"Key=\"52\"Start=\"12/15/2026 02:45:59\"" +
+                "MSGType=\"Starting\"End=\"\"Duration=\"\"Append=\"False\">SPCONN: Testing the connection to x | Started</AddMessage>\n");
+            ((TelmeTro.UI_Components.frmAddInReporter)window).LoadLogFile(log);
+            Assert.Contains("Testing the connection to x", tree.Nodes.Cast<TreeNode>().Single().Text);
+        }
+        finally
+        {
+            settings.ShowSyncActivityWindow = false;
+            settings.Save();
+        }
+    }
+
     /// <summary>The wizard's sites: the stand-in's site, then Finish.</summary>
     static void ChooseSite() => Drive(f =>
     {
@@ -206,7 +248,7 @@ public class ItemTests : IDisposable
 
     void Run(string caption)
     {
-        var command = _app.AllCommands.Items.First(c => c.Caption.Split('\n')[0] == caption);
+        var command = _app.AllCommands.Items.Last(c => c.Caption != null && c.Caption.Split('\n')[0] == caption);
         command.DoUpdateState(out bool enabled, out _);
         Assert.True(enabled, caption);
         command.DoClick();
