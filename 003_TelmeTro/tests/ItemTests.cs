@@ -14,8 +14,18 @@ using TelmeTro.MMHelpers;
 using TelmeTro.SharePointItems;
 using TelmeTro.SiteConnections;
 using Xunit;
+using Xunit.Abstractions;
 using Application = System.Windows.Forms.Application;
 using Control = System.Windows.Forms.Control;
+
+// StartTests' last dialog driver closes every form for 30 s after its test: the item tests run first.
+[assembly: TestCollectionOrderer("ItemTestsFirst", "TelmeTro.Tests")]
+
+public class ItemTestsFirst : ITestCollectionOrderer
+{
+    public IEnumerable<ITestCollection> OrderTestCollections(IEnumerable<ITestCollection> collections) =>
+        collections.OrderBy(c => c.DisplayName.Contains("ItemTests") ? 0 : 1);
+}
 
 /// <summary>Items, write-back, dashboards, options and the activity window of TelmeTro against the SharePoint stand-in (port 18514).</summary>
 public class ItemTests : IDisposable
@@ -47,6 +57,8 @@ public class ItemTests : IDisposable
 
     public void Dispose()
     {
+        Drivers.ForEach(t => t.Dispose());
+        Drivers.Clear();
         foreach (Form f in Application.OpenForms.Cast<Form>().ToArray()) f.Close();
         AddIns.Disconnect(_addIn);
         _server.Stop();
@@ -280,11 +292,14 @@ public class ItemTests : IDisposable
     static IEnumerable<Control> All(Control control) => control.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c)));
 
     /// <summary>Hands each open form to the steps in turn; after 20 s every form is closed so no dialog waits forever.</summary>
+    static readonly List<System.Windows.Forms.Timer> Drivers = new List<System.Windows.Forms.Timer>();
+
     static void Drive(params Func<Form, bool>[] steps)
     {
         int next = 0;
         DateTime end = DateTime.Now.AddSeconds(20);
         var timer = new System.Windows.Forms.Timer { Interval = 100 };
+        Drivers.Add(timer);
         timer.Tick += (s, e) =>
         {
             var forms = Application.OpenForms.Cast<Form>().Where(f => f.Visible).ToArray();
