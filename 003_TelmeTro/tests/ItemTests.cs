@@ -52,6 +52,7 @@ public class ItemTests : IDisposable
         MMAppContext.Instance.AddInEnabled = true;
         _app.ProductExpired = false;
         _app.TrialExpired = false;
+        AppSiteConnections.Connections.Clear(); // the user's connections of a fresh start, not another test's stand-in
         AppSiteConnections.UIAddConnection("Project X", SiteUrl);
     }
 

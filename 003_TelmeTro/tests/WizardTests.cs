@@ -40,6 +40,7 @@ public class WizardTests : IDisposable
         Pump(() => false, 2000);
         MMAppContext.Instance.AddInEnabled = true;
         _app.ProductExpired = false;
+        AppSiteConnections.Connections.Clear(); // the user's connections of a fresh start, not another test's stand-in
         AppSiteConnections.UIAddConnection("Project X", Site);
     }
 
