@@ -24,7 +24,7 @@ using Control = System.Windows.Forms.Control;
 public class ItemTestsFirst : ITestCollectionOrderer
 {
     public IEnumerable<ITestCollection> OrderTestCollections(IEnumerable<ITestCollection> collections) =>
-        collections.OrderBy(c => c.DisplayName.Contains("ItemTests") ? 0 : 1);
+        collections.OrderBy(c => c.DisplayName.Contains("ItemTests") ? 0 : c.DisplayName.Contains("StartTests") ? 2 : 1);
 }
 
 /// <summary>Items, write-back, dashboards, options and the activity window of TelmeTro against the SharePoint stand-in (port 18514).</summary>
@@ -310,7 +310,7 @@ public class ItemTests : IDisposable
                 if (forms.Length == 0) timer.Dispose();
                 return;
             }
-            if (forms.Any(f => steps[next](f))) next++;
+            if (forms.Any(f => steps[next](f))) { next++; end = DateTime.Now.AddSeconds(20); }
         };
         timer.Start();
     }
