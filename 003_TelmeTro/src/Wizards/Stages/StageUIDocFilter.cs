@@ -10,12 +10,18 @@ namespace TelmeTro.Wizards.Stages
     public partial class StageUIDocFilter : BaseFilterStageUI
     {
         public StageUIDocFilter(BaseSyncDefStage stageModel)
+            : this(stageModel, List.ListTypes.Documents)
+        {
+        }
+
+        /// <summary>The same stage for another list type (StageUIGeneralFilter, StageUIImagesFilter, StageUILinksFilter).</summary>
+        protected StageUIDocFilter(BaseSyncDefStage stageModel, List.ListTypes listType)
             : base(stageModel)
         {
             InitializeComponent();
             loadResources();
 
-            _listType = List.ListTypes.Documents;
+            _listType = listType;
             _retrieveChoicesFromSP = false;
         }
 

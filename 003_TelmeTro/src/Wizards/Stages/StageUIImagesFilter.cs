@@ -1,37 +1,15 @@
-using System.Collections.Generic;
 using DraraVan.Connectors;
-using TelmeTro.Filter_Components;
 
 namespace TelmeTro.Wizards.Stages
 {
     /// <summary>
     /// Filter stage for Pictures: created by and keywords.
     /// </summary>
-    public partial class StageUIImagesFilter : BaseFilterStageUI
+    public class StageUIImagesFilter : StageUIDocFilter
     {
         public StageUIImagesFilter(BaseSyncDefStage stageModel)
-            : base(stageModel)
+            : base(stageModel, List.ListTypes.Images)
         {
-            InitializeComponent();
-            loadResources();
-
-            _listType = List.ListTypes.Images;
-            _retrieveChoicesFromSP = false;
-        }
-
-        void loadResources()
-        {
-            lblCreatedBy.Text = Res.Filter_CreatedBy;
-        }
-
-        protected override void initializeUI()
-        {
-            base.initializeUI();
-
-            _filterControls = new List<IUIFilter>();
-
-            addFilterControl(filterUICreatedBy);
-            addFilterControl(filterUIKeywordsSimple);
         }
     }
 }
