@@ -17,6 +17,7 @@ using Xunit;
 using Xunit.Abstractions;
 using Application = System.Windows.Forms.Application;
 using Control = System.Windows.Forms.Control;
+using static StartTests;
 
 // StartTests' last dialog driver closes every form for 30 s after its test: the item tests run first.
 [assembly: TestCollectionOrderer("ItemTestsFirst", "TelmeTro.Tests")]
@@ -278,19 +279,6 @@ public class ItemTests : IDisposable
         }
     }
 
-    static void Pump(Func<bool> done, int milliseconds)
-    {
-        DateTime end = DateTime.Now.AddMilliseconds(milliseconds);
-        while (!done() && DateTime.Now < end)
-        {
-            Application.DoEvents();
-            Thread.Sleep(20);
-        }
-    }
-
-    static void Click(Form form, string text) => All(form).OfType<Button>().First(b => b.Name == text || b.Text == text).PerformClick();
-
-    static IEnumerable<Control> All(Control control) => control.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c)));
 
     /// <summary>Hands each open form to the steps in turn; after 20 s every form is closed so no dialog waits forever.</summary>
     static readonly List<System.Windows.Forms.Timer> Drivers = new List<System.Windows.Forms.Timer>();

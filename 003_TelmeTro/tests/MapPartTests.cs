@@ -11,6 +11,7 @@ using TelmeTro;
 using Xunit;
 using Application = System.Windows.Forms.Application;
 using Control = System.Windows.Forms.Control;
+using static StartTests;
 
 /// <summary>Map parts of TelmeTro against the SharePoint stand-in, in the host stand-in, behind the licence check.</summary>
 public class MapPartTests : IDisposable
@@ -60,16 +61,4 @@ public class MapPartTests : IDisposable
     }
 
     void Click(string entry) => _app.AllCommands.Items.First(c => c.Caption.Split('\n')[0] == entry).DoClick();
-
-    static void Pump(Func<bool> done, int milliseconds)
-    {
-        DateTime end = DateTime.Now.AddMilliseconds(milliseconds);
-        while (!done() && DateTime.Now < end)
-        {
-            Application.DoEvents();
-            Thread.Sleep(20);
-        }
-    }
-
-    static IEnumerable<Control> All(Control control) => control.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c)));
 }

@@ -186,7 +186,7 @@ public class StartTests : IDisposable
         return addIn;
     }
 
-    static void Pump(Func<bool> done, int milliseconds)
+    internal static void Pump(Func<bool> done, int milliseconds)
     {
         DateTime end = DateTime.Now.AddMilliseconds(milliseconds);
         while (!done() && DateTime.Now < end)
@@ -196,9 +196,9 @@ public class StartTests : IDisposable
         }
     }
 
-    static void Click(Form form, string text) => All(form).OfType<Button>().First(b => b.Name == text || b.Text == text).PerformClick();
+    internal static void Click(Form form, string text) => All(form).OfType<Button>().First(b => b.Name == text || b.Text == text).PerformClick();
 
-    static IEnumerable<Control> All(Control control) => control.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c)));
+    internal static IEnumerable<Control> All(Control control) => control.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c)));
 
     /// <summary>Hands each open form to the steps in turn, as a user would; after 30 s every form is closed so no dialog waits forever.</summary>
     static void Drive(params Func<Form, bool>[] steps)

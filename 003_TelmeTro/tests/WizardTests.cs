@@ -17,6 +17,7 @@ using TelmeTro.Wizards;
 using Xunit;
 using Application = System.Windows.Forms.Application;
 using Control = System.Windows.Forms.Control;
+using static StartTests;
 
 /// <summary>The definition wizard as the ribbon's entries open it, over the SharePoint stand-in on port 18512.</summary>
 public class WizardTests : IDisposable
@@ -208,15 +209,8 @@ public class WizardTests : IDisposable
 
     CommandClass Command(string entry) => _app.AllCommands.Items.First(c => c.Caption.Split('\n')[0] == entry);
 
-    static void Pump(Func<bool> done, int milliseconds)
-    {
-        DateTime end = DateTime.Now.AddMilliseconds(milliseconds);
-        while (!done() && DateTime.Now < end) { Application.DoEvents(); Thread.Sleep(20); }
-    }
-
     static Button Button(Control form, string name) => All(form).OfType<Button>().First(b => b.Name == name);
 
-    static IEnumerable<Control> All(Control control) => control.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c)));
 
     /// <summary>Hands each open form to the steps in turn; after 60 s every form is closed so no dialog waits forever.</summary>
     static void Drive(params Func<Form, bool>[] steps)
