@@ -8,6 +8,8 @@ using Elnerex.MindManager.Host;
 using Elnerex.MindManager.Interop;
 using SharePointStub;
 using TelmeTro;
+using TelmeTro.Data;
+using TelmeTro.SiteConnections;
 using Xunit;
 using Application = System.Windows.Forms.Application;
 using Control = System.Windows.Forms.Control;
@@ -58,6 +60,54 @@ public class MapPartTests : IDisposable
         timer.Dispose();
         Assert.Contains("frmSyncDefinitionWizard", opened);
         Assert.Equal(0, _map.CentralTopic.get_SubTopics(false).Count);
+    }
+
+    [Fact]
+    public void AListPartFollowsTheStandInOnEachRefresh()
+    {
+        AppSiteConnections.Connections.Clear();
+        var connection = AppSiteConnections.UIAddConnection("Project X", Site);
+        var part = _map.CentralTopic.AddSubTopic("Tasks");
+        var def = new SyncDefinition(SyncDefinitionType.SharePointList);
+        def.SiteConnections.AddSiteConnection(connection);
+        def.ObjectTypes.Add(DraraVan.Connectors.List.ListTypes.Tasks);
+        def.SiteListViews.Add(new SPSiteListView(connection, TasksID, "{5C0B7A20-0000-4000-8000-000000000001}"));
+        SyncDefinition.StoreWithTopic(part, def, true);
+        part.BusinessTopic.BusinessTypeUri = SPConnectorBusinessTopic.GetSPAIBusinessTopicUri();
+        Refresh(part);
+        Assert.Equal(new[] { "Write the plan", "Build the prototype", "Review the prototype" }, Texts(part));
+
+        Soap("<UpdateListItems xmlns=\"http://schemas.microsoft.com/sharepoint/soap/\"><listName>Tasks</listName><updates><Batch>" +
+            "<Method ID=\"1\" Cmd=\"New\"><Field Name=\"Title\">Ship it</Field></Method>" +
+            "<Method ID=\"2\" Cmd=\"Update\"><Field Name=\"ID\">2</Field><Field Name=\"Title\">Build the model</Field></Method>" +
+            "<Method ID=\"3\" Cmd=\"Delete\"><Field Name=\"ID\">3</Field></Method></Batch></updates></UpdateListItems>");
+        Refresh(part);
+        Assert.Equal(new[] { "Write the plan", "Build the model", "Ship it" }, Texts(part));
+        var ctx = SynchronizationContext.Current;
+    }
+
+    const string Site = "http://127.0.0.1:18513/sites/x";
+    const string TasksID = "{8A1E2F10-0000-4000-8000-000000000107}";
+
+    static string[] Texts(Topic t) => t.get_SubTopics(false).Cast<Topic>().Select(s => s.Text).ToArray();
+
+    static void Refresh(Topic part)
+    {
+        // the host's thread, as in the runner: xunit's own context would wait at the test's end for DraraVan's operations, which are never completed
+        SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
+        TelmeTro.Commands.SyncManager.Instance.RefreshMapPart(part, true);
+        Pump(() => State(part) != MMUtils.SPMapPartVariation.Busy, 15000);
+    }
+
+    static MMUtils.SPMapPartVariation State(Topic t) => TelmeTro.MMHelpers.TopicVariation.GetVariationFromUri(t.BusinessTopic.BusinessTypeUri, t.BusinessTopic.BusinessTypeVariationUri);
+
+    static string Soap(string call)
+    {
+        using (var client = new System.Net.WebClient())
+        {
+            client.Headers["Content-Type"] = "text/xml";
+            return client.UploadString(Site + "/_vti_bin/lists.asmx", "<s:Envelope xmlns:s=\"http://schemas.xmlsoap.org/soap/envelope/\"><s:Body>" + call + "</s:Body></s:Envelope>");
+        }
     }
 
     void Click(string entry) => _app.AllCommands.Items.First(c => c.Caption.Split('\n')[0] == entry).DoClick();
