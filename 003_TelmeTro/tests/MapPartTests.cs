@@ -6,6 +6,7 @@ using System.Threading;
 using System.Windows.Forms;
 using Elnerex.MindManager.Host;
 using Elnerex.MindManager.Interop;
+using DraraVan.Connectors;
 using SharePointStub;
 using TelmeTro;
 using TelmeTro.Data;
@@ -23,6 +24,7 @@ public class MapPartTests : IDisposable
     readonly SharePointServer _server = new SharePointServer(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "seed.xml"));
     readonly Extensibility.IDTExtensibility2 _addIn;
     readonly DocumentClass _map;
+    readonly SPSiteConnection _connection;
 
     public MapPartTests()
     {
@@ -39,6 +41,9 @@ public class MapPartTests : IDisposable
         _app.ProductExpired = false;
         _app.TrialExpired = false;
         _map.Selected.Add(_map.CentralTopic);
+        MMAppContext.Instance.SPCache = new SPCache(); // the cache of a fresh start, not the last test's stand-in
+        AppSiteConnections.Connections.Clear(); // the user's connections of a fresh start, not another test's stand-in
+        _connection = AppSiteConnections.UIAddConnection("Project X", Site);
     }
 
     public void Dispose()
@@ -65,17 +70,10 @@ public class MapPartTests : IDisposable
     [Fact]
     public void AListPartFollowsTheStandInOnEachRefresh()
     {
-        AppSiteConnections.Connections.Clear();
-        var connection = AppSiteConnections.UIAddConnection("Project X", Site);
-        var part = _map.CentralTopic.AddSubTopic("Tasks");
-        var def = new SyncDefinition(SyncDefinitionType.SharePointList);
-        def.SiteConnections.AddSiteConnection(connection);
-        def.ObjectTypes.Add(DraraVan.Connectors.List.ListTypes.Tasks);
-        def.SiteListViews.Add(new SPSiteListView(connection, TasksID, "{5C0B7A20-0000-4000-8000-000000000001}"));
-        SyncDefinition.StoreWithTopic(part, def, true);
-        part.BusinessTopic.BusinessTypeUri = SPConnectorBusinessTopic.GetSPAIBusinessTopicUri();
+        var part = Part(SyncDefinitionType.SharePointList, TasksID);
         Refresh(part);
         Assert.Equal(new[] { "Write the plan", "Build the prototype", "Review the prototype" }, Texts(part));
+        Assert.Equal(MMUtils.SPMapPartVariation.Normal, State(part));
 
         Soap("<UpdateListItems xmlns=\"http://schemas.microsoft.com/sharepoint/soap/\"><listName>Tasks</listName><updates><Batch>" +
             "<Method ID=\"1\" Cmd=\"New\"><Field Name=\"Title\">Ship it</Field></Method>" +
@@ -83,23 +81,143 @@ public class MapPartTests : IDisposable
             "<Method ID=\"3\" Cmd=\"Delete\"><Field Name=\"ID\">3</Field></Method></Batch></updates></UpdateListItems>");
         Refresh(part);
         Assert.Equal(new[] { "Write the plan", "Build the model", "Ship it" }, Texts(part));
-        var ctx = SynchronizationContext.Current;
+    }
+
+    [Fact]
+    public void APartThatSelectsNothingSaysNoMatchesAndItsEditedDefinitionRefillsIt()
+    {
+        var part = Part(SyncDefinitionType.SharePointList, TasksID, new Predicate("Status", "Choice", Predicate.Comparisons.Equals, "Deferred"));
+        Refresh(part);
+        Assert.Equal(new[] { "No Matches" }, Texts(part));
+        Assert.Equal(MMUtils.SPMapPartVariation.Normal, State(part));
+
+        // the wizard again, as the host's Edit opens it at its review: back to the filter, the completed tasks this time
+        var driver = new System.Windows.Forms.Timer { Interval = 300 };
+        bool back = true;
+        driver.Tick += (s, e) =>
+        {
+            var wizard = Application.OpenForms.OfType<TelmeTro.Wizards.frmSyncDefinitionWizard>().FirstOrDefault(f => f.Visible);
+            if (wizard == null) return;
+            var status = All(wizard).OfType<ComboBox>().FirstOrDefault(c => c.Visible && c.Items.Cast<object>().Any(o => o.ToString() == "Completed"));
+            if (status != null)
+            {
+                status.SelectedIndex = status.Items.Cast<object>().ToList().FindIndex(o => o.ToString() == "Completed");
+                back = false;
+            }
+            (back ? Button(wizard, "btnPrevious") : Button(wizard, "btnNext").Enabled ? Button(wizard, "btnNext") : Button(wizard, "btnFinish")).PerformClick();
+        };
+        driver.Start();
+        SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
+        bool edited = ((TopicClass)part).EditBusinessTopic();
+        driver.Dispose();
+        Pump(() => State(part) != MMUtils.SPMapPartVariation.Busy && Texts(part)[0] != "No Matches", 15000);
+        Assert.True(edited);
+        Assert.Equal(new[] { "Write the plan" }, Texts(part));
+    }
+
+    [Fact]
+    public void AFailedRefreshShowsTheErrorStateAndItsDetails()
+    {
+        var part = Part(SyncDefinitionType.SharePointList, TasksID);
+        Assert.False(Enabled("SPMapPartCancel", part));
+        _server.Stop();
+        Refresh(part);
+        Assert.Equal(MMUtils.SPMapPartVariation.Error, State(part));
+
+        var shown = new List<string>();
+        var closer = new System.Windows.Forms.Timer { Interval = 200 };
+        closer.Tick += (s, e) => { foreach (var f in Application.OpenForms.Cast<Form>().Where(f => f.Visible).ToArray()) { shown.Add(f.GetType().GetField("msgbox_text", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)?.GetValue(f) as string); f.Close(); } };
+        closer.Start();
+        Command("SPMapPartErrorDetails").DoClick();
+        closer.Dispose();
+        Assert.Contains(shown, t => t != null && t.Contains("127.0.0.1:18513"));
+    }
+
+    [Fact]
+    public void CancelStopsARunningRefreshAndTheNextRefreshRuns()
+    {
+        var part = Part(SyncDefinitionType.SharePointList, TasksID);
+        SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
+        TelmeTro.Commands.SyncManager.Instance.RefreshMapPart(part, true);
+        Assert.True(Enabled("SPMapPartCancel", part));
+        Command("SPMapPartCancel").DoClick();
+        Pump(() => false, 2000);
+        Assert.Equal(MMUtils.SPMapPartVariation.Cancel, State(part));
+        Assert.Empty(Texts(part));
+
+        Refresh(part);
+        Assert.Equal(3, Texts(part).Length);
+    }
+
+    [Fact]
+    public void ADisconnectedPartKeepsItsTopicsAndIsNoLongerRefreshed()
+    {
+        var part = Part(SyncDefinitionType.SharePointList, TasksID);
+        Refresh(part);
+        Select(part);
+        Command("SPMapPartDisconnect").DoClick();
+        Assert.False(TelmeTro.MMHelpers.MMTopic.IsSPAIMapPart(part));
+        Soap("<UpdateListItems xmlns=\"http://schemas.microsoft.com/sharepoint/soap/\"><listName>Tasks</listName><updates><Batch>" +
+            "<Method ID=\"1\" Cmd=\"New\"><Field Name=\"Title\">Ship it</Field></Method></Batch></updates></UpdateListItems>");
+        TelmeTro.Commands.SyncManager.Instance.RefreshMap(_map, true, null, false);
+        Pump(() => false, 2000);
+        Assert.Equal(new[] { "Write the plan", "Build the prototype", "Review the prototype" }, Texts(part));
     }
 
     const string Site = "http://127.0.0.1:18513/sites/x";
     const string TasksID = "{8A1E2F10-0000-4000-8000-000000000107}";
 
+    /// <summary>A map part with its definition stored as the wizard stores it: the site, and the list (with its default view) when one is given.</summary>
+    Topic Part(SyncDefinitionType type, string listID, Predicate filter = null)
+    {
+        var part = _map.CentralTopic.AddSubTopic("Part");
+        var def = new SyncDefinition(type);
+        def.SiteConnections.AddSiteConnection(_connection);
+        def.ObjectTypes.Add(DraraVan.Connectors.List.ListTypes.Tasks);
+        if (filter != null)
+        {
+            var query = new Query();
+            query.AddPredicate(Query.Conjunctions.And, filter);
+            def.SetQuery(query);
+        }
+        if (listID != null) def.SiteListViews.Add(new SPSiteListView(_connection, listID, "{5C0B7A20-0000-4000-8000-000000000001}"));
+        SyncDefinition.StoreWithTopic(part, def, true);
+        part.BusinessTopic.BusinessTypeUri = SPConnectorBusinessTopic.GetSPAIBusinessTopicUri();
+        MMUtils.AddSPAIMapPartGuid(_map, part.Guid);
+        return part;
+    }
+
     static string[] Texts(Topic t) => t.get_SubTopics(false).Cast<Topic>().Select(s => s.Text).ToArray();
 
+    /// <summary>
+    /// A refresh on the host's context, as in the runner: under xunit's own, the test would wait at
+    /// its end for DraraVan's asynchronous operations, which are never marked completed.
+    /// </summary>
     static void Refresh(Topic part)
     {
-        // the host's thread, as in the runner: xunit's own context would wait at the test's end for DraraVan's operations, which are never completed
         SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
         TelmeTro.Commands.SyncManager.Instance.RefreshMapPart(part, true);
         Pump(() => State(part) != MMUtils.SPMapPartVariation.Busy, 15000);
     }
 
     static MMUtils.SPMapPartVariation State(Topic t) => TelmeTro.MMHelpers.TopicVariation.GetVariationFromUri(t.BusinessTopic.BusinessTypeUri, t.BusinessTopic.BusinessTypeVariationUri);
+
+    void Select(Topic t)
+    {
+        _map.Selected.RemoveAll();
+        _map.Selected.Add(t);
+    }
+
+    CommandClass Command(string name) => _app.AllCommands.Items.Single(c => c.Name == name);
+
+    bool Enabled(string name, Topic part)
+    {
+        Select(part);
+        Command(name).DoUpdateState(out bool enabled, out _);
+        return enabled;
+    }
+
+    static Button Button(Control form, string name) => All(form).OfType<Button>().First(b => b.Name == name);
 
     static string Soap(string call)
     {
