@@ -164,6 +164,24 @@ public class MapPartTests : IDisposable
         Assert.Equal(new[] { "Write the plan", "Build the prototype", "Review the prototype" }, Texts(part));
     }
 
+    [Fact]
+    public void ASiteExplorerPartGroupsItsItemsByServerSiteAndListOnEveryRefresh()
+    {
+        var part = _map.CentralTopic.AddSubTopic("Part");
+        var def = new SyncDefinition(SyncDefinitionType.SiteExplorer) { IncludeSubSites = true, PreDefinedGrouping = GroupingManager.PreDefinedGroupingSet.ServerSiteTypeList };
+        def.SiteConnections.AddSiteConnection(_connection);
+        def.ObjectTypes.Add(DraraVan.Connectors.List.ListTypes.Tasks);
+        SyncDefinition.StoreWithTopic(part, def, true);
+        part.BusinessTopic.BusinessTypeUri = SPConnectorBusinessTopic.GetSPAIBusinessTopicUri();
+        const string grouped = "Part(127.0.0.1(Project X(Tasks(Write the plan()Build the prototype()Review the prototype()))Design(Design Tasks(Sketch the screens()))))";
+        Refresh(part);
+        Assert.Equal(grouped, Tree(part));
+        Refresh(part);
+        Assert.Equal(grouped, Tree(part));
+    }
+
+    static string Tree(Topic t) => t.Text + "(" + string.Concat(t.get_SubTopics(false).Cast<Topic>().Select(Tree)) + ")";
+
     const string Site = "http://127.0.0.1:18513/sites/x";
     const string TasksID = "{8A1E2F10-0000-4000-8000-000000000107}";
 
