@@ -70,7 +70,7 @@ public class MapPartTests : IDisposable
     [Fact]
     public void AListPartFollowsTheStandInOnEachRefresh()
     {
-        var part = Part(SyncDefinitionType.SharePointList, TasksID);
+        var part = Part(TasksList());
         Refresh(part);
         Assert.Equal(new[] { "Write the plan", "Build the prototype", "Review the prototype" }, Texts(part));
         Assert.Equal(MMUtils.SPMapPartVariation.Normal, State(part));
@@ -86,7 +86,7 @@ public class MapPartTests : IDisposable
     [Fact]
     public void APartThatSelectsNothingSaysNoMatchesAndItsEditedDefinitionRefillsIt()
     {
-        var part = Part(SyncDefinitionType.SharePointList, TasksID, new Predicate("Status", "Choice", Predicate.Comparisons.Equals, "Deferred"));
+        var part = Part(TasksList(new Predicate("Status", "Choice", Predicate.Comparisons.Equals, "Deferred")));
         Refresh(part);
         Assert.Equal(new[] { "No Matches" }, Texts(part));
         Assert.Equal(MMUtils.SPMapPartVariation.Normal, State(part));
@@ -118,8 +118,7 @@ public class MapPartTests : IDisposable
     [Fact]
     public void AFailedRefreshShowsTheErrorStateAndItsDetails()
     {
-        var part = Part(SyncDefinitionType.SharePointList, TasksID);
-        Assert.False(Enabled("SPMapPartCancel", part));
+        var part = Part(TasksList());
         _server.Stop();
         Refresh(part);
         Assert.Equal(MMUtils.SPMapPartVariation.Error, State(part));
@@ -128,6 +127,7 @@ public class MapPartTests : IDisposable
         var closer = new System.Windows.Forms.Timer { Interval = 200 };
         closer.Tick += (s, e) => { foreach (var f in Application.OpenForms.Cast<Form>().Where(f => f.Visible).ToArray()) { shown.Add(f.GetType().GetField("msgbox_text", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)?.GetValue(f) as string); f.Close(); } };
         closer.Start();
+        Select(part);
         Command("SPMapPartErrorDetails").DoClick();
         closer.Dispose();
         Assert.Contains(shown, t => t != null && t.Contains("127.0.0.1:18513"));
@@ -136,7 +136,7 @@ public class MapPartTests : IDisposable
     [Fact]
     public void CancelStopsARunningRefreshAndTheNextRefreshRuns()
     {
-        var part = Part(SyncDefinitionType.SharePointList, TasksID);
+        var part = Part(TasksList());
         SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
         TelmeTro.Commands.SyncManager.Instance.RefreshMapPart(part, true);
         Assert.True(Enabled("SPMapPartCancel", part));
@@ -144,6 +144,7 @@ public class MapPartTests : IDisposable
         Pump(() => false, 2000);
         Assert.Equal(MMUtils.SPMapPartVariation.Cancel, State(part));
         Assert.Empty(Texts(part));
+        Assert.False(Enabled("SPMapPartCancel", part));
 
         Refresh(part);
         Assert.Equal(3, Texts(part).Length);
@@ -152,7 +153,7 @@ public class MapPartTests : IDisposable
     [Fact]
     public void ADisconnectedPartKeepsItsTopicsAndIsNoLongerRefreshed()
     {
-        var part = Part(SyncDefinitionType.SharePointList, TasksID);
+        var part = Part(TasksList());
         Refresh(part);
         Select(part);
         Command("SPMapPartDisconnect").DoClick();
@@ -167,12 +168,9 @@ public class MapPartTests : IDisposable
     [Fact]
     public void ASiteExplorerPartGroupsItsItemsByServerSiteAndListOnEveryRefresh()
     {
-        var part = _map.CentralTopic.AddSubTopic("Part");
         var def = new SyncDefinition(SyncDefinitionType.SiteExplorer) { IncludeSubSites = true, PreDefinedGrouping = GroupingManager.PreDefinedGroupingSet.ServerSiteTypeList };
-        def.SiteConnections.AddSiteConnection(_connection);
         def.ObjectTypes.Add(DraraVan.Connectors.List.ListTypes.Tasks);
-        SyncDefinition.StoreWithTopic(part, def, true);
-        part.BusinessTopic.BusinessTypeUri = SPConnectorBusinessTopic.GetSPAIBusinessTopicUri();
+        var part = Part(def);
         const string grouped = "Part(127.0.0.1(Project X(Tasks(Write the plan()Build the prototype()Review the prototype()))Design(Design Tasks(Sketch the screens()))))";
         Refresh(part);
         Assert.Equal(grouped, Tree(part));
@@ -185,20 +183,26 @@ public class MapPartTests : IDisposable
     const string Site = "http://127.0.0.1:18513/sites/x";
     const string TasksID = "{8A1E2F10-0000-4000-8000-000000000107}";
 
-    /// <summary>A map part with its definition stored as the wizard stores it: the site, and the list (with its default view) when one is given.</summary>
-    Topic Part(SyncDefinitionType type, string listID, Predicate filter = null)
+    /// <summary>A List part's definition as the wizard stores it: the Tasks list in its default view, with the filter when one is given.</summary>
+    SyncDefinition TasksList(Predicate filter = null)
     {
-        var part = _map.CentralTopic.AddSubTopic("Part");
-        var def = new SyncDefinition(type);
-        def.SiteConnections.AddSiteConnection(_connection);
+        var def = new SyncDefinition(SyncDefinitionType.SharePointList);
         def.ObjectTypes.Add(DraraVan.Connectors.List.ListTypes.Tasks);
+        def.SiteListViews.Add(new SPSiteListView(_connection, TasksID, "{5C0B7A20-0000-4000-8000-000000000001}"));
         if (filter != null)
         {
             var query = new Query();
             query.AddPredicate(Query.Conjunctions.And, filter);
             def.SetQuery(query);
         }
-        if (listID != null) def.SiteListViews.Add(new SPSiteListView(_connection, listID, "{5C0B7A20-0000-4000-8000-000000000001}"));
+        return def;
+    }
+
+    /// <summary>A map part of the stand-in's site holding the definition, as the wizard's Finish leaves it.</summary>
+    Topic Part(SyncDefinition def)
+    {
+        var part = _map.CentralTopic.AddSubTopic("Part");
+        def.SiteConnections.AddSiteConnection(_connection);
         SyncDefinition.StoreWithTopic(part, def, true);
         part.BusinessTopic.BusinessTypeUri = SPConnectorBusinessTopic.GetSPAIBusinessTopicUri();
         MMUtils.AddSPAIMapPartGuid(_map, part.Guid);
