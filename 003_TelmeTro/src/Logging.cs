@@ -81,8 +81,9 @@ namespace TelmeTro
           // returns afterwards.
           sPath = System.IO.Path.Combine(sPath, logFileName);
 
-          // File.Create truncates any existing log, so each initialization starts a fresh file.
-          FileStream logFile = File.Create(sPath);
+          // FileMode.Create truncates any existing log, so each initialization starts a fresh file;
+          // the activity window may read it meanwhile.
+          FileStream logFile = new FileStream(sPath, FileMode.Create, FileAccess.Write, FileShare.Read);
           // Synchronized wraps the writer so calls from several threads are serialized.
           sTextWriter = TextWriter.Synchronized(new StreamWriter(logFile));
           if (sTextWriter == null)

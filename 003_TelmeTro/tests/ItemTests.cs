@@ -88,6 +88,45 @@ public class ItemTests : IDisposable
     }
 
     [Fact]
+    public void NewItemReadsTheListsOfTheTopicsListOrOfTheListPickedAndWithoutTheBrowserAddInSaysSo()
+    {
+        var map = (DocumentClass)_app.ActiveDocument;
+        var linked = map.CentralTopic.AddSubTopic("Buy paint");
+        PickList("Notes");
+        SPItem.DialogCreate(_app, AppSiteConnections.Connections, null, new List<DraraVan.Connectors.List.ListTypes> { DraraVan.Connectors.List.ListTypes.Generic }, null, false, new List<Topic> { linked });
+        Pump(() => MMTopic.GetSPItemURL(linked) != "", 15000);
+
+        // The host has no embedded-browser add-in: the create form can't open, and the code says so (its message).
+        var shown = new List<string>();
+        Func<Form, bool> message = f =>
+        {
+            shown.Add(f.GetType().Name == "MessageBoxForm" ? f.GetType().GetField("msgbox_text", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(f).ToString().Trim() : f.GetType().Name);
+            f.Close();
+            return true;
+        };
+        Drive(message, f =>
+        {
+            var lists = All(f).OfType<ListBox>().FirstOrDefault();
+            if (lists == null || lists.Items.Count == 0) return false;
+            shown.AddRange(lists.Items.Cast<DraraVan.Connectors.List>().Select(l => l.DisplayName));
+            lists.SelectedItem = lists.Items.Cast<DraraVan.Connectors.List>().Single(l => l.DisplayName == "Notes");
+            Click(f, "Finish");
+            return true;
+        }, message);
+        map.Selected.Add(linked);
+        Run("New SharePoint Item");
+        Pump(() => shown.Count > 0, 10000);
+        Assert.Equal(new[] { "Error reading the SharePoint lists." }, shown);
+
+        // A topic with no SharePoint context: the user picks the list.
+        map.Selected.RemoveAll();
+        map.Selected.Add(map.CentralTopic);
+        Run("New SharePoint Folder");
+        Pump(() => shown.Count > 3, 10000);
+        Assert.Equal(new[] { "Error reading the SharePoint lists.", "Tasks", "Notes", "Error reading the SharePoint lists." }, shown);
+    }
+
+    [Fact]
     public void AnEditedLinkedTaskTopicIsWrittenBackField()
     {
         var map = (DocumentClass)_app.ActiveDocument;
@@ -224,9 +263,10 @@ public class ItemTests : IDisposable
             Pump(() => false, 500);
             window.Show(); // as the host shows its visible pane
             Assert.Contains(tree.Nodes.Cast<TreeNode>(), n => n.Text.Contains("Completed"));
+            ((TelmeTro.UI_Components.frmAddInReporter)window).LoadLogFile(Logging.Path); // the running session's, open for writing
             All(window).OfType<Button>().Single(b => b.Text == "Clear").PerformClick();
             Assert.Empty(tree.Nodes);
-            // A log of an earlier session (the running one is held open by Logging).
+            // A log of an earlier session.
             string log = Path.Combine(Path.GetDirectoryName(Logging.Path), "earlier.log");
             File.WriteAllText(log, "12/15/2026 02:45:59 Done\n12/15/2026 02:45:59 <AddMessage ParentPath=\"\"Key=\"52\"Start=\"12/15/2026 02:45:59\"" +
                 "MSGType=\"Starting\"End=\"\"Duration=\"\"Append=\"False\">SPCONN: Testing the connection to x | Started</AddMessage>\n");
