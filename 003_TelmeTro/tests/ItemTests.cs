@@ -167,6 +167,20 @@ public class ItemTests : IDisposable
         // Ann, the stand-in's user, has one task; the seed has nothing due now.
         Assert.Equal(new[] { "Write the plan" }, parts[0].get_SubTopics().Cast<Topic>().Select(t => t.Text));
         Assert.All(parts.Skip(1), p => Assert.Equal("No Matches", p.get_SubTopics().Cast<Topic>().Single().Text));
+
+        // Editing the dashboard gives its parts its sites.
+        AppSiteConnections.UIAddConnection("Project Y", "http://127.0.0.1:18514/sites/y");
+        Drive(f =>
+        {
+            var y = All(f).OfType<TreeView>().FirstOrDefault()?.Nodes.Cast<TreeNode>().FirstOrDefault(n => n.Text.Contains("Project Y"));
+            if (y == null) return false;
+            y.Checked = true;
+            Click(f, "Finish");
+            return true;
+        });
+        Assert.True(((TopicClass)map.CentralTopic).EditBusinessTopic());
+        Assert.All(parts, p => Assert.Equal(new[] { SiteUrl + "/", "http://127.0.0.1:18514/sites/y/" },
+            MMUtils.GetSPConnections(p).Items.Cast<SPSiteConnection>().Select(c => c.SiteUrl)));
     }
 
     [Fact]
@@ -209,6 +223,26 @@ public class ItemTests : IDisposable
         Func<string[]> labels = () => MMUtils.GetMapMarkerGroup(_app.ActiveDocument, "Categories", false)?.Cast<MapMarker>().Select(m => m.Label).ToArray();
         Pump(() => labels() != null, 10000);
         Assert.Equal(new[] { "Red", "Blue" }, labels());
+    }
+
+    [Fact]
+    public void PublishedSharePointLinksBecomeSiteConnectionsAtTheStart()
+    {
+        const string key = TelmeTro.Utilities.PublishedLinks.PublishedLinksKey + @"\Project Y";
+        using (var link = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(key))
+            link.SetValue("Url", "http://127.0.0.1:18514/sites/y/default.aspx");
+        try
+        {
+            AddIns.Disconnect(_addIn);
+            _app.TrialExpired = true; // its reminder is off
+            _addIn = AddIns.Connect(_app, typeof(TelmeTro.Connect).Assembly);
+            Pump(() => AppSiteConnections.Connections.Items.Count > 1, 15000);
+            Assert.Equal(new[] { SiteUrl + "/", "http://127.0.0.1:18514/sites/y/" }, AppSiteConnections.Connections.Items.Cast<SPSiteConnection>().Select(c => c.SiteUrl));
+        }
+        finally
+        {
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(key, false);
+        }
     }
 
     [Fact]
