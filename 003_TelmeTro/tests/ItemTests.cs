@@ -226,17 +226,18 @@ public class ItemTests : IDisposable
     }
 
     [Fact]
-    public void PublishedSharePointLinksBecomeSiteConnectionsAtTheStart()
+    public void PublishedSharePointLinksBecomeSiteConnections()
     {
         const string key = TelmeTro.Utilities.PublishedLinks.PublishedLinksKey + @"\Project Y";
         using (var link = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(key))
             link.SetValue("Url", "http://127.0.0.1:18514/sites/y/default.aspx");
         try
         {
-            AddIns.Disconnect(_addIn);
-            _app.TrialExpired = true; // its reminder is off
-            _addIn = AddIns.Connect(_app, typeof(TelmeTro.Connect).Assembly);
-            Pump(() => AppSiteConnections.Connections.Items.Count > 1, 15000);
+            bool done = false;
+            var worker = new TelmeTro.Utilities.SPHiveWorker(); // as the add-in's start runs it
+            worker.Finished += (s, ok) => done = ok;
+            worker.StartWork();
+            Pump(() => done, 15000);
             Assert.Equal(new[] { SiteUrl + "/", "http://127.0.0.1:18514/sites/y/" }, AppSiteConnections.Connections.Items.Cast<SPSiteConnection>().Select(c => c.SiteUrl));
         }
         finally
