@@ -88,6 +88,45 @@ public class ItemTests : IDisposable
     }
 
     [Fact]
+    public void NewItemReadsTheListsOfTheTopicsListOrOfTheListPickedAndWithoutTheBrowserAddInSaysSo()
+    {
+        var map = (DocumentClass)_app.ActiveDocument;
+        var linked = map.CentralTopic.AddSubTopic("Buy paint");
+        PickList("Notes");
+        SPItem.DialogCreate(_app, AppSiteConnections.Connections, null, new List<DraraVan.Connectors.List.ListTypes> { DraraVan.Connectors.List.ListTypes.Generic }, null, false, new List<Topic> { linked });
+        Pump(() => MMTopic.GetSPItemURL(linked) != "", 15000);
+
+        // The host has no embedded-browser add-in: the create form can't open, and the code says so (its message).
+        var shown = new List<string>();
+        Func<Form, bool> message = f =>
+        {
+            shown.Add(f.GetType().Name == "MessageBoxForm" ? f.GetType().GetField("msgbox_text", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(f).ToString().Trim() : f.GetType().Name);
+            f.Close();
+            return true;
+        };
+        Drive(message, f =>
+        {
+            var lists = All(f).OfType<ListBox>().FirstOrDefault();
+            if (lists == null || lists.Items.Count == 0) return false;
+            shown.AddRange(lists.Items.Cast<DraraVan.Connectors.List>().Select(l => l.DisplayName));
+            lists.SelectedItem = lists.Items.Cast<DraraVan.Connectors.List>().Single(l => l.DisplayName == "Notes");
+            Click(f, "Finish");
+            return true;
+        }, message);
+        map.Selected.Add(linked);
+        Run("New SharePoint Item");
+        Pump(() => shown.Count > 0, 10000);
+        Assert.Equal(new[] { "Error reading the SharePoint lists." }, shown);
+
+        // A topic with no SharePoint context: the user picks the list.
+        map.Selected.RemoveAll();
+        map.Selected.Add(map.CentralTopic);
+        Run("New SharePoint Folder");
+        Pump(() => shown.Count > 3, 10000);
+        Assert.Equal(new[] { "Error reading the SharePoint lists.", "Tasks", "Notes", "Error reading the SharePoint lists." }, shown);
+    }
+
+    [Fact]
     public void AnEditedLinkedTaskTopicIsWrittenBackField()
     {
         var map = (DocumentClass)_app.ActiveDocument;
@@ -128,6 +167,20 @@ public class ItemTests : IDisposable
         // Ann, the stand-in's user, has one task; the seed has nothing due now.
         Assert.Equal(new[] { "Write the plan" }, parts[0].get_SubTopics().Cast<Topic>().Select(t => t.Text));
         Assert.All(parts.Skip(1), p => Assert.Equal("No Matches", p.get_SubTopics().Cast<Topic>().Single().Text));
+
+        // Editing the dashboard gives its parts its sites.
+        AppSiteConnections.UIAddConnection("Project Y", "http://127.0.0.1:18514/sites/y");
+        Drive(f =>
+        {
+            var y = All(f).OfType<TreeView>().FirstOrDefault()?.Nodes.Cast<TreeNode>().FirstOrDefault(n => n.Text.Contains("Project Y"));
+            if (y == null) return false;
+            y.Checked = true;
+            Click(f, "Finish");
+            return true;
+        });
+        Assert.True(((TopicClass)map.CentralTopic).EditBusinessTopic());
+        Assert.All(parts, p => Assert.Equal(new[] { SiteUrl + "/", "http://127.0.0.1:18514/sites/y/" },
+            MMUtils.GetSPConnections(p).Items.Cast<SPSiteConnection>().Select(c => c.SiteUrl)));
     }
 
     [Fact]
@@ -170,6 +223,27 @@ public class ItemTests : IDisposable
         Func<string[]> labels = () => MMUtils.GetMapMarkerGroup(_app.ActiveDocument, "Categories", false)?.Cast<MapMarker>().Select(m => m.Label).ToArray();
         Pump(() => labels() != null, 10000);
         Assert.Equal(new[] { "Red", "Blue" }, labels());
+    }
+
+    [Fact]
+    public void PublishedSharePointLinksBecomeSiteConnections()
+    {
+        const string key = TelmeTro.Utilities.PublishedLinks.PublishedLinksKey + @"\Project Y";
+        using (var link = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(key))
+            link.SetValue("Url", "http://127.0.0.1:18514/sites/y/default.aspx");
+        try
+        {
+            bool done = false;
+            var worker = new TelmeTro.Utilities.SPHiveWorker(); // as the add-in's start runs it
+            worker.Finished += (s, ok) => done = ok;
+            worker.StartWork();
+            Pump(() => done, 15000);
+            Assert.Equal(new[] { SiteUrl + "/", "http://127.0.0.1:18514/sites/y/" }, AppSiteConnections.Connections.Items.Cast<SPSiteConnection>().Select(c => c.SiteUrl));
+        }
+        finally
+        {
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(key, false);
+        }
     }
 
     [Fact]
@@ -224,9 +298,10 @@ public class ItemTests : IDisposable
             Pump(() => false, 500);
             window.Show(); // as the host shows its visible pane
             Assert.Contains(tree.Nodes.Cast<TreeNode>(), n => n.Text.Contains("Completed"));
+            ((TelmeTro.UI_Components.frmAddInReporter)window).LoadLogFile(Logging.Path); // the running session's, open for writing
             All(window).OfType<Button>().Single(b => b.Text == "Clear").PerformClick();
             Assert.Empty(tree.Nodes);
-            // A log of an earlier session (the running one is held open by Logging).
+            // A log of an earlier session.
             string log = Path.Combine(Path.GetDirectoryName(Logging.Path), "earlier.log");
             File.WriteAllText(log, "12/15/2026 02:45:59 Done\n12/15/2026 02:45:59 <AddMessage ParentPath=\"\"Key=\"52\"Start=\"12/15/2026 02:45:59\"" +
                 "MSGType=\"Starting\"End=\"\"Duration=\"\"Append=\"False\">SPCONN: Testing the connection to x | Started</AddMessage>\n");
