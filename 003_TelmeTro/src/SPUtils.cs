@@ -573,7 +573,7 @@ namespace TelmeTro
 
         /// <summary>
         /// Writes a topic's values (as MMTopic.GetBidirectionalPropertyValues reads them) into the
-        /// task: title, description (when shouldUpdateBody), priority, dates, percent complete and
+        /// task: title, description (when shouldUpdateBody), priority, the dates the topic has, percent complete and
         /// the people assigned, matched by name among the site's members (the names matched are
         /// added to matchedResourceNames). Returns true when the task is new or a value changed.
         /// </summary>
@@ -588,9 +588,9 @@ namespace TelmeTro
                 task.Description = value == null ? "" : value.ToString();
             if (values.TryGetValue(TaskData.cPriority, out value))
                 task.Priority = GetPriorityValue(schema, Convert.ToInt32(value), spContext, handleError, isUpdate);
-            if (values.TryGetValue(TaskData.cStartDate, out value) && value is DateTime)
+            if (values.TryGetValue(TaskData.cStartDate, out value) && value is DateTime && (DateTime)value != DateTime.MinValue)
                 task.StartDateTime = (DateTime)value;
-            if (values.TryGetValue(TaskData.cDueDate, out value) && value is DateTime)
+            if (values.TryGetValue(TaskData.cDueDate, out value) && value is DateTime && (DateTime)value != DateTime.MinValue)
                 task.FinishDateTime = (DateTime)value;
             if (values.TryGetValue(TaskData.cPercentComplete, out value) && value != null)
                 task.PercentComplete = Math.Max(0.0, Convert.ToDouble(value)) / 100; // the map's 0-100, SharePoint's fraction

@@ -134,7 +134,7 @@ public class ItemTests : IDisposable
         PickList("Tasks");
         SPItem.DialogCreate(_app, AppSiteConnections.Connections, null, new List<DraraVan.Connectors.List.ListTypes> { DraraVan.Connectors.List.ListTypes.Tasks }, null, false, new List<Topic> { topic });
         Pump(() => MMTopic.GetSPItemURL(topic) != "", 15000);
-        Assert.Contains("ows_Title=\"Paint\"", Items("Tasks"));
+        Assert.DoesNotContain("ows_DueDate", Items("Tasks").Split(new[] { "<z:row" }, StringSplitOptions.None).Single(r => r.Contains("ows_Title=\"Paint\"")));
 
         topic.Task.Priority = MmTaskPriority.mmTaskPriority1;
         topic.Task.Complete = 50;
