@@ -1,0 +1,119 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Threading;
+using System.Windows.Forms;
+using Elnerex.MindManager.Host;
+using Elnerex.MindManager.Interop;
+using SharePointStub;
+using TelmeTro;
+using TelmeTro.MMActivation;
+using TelmeTro.SiteConnections;
+using Xunit;
+using Application = System.Windows.Forms.Application;
+using Control = System.Windows.Forms.Control;
+using static StartTests;
+
+/// <summary>Search parts, the other part kinds, linked topics and the refresh commands against the SharePoint stand-in (port 18515).</summary>
+public class SearchPartTests : IDisposable
+{
+    const string SiteUrl = "http://127.0.0.1:18515/sites/s";
+    readonly ApplicationClass _app = new ApplicationClass(MmEdition.mmEdition17Enterprise);
+    readonly Control _hostWindow = new Control();
+    readonly SharePointServer _server = new SharePointServer(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "seed13b.xml"));
+    readonly Extensibility.IDTExtensibility2 _addIn;
+    readonly DocumentClass _map;
+
+    /// <summary>A map in an Enterprise host with the add-in connected behind the licence check, and a site connection to the stand-in.</summary>
+    public SearchPartTests()
+    {
+        SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
+        _hostWindow.CreateControl();
+        _app.hWnd = _hostWindow.Handle.ToInt32();
+        _map = (DocumentClass)_app.Documents.Add(true);
+        _server.Start(18515);
+        MMAppContext.Instance.SPCache = new TelmeTro.Data.SPCache();
+        new AddInLicensing(@"Software\Elnerex\MindManager\9\AddIns\Elnerex.TelmeTro.2", "", _app, MmLicense.mmLicensePublish, "").RemindAboutTrialExpiration = false;
+        _addIn = AddIns.Connect(_app, typeof(TelmeTro.Connect).Assembly);
+        Pump(() => false, 1500);
+        MMAppContext.Instance.AddInEnabled = true;
+        _app.ProductExpired = false;
+        _app.TrialExpired = false;
+        AppSiteConnections.Connections.Clear(); // the user's connections of a fresh start, not another test's stand-in
+        AppSiteConnections.UIAddConnection("Launch", SiteUrl);
+        _map.Selected.Add(_map.CentralTopic);
+    }
+
+    public void Dispose()
+    {
+        foreach (Form f in Application.OpenForms.Cast<Form>().ToArray()) f.Close();
+        AddIns.Disconnect(_addIn);
+        _server.Stop();
+        _hostWindow.Dispose();
+    }
+
+    [Fact]
+    public void ASearchPartFillsWithTheMatchingItemsAndFollowsTheStandInOnRefresh()
+    {
+        var part = AddPart("Search", "Plan");
+        Assert.Equal(new[] { "Plan B", "Plan the launch", "Plan the seating" }, Texts(part));
+
+        Post("Tasks", "<Method ID='1' Cmd='Update'><Field Name='ID'>1</Field><Field Name='Title'>Plan the launch day</Field></Method>");
+        Post("Ideas", "<Method ID='1' Cmd='New'><Field Name='Title'>Plan C</Field></Method><Method ID='2' Cmd='Delete'><Field Name='ID'>1</Field></Method>");
+        part.BusinessTopic.Refresh();
+        Pump(() => Texts(part).Contains("Plan C") && !Texts(part).Contains("Plan B"), 20000);
+        Assert.Equal(new[] { "Plan C", "Plan the launch day", "Plan the seating" }, Texts(part));
+    }
+
+    /// <summary>Adds a part through its ribbon entry and walks its wizard to Finish, then waits for the refresh.</summary>
+    Topic AddPart(string entry, string keywords)
+    {
+        int parts = _map.CentralTopic.get_SubTopics(false).Count;
+        bool finished = false;
+        var timer = new System.Windows.Forms.Timer { Interval = 300 };
+        timer.Tick += (s, e) =>
+        {
+            var f = Application.OpenForms.OfType<TelmeTro.Wizards.frmSyncDefinitionWizard>().FirstOrDefault(w => w.Visible);
+            if (f == null) return;
+            timer.Stop();
+            var tree = All(f).OfType<TreeView>().FirstOrDefault(t => t.Visible);
+            if (tree != null && tree.Nodes.Count > 0) tree.Nodes[0].Checked = true;
+            foreach (var k in All(f).OfType<TelmeTro.Filter_Components.filterUIKeywords>().Where(k => k.Visible && !k.HasFilter))
+            {
+                All(k).OfType<TextBox>().First().Text = keywords;
+                All(k).OfType<Button>().First(b => b.Name == "btnAddKeyword").PerformClick();
+            }
+            Pump(() => false, 800);
+            Button next = Btn(f, "btnNext"), finish = Btn(f, "btnFinish");
+            if (next.Visible && next.Enabled) next.PerformClick();
+            else if (finish.Enabled) { finish.PerformClick(); finished = true; timer.Dispose(); return; }
+            timer.Start();
+        };
+        timer.Start();
+        Click(entry);
+        Pump(() => finished, 30000);
+        var part = (Topic)_map.CentralTopic.get_SubTopics(false)[parts + 1];
+        Pump(() => TelmeTro.MMHelpers.TopicVariation.GetVariation(part) != MMUtils.SPMapPartVariation.Busy && part.get_SubTopics(false).Count > 0, 20000);
+        return part;
+    }
+
+    static string[] Texts(Topic part) => part.get_SubTopics(false).Cast<Topic>().Select(t => t.Text).OrderBy(t => t).ToArray();
+
+    static Button Btn(Control form, string name) => All(form).OfType<Button>().First(b => b.Name == name);
+
+    void Click(string entry) => _app.AllCommands.Items.First(c => c.Caption.Split('\n')[0] == entry).DoClick();
+
+    /// <summary>Changes a list on the stand-in as another SharePoint user would.</summary>
+    static void Post(string list, string methods)
+    {
+        using (var client = new WebClient())
+        {
+            client.Headers["Content-Type"] = "text/xml";
+            client.UploadString(SiteUrl + "/_vti_bin/lists.asmx", "<s:Envelope xmlns:s=\"http://schemas.xmlsoap.org/soap/envelope/\"><s:Body>" +
+                "<UpdateListItems xmlns=\"http://schemas.microsoft.com/sharepoint/soap/\"><listName>" + list + "</listName><updates><Batch>" + methods +
+                "</Batch></updates></UpdateListItems></s:Body></s:Envelope>");
+        }
+    }
+}
