@@ -59,16 +59,37 @@ public class SearchPartTests : IDisposable
     {
         var part = AddPart("Search", "Plan");
         Assert.Equal(new[] { "Plan B", "Plan the launch", "Plan the seating" }, Texts(part));
+        Assert.Contains("ows_Modified=\"2024-03-08 16:00:00\"", Lists(SiteUrl + "/venue", "GetListItems", "Venue Tasks")); // the refresh wrote nothing back
 
-        Post("Tasks", "<Method ID='1' Cmd='Update'><Field Name='ID'>1</Field><Field Name='Title'>Plan the launch day</Field></Method>");
-        Post("Ideas", "<Method ID='1' Cmd='New'><Field Name='Title'>Plan C</Field></Method><Method ID='2' Cmd='Delete'><Field Name='ID'>1</Field></Method>");
+        Lists(SiteUrl, "UpdateListItems", "Tasks", "<Method ID='1' Cmd='Update'><Field Name='ID'>1</Field><Field Name='Title'>Plan the launch day</Field></Method>");
+        Lists(SiteUrl, "UpdateListItems", "Ideas", "<Method ID='1' Cmd='New'><Field Name='Title'>Plan C</Field></Method><Method ID='2' Cmd='Delete'><Field Name='ID'>1</Field></Method>");
         part.BusinessTopic.Refresh();
         Pump(() => Texts(part).Contains("Plan C") && !Texts(part).Contains("Plan B"), 20000);
         Assert.Equal(new[] { "Plan C", "Plan the launch day", "Plan the seating" }, Texts(part));
     }
 
-    /// <summary>Adds a part through its ribbon entry and walks its wizard to Finish, then waits for the refresh.</summary>
-    Topic AddPart(string entry, string keywords)
+    /// <summary>Each kind's wizard selects its lists its own way; each part fills with the items of those lists, grouped as its kind says.</summary>
+    [Theory]
+    [InlineData("Custom List", "Ideas", "Plan B")]
+    [InlineData("Documents", "", "Budget")]
+    [InlineData("Images", "", "Logo")]
+    [InlineData("Calendar", "", "Launch party")]
+    [InlineData("Tasks", "Tasks", "Bake the cake, Plan the launch")]
+    [InlineData("Issues", "", "Venue too small")]
+    [InlineData("Site Explorer", "Tasks", "127.0.0.1(Launch(Tasks(Bake the cake, Plan the launch)), Venue(Venue Tasks(Plan the seating)))")]
+    public void EachKindOfPartFillsWithTheItemsOfItsLists(string entry, string pick, string items)
+    {
+        var part = AddPart(entry, pick);
+        Assert.Equal(items, Tree(part));
+    }
+
+    static string Tree(Topic t) => string.Join(", ", t.get_SubTopics(false).Cast<Topic>().Select(s => s.Text + (s.get_SubTopics(false).Count > 0 ? "(" + Tree(s) + ")" : "")).OrderBy(s => s));
+
+    /// <summary>
+    /// Adds a part through its ribbon entry and walks its wizard to Finish: the first site, the list,
+    /// item type or type of items named by pick (or pick as the search's keywords); then waits for the refresh.
+    /// </summary>
+    Topic AddPart(string entry, string pick)
     {
         int parts = _map.CentralTopic.get_SubTopics(false).Count;
         bool finished = false;
@@ -82,9 +103,14 @@ public class SearchPartTests : IDisposable
             if (tree != null && tree.Nodes.Count > 0) tree.Nodes[0].Checked = true;
             foreach (var k in All(f).OfType<TelmeTro.Filter_Components.filterUIKeywords>().Where(k => k.Visible && !k.HasFilter))
             {
-                All(k).OfType<TextBox>().First().Text = keywords;
+                All(k).OfType<TextBox>().First().Text = pick;
                 All(k).OfType<Button>().First(b => b.Name == "btnAddKeyword").PerformClick();
             }
+            foreach (var l in All(f).OfType<ListView>().Where(l => l.Visible && l.SelectedItems.Count == 0))
+                foreach (ListViewItem i in l.Items) if (i.Text == pick) i.Selected = i.Checked = true;
+            foreach (var c in All(f).OfType<CheckBox>().Where(c => c.Visible && c.Text == pick)) c.Checked = true;
+            foreach (var r in All(f).OfType<RadioButton>().Where(r => r.Visible && r.Text == pick)) r.Checked = true;
+            Console.WriteLine("DIAG stage " + All(f).OfType<Label>().First(l => l.Visible).Text);
             Pump(() => false, 800);
             Button next = Btn(f, "btnNext"), finish = Btn(f, "btnFinish");
             if (next.Visible && next.Enabled) next.PerformClick();
@@ -105,15 +131,14 @@ public class SearchPartTests : IDisposable
 
     void Click(string entry) => _app.AllCommands.Items.First(c => c.Caption.Split('\n')[0] == entry).DoClick();
 
-    /// <summary>Changes a list on the stand-in as another SharePoint user would.</summary>
-    static void Post(string list, string methods)
+    /// <summary>Calls an operation of the stand-in's Lists service, as another SharePoint client would.</summary>
+    static string Lists(string site, string operation, string list, string batch = null)
     {
         using (var client = new WebClient())
         {
             client.Headers["Content-Type"] = "text/xml";
-            client.UploadString(SiteUrl + "/_vti_bin/lists.asmx", "<s:Envelope xmlns:s=\"http://schemas.xmlsoap.org/soap/envelope/\"><s:Body>" +
-                "<UpdateListItems xmlns=\"http://schemas.microsoft.com/sharepoint/soap/\"><listName>" + list + "</listName><updates><Batch>" + methods +
-                "</Batch></updates></UpdateListItems></s:Body></s:Envelope>");
+            return client.UploadString(site + "/_vti_bin/lists.asmx", "<s:Envelope xmlns:s=\"http://schemas.xmlsoap.org/soap/envelope/\"><s:Body><" + operation +
+                " xmlns=\"http://schemas.microsoft.com/sharepoint/soap/\"><listName>" + list + "</listName><updates><Batch>" + batch + "</Batch></updates></" + operation + "></s:Body></s:Envelope>");
         }
     }
 }

@@ -352,7 +352,8 @@ namespace TelmeTro.Commands
         /// <summary>
         /// Each item gets its topic below the grouping topic it belongs in: the topic that already
         /// stands for it (moved there when the grouping changed) or a new one, then updated from the
-        /// item. Topics reached are taken off the refresh's orphans.
+        /// item. Topics reached are taken off the refresh's orphans. The map's events are off
+        /// meanwhile, so that the refresh's own edits are not written back to the items.
         /// </summary>
         public static void UpdateItemTopics(IDocument doc, MMRefreshContext refreshContext, IEnumerable<Item> items,
             ReportMessageCallback reportMessage, HandleItemErrorCallback handleItemError, ref CommandErrors errors)
@@ -362,7 +363,7 @@ namespace TelmeTro.Commands
             {
                 return;
             }
-            MMAppContext.Instance.EventHandlers.DisableTopicEvents(mapPart.Guid);
+            MMAppContext.Instance.EventHandlers.SetAllEventsEnabledState(false, mapPart.Guid);
             try
             {
                 GroupingManager.CreateFilterTargetTopics(mapPart, refreshContext.SyncGroupings, new SharePointContext(), refreshContext.OrphanedTopicSet);
@@ -391,7 +392,7 @@ namespace TelmeTro.Commands
             }
             finally
             {
-                MMAppContext.Instance.EventHandlers.EnableTopicEvents(mapPart.Guid);
+                MMAppContext.Instance.EventHandlers.SetAllEventsEnabledState(true, mapPart.Guid);
             }
         }
 

@@ -48,6 +48,8 @@ namespace TelmeTro.Wizards.StageManagers
         {                        
             // Document definitions use no predefined grouping.
             _syncDefinition.PreDefinedGrouping = GroupingManager.PreDefinedGroupingSet.None;
+            // The part reads the lists of its own type.
+            _syncDefinition.ObjectTypes = new System.Collections.Generic.List<List.ListTypes> { List.ListTypes.Documents };
         }       
 
     }

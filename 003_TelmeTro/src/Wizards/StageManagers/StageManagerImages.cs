@@ -52,6 +52,8 @@ namespace TelmeTro.Wizards.StageManagers
         {
             // Grouping starts with no predefined set, so the review does not show one preselected.
             _syncDefinition.PreDefinedGrouping = GroupingManager.PreDefinedGroupingSet.None;
+            // The part reads the lists of its own type.
+            _syncDefinition.ObjectTypes = new System.Collections.Generic.List<List.ListTypes> { List.ListTypes.Images };
         }
     }
 }
