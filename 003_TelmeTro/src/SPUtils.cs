@@ -129,9 +129,10 @@ namespace TelmeTro
             return null;
         }
 
+        /// <summary>The list's type; Unknown while the list is not known yet (an item retriever that finds it later).</summary>
         public static List.ListTypes GetListType(List list)
         {
-            return list.ListType;
+            return list == null ? List.ListTypes.Unknown : list.ListType;
         }
 
         public static string GetListTypeDisplay(List.ListTypes listType)

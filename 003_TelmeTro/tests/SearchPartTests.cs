@@ -10,6 +10,7 @@ using Elnerex.MindManager.Interop;
 using SharePointStub;
 using TelmeTro;
 using TelmeTro.MMActivation;
+using TelmeTro.MMHelpers;
 using TelmeTro.SiteConnections;
 using Xunit;
 using Application = System.Windows.Forms.Application;
@@ -84,6 +85,47 @@ public class SearchPartTests : IDisposable
     }
 
     static string Tree(Topic t) => string.Join(", ", t.get_SubTopics(false).Cast<Topic>().Select(s => s.Text + (s.get_SubTopics(false).Count > 0 ? "(" + Tree(s) + ")" : "")).OrderBy(s => s));
+
+    [Fact]
+    public void ALinkedResultTopicFollowsItsOwnItemAndIsDisconnected()
+    {
+        var part = AddPart("Tasks", "Tasks");
+        var topic = part.get_SubTopics(false).Cast<Topic>().Single(t => t.Text == "Plan the launch");
+        Lists(SiteUrl, "UpdateListItems", "Tasks", "<Method ID='1' Cmd='Update'><Field Name='ID'>1</Field><Field Name='Title'>Plan the launch day</Field></Method>" +
+            "<Method ID='2' Cmd='Update'><Field Name='ID'>2</Field><Field Name='Title'>Bake two cakes</Field></Method>");
+        topic.BusinessTopic.Refresh();
+        Pump(() => topic.Text == "Plan the launch day", 10000);
+        Assert.Equal(new[] { "Bake the cake", "Plan the launch day" }, Texts(part)); // the item's topic alone
+
+        _map.Selected.RemoveAll();
+        _map.Selected.Add(topic);
+        _app.AllCommands.Items.Single(c => c.Name == "SPLinkedTopicDisconnect").DoClick();
+        Assert.False(MMTopic.IsSynchronizedTopic(topic));
+        Assert.Equal("", topic.BusinessTopic.BusinessTypeUri);
+    }
+
+    [Fact]
+    public void RefreshSelectedRefreshAllAndThePeriodicRefreshFollowTheStandIn()
+    {
+        var part = AddPart("Custom List", "Ideas");
+        _map.Selected.RemoveAll();
+        _map.Selected.Add(part);
+        foreach (var step in new[] { "Refresh Selected", "Refresh All", "periodic" })
+        {
+            Lists(SiteUrl, "UpdateListItems", "Ideas", "<Method ID='1' Cmd='New'><Field Name='Title'>" + step + "</Field></Method>");
+            if (step != "periodic") Click(step);
+            else
+            {
+                TelmeTro.Properties.Settings.Default.PeriodicRefreshEnabled = true;
+                TelmeTro.Properties.Settings.Default.PeriodicRefreshInterval = 500; // ms; the options offer minutes
+                TelmeTro.Commands.SyncManager.Instance.InitializePeriodicRefresh();
+            }
+            Pump(() => Texts(part).Contains(step), 15000);
+            Assert.Contains(step, Texts(part));
+        }
+        TelmeTro.Commands.SyncManager.Instance.DisablePeriodicRefresh();
+        TelmeTro.Properties.Settings.Default.Reload();
+    }
 
     /// <summary>
     /// Adds a part through its ribbon entry and walks its wizard to Finish: the first site, the list,
