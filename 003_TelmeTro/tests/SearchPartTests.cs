@@ -1,5 +1,4 @@
 using System;
-using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Net;
@@ -119,12 +118,11 @@ public class SearchPartTests : IDisposable
                 TelmeTro.Properties.Settings.Default.PeriodicRefreshEnabled = true;
                 TelmeTro.Properties.Settings.Default.PeriodicRefreshInterval = 500; // ms; the options offer minutes
                 TelmeTro.Commands.SyncManager.Instance.InitializePeriodicRefresh();
+                TelmeTro.Properties.Settings.Default.Reload(); // its timer runs until the add-in disconnects
             }
             Pump(() => Texts(part).Contains(step), 15000);
             Assert.Contains(step, Texts(part));
         }
-        TelmeTro.Commands.SyncManager.Instance.DisablePeriodicRefresh();
-        TelmeTro.Properties.Settings.Default.Reload();
     }
 
     /// <summary>
@@ -152,7 +150,6 @@ public class SearchPartTests : IDisposable
                 foreach (ListViewItem i in l.Items) if (i.Text == pick) i.Selected = i.Checked = true;
             foreach (var c in All(f).OfType<CheckBox>().Where(c => c.Visible && c.Text == pick)) c.Checked = true;
             foreach (var r in All(f).OfType<RadioButton>().Where(r => r.Visible && r.Text == pick)) r.Checked = true;
-            Console.WriteLine("DIAG stage " + All(f).OfType<Label>().First(l => l.Visible).Text);
             Pump(() => false, 800);
             Button next = Btn(f, "btnNext"), finish = Btn(f, "btnFinish");
             if (next.Visible && next.Enabled) next.PerformClick();
@@ -163,7 +160,7 @@ public class SearchPartTests : IDisposable
         Click(entry);
         Pump(() => finished, 30000);
         var part = (Topic)_map.CentralTopic.get_SubTopics(false)[parts + 1];
-        Pump(() => TelmeTro.MMHelpers.TopicVariation.GetVariation(part) != MMUtils.SPMapPartVariation.Busy && part.get_SubTopics(false).Count > 0, 20000);
+        Pump(() => TopicVariation.GetVariation(part) != MMUtils.SPMapPartVariation.Busy && part.get_SubTopics(false).Count > 0, 20000);
         return part;
     }
 
