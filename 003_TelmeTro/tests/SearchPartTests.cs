@@ -1,0 +1,183 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Threading;
+using System.Windows.Forms;
+using Elnerex.MindManager.Host;
+using Elnerex.MindManager.Interop;
+using SharePointStub;
+using TelmeTro;
+using TelmeTro.MMActivation;
+using TelmeTro.MMHelpers;
+using TelmeTro.SiteConnections;
+using Xunit;
+using Application = System.Windows.Forms.Application;
+using Control = System.Windows.Forms.Control;
+using static StartTests;
+
+/// <summary>Search parts, the other part kinds, linked topics and the refresh commands against the SharePoint stand-in (port 18515).</summary>
+public class SearchPartTests : IDisposable
+{
+    const string SiteUrl = "http://127.0.0.1:18515/sites/s";
+    readonly ApplicationClass _app = new ApplicationClass(MmEdition.mmEdition17Enterprise);
+    readonly Control _hostWindow = new Control();
+    readonly SharePointServer _server = new SharePointServer(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "seed13b.xml"));
+    readonly Extensibility.IDTExtensibility2 _addIn;
+    readonly DocumentClass _map;
+
+    /// <summary>A map in an Enterprise host with the add-in connected behind the licence check, and a site connection to the stand-in.</summary>
+    public SearchPartTests()
+    {
+        SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
+        _hostWindow.CreateControl();
+        _app.hWnd = _hostWindow.Handle.ToInt32();
+        _map = (DocumentClass)_app.Documents.Add(true);
+        _server.Start(18515);
+        MMAppContext.Instance.SPCache = new TelmeTro.Data.SPCache();
+        new AddInLicensing(@"Software\Elnerex\MindManager\9\AddIns\Elnerex.TelmeTro.2", "", _app, MmLicense.mmLicensePublish, "").RemindAboutTrialExpiration = false;
+        _addIn = AddIns.Connect(_app, typeof(TelmeTro.Connect).Assembly);
+        Pump(() => false, 1500);
+        MMAppContext.Instance.AddInEnabled = true;
+        _app.ProductExpired = false;
+        _app.TrialExpired = false;
+        AppSiteConnections.Connections.Clear(); // the user's connections of a fresh start, not another test's stand-in
+        AppSiteConnections.UIAddConnection("Launch", SiteUrl);
+        _map.Selected.Add(_map.CentralTopic);
+    }
+
+    public void Dispose()
+    {
+        foreach (Form f in Application.OpenForms.Cast<Form>().ToArray()) f.Close();
+        AddIns.Disconnect(_addIn);
+        _server.Stop();
+        _hostWindow.Dispose();
+    }
+
+    [Fact]
+    public void ASearchPartFillsWithTheMatchingItemsAndFollowsTheStandInOnRefresh()
+    {
+        var part = AddPart("Search", "Plan");
+        Assert.Equal(new[] { "Plan B", "Plan the launch", "Plan the seating" }, Texts(part));
+        Assert.Contains("ows_Modified=\"2024-03-08 16:00:00\"", Lists(SiteUrl + "/venue", "GetListItems", "Venue Tasks")); // the refresh wrote nothing back
+
+        Lists(SiteUrl, "UpdateListItems", "Tasks", "<Method ID='1' Cmd='Update'><Field Name='ID'>1</Field><Field Name='Title'>Plan the launch day</Field></Method>");
+        Lists(SiteUrl, "UpdateListItems", "Ideas", "<Method ID='1' Cmd='New'><Field Name='Title'>Plan C</Field></Method><Method ID='2' Cmd='Delete'><Field Name='ID'>1</Field></Method>");
+        part.BusinessTopic.Refresh();
+        Pump(() => Texts(part).Contains("Plan C") && !Texts(part).Contains("Plan B"), 20000);
+        Assert.Equal(new[] { "Plan C", "Plan the launch day", "Plan the seating" }, Texts(part));
+    }
+
+    /// <summary>Each kind's wizard selects its lists its own way; each part fills with the items of those lists, grouped as its kind says.</summary>
+    [Theory]
+    [InlineData("Custom List", "Ideas", "Plan B")]
+    [InlineData("Documents", "", "Budget")]
+    [InlineData("Images", "", "Logo")]
+    [InlineData("Calendar", "", "Launch party")]
+    [InlineData("Tasks", "Tasks", "Bake the cake, Plan the launch")]
+    [InlineData("Issues", "", "Venue too small")]
+    [InlineData("Site Explorer", "Tasks", "127.0.0.1(Launch(Tasks(Bake the cake, Plan the launch)), Venue(Venue Tasks(Plan the seating)))")]
+    public void EachKindOfPartFillsWithTheItemsOfItsLists(string entry, string pick, string items)
+    {
+        var part = AddPart(entry, pick);
+        Assert.Equal(items, Tree(part));
+    }
+
+    static string Tree(Topic t) => string.Join(", ", t.get_SubTopics(false).Cast<Topic>().Select(s => s.Text + (s.get_SubTopics(false).Count > 0 ? "(" + Tree(s) + ")" : "")).OrderBy(s => s));
+
+    [Fact]
+    public void ALinkedResultTopicFollowsItsOwnItemAndIsDisconnected()
+    {
+        var part = AddPart("Tasks", "Tasks");
+        var topic = part.get_SubTopics(false).Cast<Topic>().Single(t => t.Text == "Plan the launch");
+        Lists(SiteUrl, "UpdateListItems", "Tasks", "<Method ID='1' Cmd='Update'><Field Name='ID'>1</Field><Field Name='Title'>Plan the launch day</Field></Method>" +
+            "<Method ID='2' Cmd='Update'><Field Name='ID'>2</Field><Field Name='Title'>Bake two cakes</Field></Method>");
+        topic.BusinessTopic.Refresh();
+        Pump(() => topic.Text == "Plan the launch day", 10000);
+        Assert.Equal(new[] { "Bake the cake", "Plan the launch day" }, Texts(part)); // the item's topic alone
+
+        _map.Selected.RemoveAll();
+        _map.Selected.Add(topic);
+        _app.AllCommands.Items.Single(c => c.Name == "SPLinkedTopicDisconnect").DoClick();
+        Assert.False(MMTopic.IsSynchronizedTopic(topic));
+        Assert.Equal("", topic.BusinessTopic.BusinessTypeUri);
+    }
+
+    [Fact]
+    public void RefreshSelectedRefreshAllAndThePeriodicRefreshFollowTheStandIn()
+    {
+        var part = AddPart("Custom List", "Ideas");
+        _map.Selected.RemoveAll();
+        _map.Selected.Add(part);
+        foreach (var step in new[] { "Refresh Selected", "Refresh All", "periodic" })
+        {
+            Lists(SiteUrl, "UpdateListItems", "Ideas", "<Method ID='1' Cmd='New'><Field Name='Title'>" + step + "</Field></Method>");
+            if (step != "periodic") Click(step);
+            else
+            {
+                TelmeTro.Properties.Settings.Default.PeriodicRefreshEnabled = true;
+                TelmeTro.Properties.Settings.Default.PeriodicRefreshInterval = 500; // ms; the options offer minutes
+                TelmeTro.Commands.SyncManager.Instance.InitializePeriodicRefresh();
+                TelmeTro.Properties.Settings.Default.Reload(); // its timer runs until the add-in disconnects
+            }
+            Pump(() => Texts(part).Contains(step), 15000);
+            Assert.Contains(step, Texts(part));
+        }
+    }
+
+    /// <summary>
+    /// Adds a part through its ribbon entry and walks its wizard to Finish: the first site, the list,
+    /// item type or type of items named by pick (or pick as the search's keywords); then waits for the refresh.
+    /// </summary>
+    Topic AddPart(string entry, string pick)
+    {
+        int parts = _map.CentralTopic.get_SubTopics(false).Count;
+        bool finished = false;
+        var timer = new System.Windows.Forms.Timer { Interval = 300 };
+        timer.Tick += (s, e) =>
+        {
+            var f = Application.OpenForms.OfType<TelmeTro.Wizards.frmSyncDefinitionWizard>().FirstOrDefault(w => w.Visible);
+            if (f == null) return;
+            timer.Stop();
+            var tree = All(f).OfType<TreeView>().FirstOrDefault(t => t.Visible);
+            if (tree != null && tree.Nodes.Count > 0) tree.Nodes[0].Checked = true;
+            foreach (var k in All(f).OfType<TelmeTro.Filter_Components.filterUIKeywords>().Where(k => k.Visible && !k.HasFilter))
+            {
+                All(k).OfType<TextBox>().First().Text = pick;
+                All(k).OfType<Button>().First(b => b.Name == "btnAddKeyword").PerformClick();
+            }
+            foreach (var l in All(f).OfType<ListView>().Where(l => l.Visible && l.SelectedItems.Count == 0))
+                foreach (ListViewItem i in l.Items) if (i.Text == pick) i.Selected = i.Checked = true;
+            foreach (var c in All(f).OfType<CheckBox>().Where(c => c.Visible && c.Text == pick)) c.Checked = true;
+            foreach (var r in All(f).OfType<RadioButton>().Where(r => r.Visible && r.Text == pick)) r.Checked = true;
+            Pump(() => false, 800);
+            Button next = Btn(f, "btnNext"), finish = Btn(f, "btnFinish");
+            if (next.Visible && next.Enabled) next.PerformClick();
+            else if (finish.Enabled) { finish.PerformClick(); finished = true; timer.Dispose(); return; }
+            timer.Start();
+        };
+        timer.Start();
+        Click(entry);
+        Pump(() => finished, 30000);
+        var part = (Topic)_map.CentralTopic.get_SubTopics(false)[parts + 1];
+        Pump(() => TopicVariation.GetVariation(part) != MMUtils.SPMapPartVariation.Busy && part.get_SubTopics(false).Count > 0, 20000);
+        return part;
+    }
+
+    static string[] Texts(Topic part) => part.get_SubTopics(false).Cast<Topic>().Select(t => t.Text).OrderBy(t => t).ToArray();
+
+    static Button Btn(Control form, string name) => All(form).OfType<Button>().First(b => b.Name == name);
+
+    void Click(string entry) => _app.AllCommands.Items.First(c => c.Caption.Split('\n')[0] == entry).DoClick();
+
+    /// <summary>Calls an operation of the stand-in's Lists service, as another SharePoint client would.</summary>
+    static string Lists(string site, string operation, string list, string batch = null)
+    {
+        using (var client = new WebClient())
+        {
+            client.Headers["Content-Type"] = "text/xml";
+            return client.UploadString(site + "/_vti_bin/lists.asmx", "<s:Envelope xmlns:s=\"http://schemas.xmlsoap.org/soap/envelope/\"><s:Body><" + operation +
+                " xmlns=\"http://schemas.microsoft.com/sharepoint/soap/\"><listName>" + list + "</listName><updates><Batch>" + batch + "</Batch></updates></" + operation + "></s:Body></s:Envelope>");
+        }
+    }
+}
