@@ -251,12 +251,18 @@ public class ItemTests : IDisposable
     {
         bool refresh = TelmeTro.Properties.Settings.Default.RefreshOnMapOpen;
         bool? shown = null;
+        TelmeTro.Properties.Settings.Default.DefaultItemURLIsEdit = false;
         Drive(f =>
         {
             if (f.Text != "Options") return false;
             All(f).OfType<CheckBox>().Single(c => c.Name == "chkRefreshOnOpen").Checked = !refresh;
             All(f).OfType<RadioButton>().Single(c => c.Name == "rbtnOpenItemInEditMode").Checked = true;
             Click(f, "OK");
+            return true;
+        }, f =>
+        {
+            if (f.Text == "Options") return false;
+            f.Close(); // the warning that items now open in edit mode
             return true;
         }, f =>
         {
