@@ -66,6 +66,16 @@ public class SearchPartTests : IDisposable
         part.BusinessTopic.Refresh();
         Pump(() => Texts(part).Contains("Plan C") && !Texts(part).Contains("Plan B"), 20000);
         Assert.Equal(new[] { "Plan C", "Plan the launch day", "Plan the seating" }, Texts(part));
+
+        // an item topic edited in the part is written back, its resources as the site's members
+        var topic = part.get_SubTopics(false).Cast<Topic>().Single(t => t.Text == "Plan the launch day");
+        topic.Task.Resources = "Ann Smith";
+        topic.Task.DueDate = new DateTime(2024, 5, 10);
+        topic.Text = "Plan the launch week";
+        Pump(() => Lists(SiteUrl, "GetListItems", "Tasks").Contains("Plan the launch week"), 15000);
+        string item = Lists(SiteUrl, "GetListItems", "Tasks").Split(new[] { "<z:row" }, StringSplitOptions.None).Single(r => r.Contains("Plan the launch week"));
+        Assert.Contains("ows_AssignedTo=\"1;#Ann Smith\"", item);
+        Assert.Contains("ows_DueDate=\"2024-05-10", item);
     }
 
     /// <summary>Each kind's wizard selects its lists its own way; each part fills with the items of those lists, grouped as its kind says.</summary>

@@ -11,9 +11,9 @@ namespace TelmeTro.Commands
 {
     /// <summary>
     /// Reads one site for a map part: tests the connection, reads the site's information and its
-    /// sub-sites when asked, gets the lists of the site (and of its sub-sites), reads the items of
-    /// the lists the definition selects and brings them into the map part's topics, one list at a
-    /// time. Each step starts from the completion event of the one before.
+    /// sub-sites when asked, gets the lists and members of the site (and of its sub-sites), reads
+    /// the items of the lists the definition selects and brings them into the map part's topics,
+    /// one list at a time. Each step starts from the completion event of the one before.
     /// </summary>
     public class SPSiteSynchronizer : SPCommand
     {
@@ -34,7 +34,7 @@ namespace TelmeTro.Commands
         private BaseConnector.DraraVanSharePointCallback _siteCallback;
         private BaseConnector.DraraVanSharePointCallback _listReadCallback;
 
-        private enum Step { Connection, Information, SubSites, Lists }
+        private enum Step { Connection, Information, SubSites, Lists, Members }
         private Step _step = Step.Connection;
 
         /// <summary>Recursive sub-site reads go this deep at most.</summary>
@@ -189,7 +189,7 @@ namespace TelmeTro.Commands
             }
         }
 
-        /// <summary>The site's information, its sub-sites, then the lists of each site come back here.</summary>
+        /// <summary>The site's information, its sub-sites, then the lists and members of each site come back here.</summary>
         private void site_StepCompleted(object sender)
         {
             Site site = sender as Site;
@@ -198,6 +198,7 @@ namespace TelmeTro.Commands
                 site.GetInformationCompleted -= _siteCallback;
                 site.GetSubSitesCompleted -= _siteCallback;
                 site.GetListsCompleted -= _siteCallback;
+                site.GetMembersCompleted -= _siteCallback;
                 if (_cancelled)
                 {
                     endExecution(CommandResult.Cancelled);
@@ -215,6 +216,14 @@ namespace TelmeTro.Commands
                 {
                     queueSites(_site);
                     readNextSite();
+                }
+                else if (_step == Step.Lists && _syncLists)
+                {
+                    // then its members, read with the lists as SPListsRetriever reads them: the
+                    // write-back of the cached lists' topics matches their resources among them
+                    _step = Step.Members;
+                    site.GetMembersCompleted += _siteCallback;
+                    callOrFail(site.GetMembers());
                 }
                 else
                 {
