@@ -65,6 +65,7 @@ namespace Elnerex.MindManager.Host
             Parent = parent;
             _text = text;
             _attributes = new AttributeStore(() => document.Fire(MmDocumentEventFlags.mmEventFlagObjectModified, this));
+            ((TaskClass)Task).Modified = () => document.Fire(MmDocumentEventFlags.mmEventFlagObjectModified, this);
         }
 
         public TopicClass Parent { get; private set; }

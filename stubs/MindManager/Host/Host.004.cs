@@ -48,15 +48,23 @@ namespace Elnerex.MindManager.Host
     {
         public bool IsValid => true;
         public bool IsEmpty => Priority == MmTaskPriority.mmTaskPriorityNone && Complete < 0 && !HasStartDate && !HasDueDate && !HasEffort && string.IsNullOrEmpty(Resources) && !Milestone;
-        public MmTaskPriority Priority { get; set; }
-        public int Complete { get; set; } = -1;
+        MmTaskPriority _priority;
+        int _complete = -1;
+        DateTime _startDate, _dueDate;
+        string _resources = "";
+
+        /// <summary>What the host does when task info changes: its topic's object modified event.</summary>
+        internal Action Modified = () => { };
+        void Set<T>(ref T field, T value) { if (!Equals(field, value)) { field = value; Modified(); } }
+        public MmTaskPriority Priority { get => _priority; set => Set(ref _priority, value); }
+        public int Complete { get => _complete; set => Set(ref _complete, value); }
         public bool HasStartDate => StartDate != DateTime.MinValue;
-        public DateTime StartDate { get; set; }
+        public DateTime StartDate { get => _startDate; set => Set(ref _startDate, value); }
         public bool HasDueDate => DueDate != DateTime.MinValue;
-        public DateTime DueDate { get; set; }
+        public DateTime DueDate { get => _dueDate; set => Set(ref _dueDate, value); }
         public bool HasEffort => EffortMinutes > 0;
         public int EffortMinutes { get; set; }
-        public string Resources { get; set; } = "";
+        public string Resources { get => _resources; set => Set(ref _resources, value); }
         public bool Milestone { get; set; }
 
         /// <summary>Start to due, both days counted, each of eight working hours.</summary>
