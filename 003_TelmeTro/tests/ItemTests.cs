@@ -151,6 +151,11 @@ public class ItemTests : IDisposable
         Assert.Contains("ows_DueDate=\"2024-05-10", item);
         Assert.Contains("ows_AssignedTo=\"2;#Bo Berg\"", item);
         Assert.Contains("ows_Body=\"Two coats", item);
+
+        // A date edited alone is written too: the host tells of a task info change.
+        topic.Task.DueDate = new DateTime(2024, 5, 17);
+        Pump(() => Items("Tasks").Contains("ows_DueDate=\"2024-05-17"), 15000);
+        Assert.Contains("ows_DueDate=\"2024-05-17", Items("Tasks"));
     }
 
     [Fact]

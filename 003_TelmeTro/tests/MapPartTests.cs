@@ -81,6 +81,13 @@ public class MapPartTests : IDisposable
             "<Method ID=\"3\" Cmd=\"Delete\"><Field Name=\"ID\">3</Field></Method></Batch></updates></UpdateListItems>");
         Refresh(part);
         Assert.Equal(new[] { "Write the plan", "Build the model", "Ship it" }, Texts(part));
+
+        // A part's topic edited in the map is written back with the people it is assigned to.
+        part.get_SubTopics(false).Cast<Topic>().ElementAt(1).Text = "Build the frame";
+        Func<string> item = () => Soap("<GetListItems xmlns=\"http://schemas.microsoft.com/sharepoint/soap/\"><listName>Tasks</listName></GetListItems>")
+            .Split(new[] { "<z:row" }, StringSplitOptions.None).Single(r => r.Contains("ows_ID=\"2\""));
+        Pump(() => item().Contains("Build the frame"), 15000);
+        Assert.Contains("ows_AssignedTo=\"2;#Bo Berg\"", item());
     }
 
     [Fact]
