@@ -212,11 +212,6 @@ namespace TelmeTro.Commands
                     // consistent.
                     _spList = MMAppContext.Instance.SPCache.GetSPList(_siteUrl, _listID);
 
-                    // A refresh reads no site members, and the people assigned are matched among
-                    // them: the list of such a site is retrieved again, with its members.
-                    if (_spList != null && ((Site)_spList.Container).Members.Count == 0)
-                        _spList = null;
-
                     if (_spList != null)
                         _spSite = _spList.Container as Site;
                 }
