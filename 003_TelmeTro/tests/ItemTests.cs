@@ -9,7 +9,6 @@ using Elnerex.MindManager.Host;
 using Elnerex.MindManager.Interop;
 using SharePointStub;
 using TelmeTro;
-using TelmeTro.MMActivation;
 using TelmeTro.MMHelpers;
 using TelmeTro.SharePointItems;
 using TelmeTro.SiteConnections;
@@ -31,7 +30,6 @@ public class ItemTestsFirst : ITestCollectionOrderer
 /// <summary>Items, write-back, dashboards, options and the activity window of TelmeTro against the SharePoint stand-in (port 18514).</summary>
 public class ItemTests : IDisposable
 {
-    const string SettingsRegPath = @"Software\Elnerex\MindManager\9\AddIns\Elnerex.TelmeTro.2";
     const string SiteUrl = "http://127.0.0.1:18514/sites/x";
     readonly ApplicationClass _app = new ApplicationClass(MmEdition.mmEdition17Enterprise);
     readonly Control _hostWindow = new Control();
@@ -46,14 +44,7 @@ public class ItemTests : IDisposable
         _app.hWnd = _hostWindow.Handle.ToInt32();
         _app.Documents.Add(true);
         _server.Start(18514);
-        MMAppContext.Instance.SPCache = new TelmeTro.Data.SPCache(); // the cache of a fresh start, not the last test's stand-in
-        new AddInLicensing(SettingsRegPath, "", _app, MmLicense.mmLicensePublish, "").RemindAboutTrialExpiration = false;
-        _addIn = AddIns.Connect(_app, typeof(TelmeTro.Connect).Assembly);
-        Pump(() => false, 1500);
-        MMAppContext.Instance.AddInEnabled = true;
-        _app.ProductExpired = false;
-        _app.TrialExpired = false;
-        AppSiteConnections.Connections.Clear(); // the user's connections of a fresh start, not another test's stand-in
+        _addIn = ConnectBehindLicence(_app);
         AppSiteConnections.UIAddConnection("Project X", SiteUrl);
     }
 

@@ -33,16 +33,8 @@ public class MapPartTests : IDisposable
         _app.hWnd = _hostWindow.Handle.ToInt32();
         _map = (DocumentClass)_app.Documents.Add(true);
         _server.Start(18513);
-        new TelmeTro.MMActivation.AddInLicensing(@"Software\Elnerex\MindManager\9\AddIns\Elnerex.TelmeTro.2", "", _app, MmLicense.mmLicensePublish, "").RemindAboutTrialExpiration = false;
-        _addIn = AddIns.Connect(_app, typeof(TelmeTro.Connect).Assembly);
-        Pump(() => false, 2000);
-        foreach (Form f in Application.OpenForms.Cast<Form>().ToArray()) f.Close();
-        MMAppContext.Instance.AddInEnabled = true;
-        _app.ProductExpired = false;
-        _app.TrialExpired = false;
+        _addIn = ConnectBehindLicence(_app);
         _map.Selected.Add(_map.CentralTopic);
-        MMAppContext.Instance.SPCache = new SPCache(); // the cache of a fresh start, not the last test's stand-in
-        AppSiteConnections.Connections.Clear(); // the user's connections of a fresh start, not another test's stand-in
         _connection = AppSiteConnections.UIAddConnection("Project X", Site);
     }
 

@@ -8,7 +8,6 @@ using Elnerex.MindManager.Host;
 using Elnerex.MindManager.Interop;
 using SharePointStub;
 using TelmeTro;
-using TelmeTro.MMActivation;
 using TelmeTro.MMHelpers;
 using TelmeTro.SiteConnections;
 using Xunit;
@@ -34,14 +33,7 @@ public class SearchPartTests : IDisposable
         _app.hWnd = _hostWindow.Handle.ToInt32();
         _map = (DocumentClass)_app.Documents.Add(true);
         _server.Start(18515);
-        MMAppContext.Instance.SPCache = new TelmeTro.Data.SPCache();
-        new AddInLicensing(@"Software\Elnerex\MindManager\9\AddIns\Elnerex.TelmeTro.2", "", _app, MmLicense.mmLicensePublish, "").RemindAboutTrialExpiration = false;
-        _addIn = AddIns.Connect(_app, typeof(TelmeTro.Connect).Assembly);
-        Pump(() => false, 1500);
-        MMAppContext.Instance.AddInEnabled = true;
-        _app.ProductExpired = false;
-        _app.TrialExpired = false;
-        AppSiteConnections.Connections.Clear(); // the user's connections of a fresh start, not another test's stand-in
+        _addIn = ConnectBehindLicence(_app);
         AppSiteConnections.UIAddConnection("Launch", SiteUrl);
         _map.Selected.Add(_map.CentralTopic);
     }

@@ -45,7 +45,7 @@ public class StartTests : IDisposable
     [Fact]
     public void ConnectPutsTheSharePointMenuWithAllItsEntriesOnTheEnterpriseRibbonOnly()
     {
-        var addIn = Connect(false);
+        var addIn = Connect(_app, false);
         var buttons = _app.RibbonTabs.Items.SelectMany(t => t.Items).SelectMany(g => g.Controls.Items).Where(c => c.Caption == "SharePoint").ToList();
         Assert.Equal(2, buttons.Count);
         Assert.Equal(Entries, buttons[0].SubControls.Items.Where(c => c.Command != null).Select(c => c.Caption));
@@ -76,7 +76,7 @@ public class StartTests : IDisposable
             Click(f, "OK");
             return true;
         });
-        var addIn = Connect(true);
+        var addIn = Connect(_app, true);
 
         Assert.Contains("expired", message);
         Assert.False(MMAppContext.Instance.AddInEnabled);
@@ -92,7 +92,7 @@ public class StartTests : IDisposable
     [Fact]
     public void BehindTheCheckEachEntryReachesItsHandler()
     {
-        var addIn = Connect(false);
+        var addIn = Connect(_app, false);
         MMAppContext.Instance.AddInEnabled = true;
         _app.ProductExpired = false;
         var map = (DocumentClass)_app.ActiveDocument;
@@ -178,11 +178,24 @@ public class StartTests : IDisposable
     }
 
     /// <summary>Connects the add-in and waits for its licence check; reminders of the expired trial are off unless asked for.</summary>
-    Extensibility.IDTExtensibility2 Connect(bool remind)
+    static Extensibility.IDTExtensibility2 Connect(ApplicationClass app, bool remind)
     {
-        new AddInLicensing(SettingsRegPath, "", _app, MmLicense.mmLicensePublish, "").RemindAboutTrialExpiration = remind;
-        var addIn = AddIns.Connect(_app, typeof(TelmeTro.Connect).Assembly);
+        new AddInLicensing(SettingsRegPath, "", app, MmLicense.mmLicensePublish, "").RemindAboutTrialExpiration = remind;
+        var addIn = AddIns.Connect(app, typeof(TelmeTro.Connect).Assembly);
         Pump(() => false, 2000);
+        return addIn;
+    }
+
+    /// <summary>Connects the add-in and passes the licence check by the test's own call, as a fresh start: no dialog open, an empty cache and none of another test's site connections.</summary>
+    internal static Extensibility.IDTExtensibility2 ConnectBehindLicence(ApplicationClass app)
+    {
+        var addIn = Connect(app, false);
+        foreach (Form f in Application.OpenForms.Cast<Form>().ToArray()) f.Close();
+        MMAppContext.Instance.AddInEnabled = true;
+        app.ProductExpired = false;
+        app.TrialExpired = false;
+        MMAppContext.Instance.SPCache = new TelmeTro.Data.SPCache();
+        TelmeTro.SiteConnections.AppSiteConnections.Connections.Clear();
         return addIn;
     }
 

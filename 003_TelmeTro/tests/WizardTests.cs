@@ -10,7 +10,6 @@ using Elnerex.MindManager.Host;
 using Elnerex.MindManager.Interop;
 using TelmeTro;
 using TelmeTro.Data;
-using TelmeTro.MMActivation;
 using TelmeTro.MMHelpers;
 using TelmeTro.SiteConnections;
 using TelmeTro.Wizards;
@@ -36,12 +35,7 @@ public class WizardTests : IDisposable
         _hostWindow.CreateControl();
         _app.hWnd = _hostWindow.Handle.ToInt32();
         _app.Documents.Add(true);
-        new AddInLicensing(@"Software\Elnerex\MindManager\9\AddIns\Elnerex.TelmeTro.2", "", _app, MmLicense.mmLicensePublish, "").RemindAboutTrialExpiration = false;
-        _addIn = AddIns.Connect(_app, typeof(TelmeTro.Connect).Assembly);
-        Pump(() => false, 2000);
-        MMAppContext.Instance.AddInEnabled = true;
-        _app.ProductExpired = false;
-        AppSiteConnections.Connections.Clear(); // the user's connections of a fresh start, not another test's stand-in
+        _addIn = ConnectBehindLicence(_app);
         AppSiteConnections.UIAddConnection("Project X", Site);
     }
 
