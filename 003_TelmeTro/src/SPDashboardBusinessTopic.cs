@@ -368,10 +368,7 @@ namespace TelmeTro
                     
                     //ingnore % Complete = 1
                     DraraVan.Columns.BaseColumn pctCol = SPUtils.GetBaseColumn(SPUtils.SPColumnName.PercentComplete);
-                    // Excludes tasks whose percent complete equals the converted value of 0.99,
-                    // not of 1.0, so whatever that conversion returns decides which finished tasks
-                    // drop out.
-                    Conn.Predicate pctPred = new Conn.Predicate(pctCol, Conn.Predicate.Comparisons.NotEquals, DraraVan.Columns.Number.PercentCompleteToSPNumber(0.99));
+                    Conn.Predicate pctPred = new Conn.Predicate(pctCol, Conn.Predicate.Comparisons.NotEquals, DraraVan.Columns.Number.PercentCompleteToSPNumber(1));
                     SPUtils.AddPredicate(query, pctPred);
 
                     // When the setting is on, tasks with no percent complete are kept by the query

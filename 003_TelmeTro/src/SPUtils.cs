@@ -226,7 +226,7 @@ namespace TelmeTro
 
         public static string GetIdentityUri(Item item)
         {
-            return item.Uri == null ? "" : item.Uri.ToString();
+            return item.Uri == null ? "" : item.FileUri.ToString();
         }
 
         public static string GetItemURL(Item item, SPItemUriType uriType)
@@ -241,7 +241,7 @@ namespace TelmeTro
         public static string GetItemURL(List.ListTypes listType, Item item, bool isEdit)
         {
             if ((listType == List.ListTypes.Documents || listType == List.ListTypes.Images) && item.Uri != null)
-                return item.Uri.ToString();
+                return item.FileUri.ToString();
             return GetItemURL(item, isEdit ? SPItemUriType.EditUri : SPItemUriType.ViewUri);
         }
 

@@ -160,7 +160,7 @@ public class ItemTests : IDisposable
         Assert.Equal(maps + 1, _app.Documents.Count);
         var parts = map.CentralTopic.get_SubTopics().Cast<Topic>().ToList();
         Assert.Equal(new[] { "My Tasks", "This Week", "My Issues", "This Month" }, parts.Select(p => p.Text));
-        // Ann, the stand-in's user, has one task; the seed has nothing due now.
+        // Ann, the stand-in's user, has one unfinished task and one finished; the seed has nothing due now.
         Assert.Equal(new[] { "Write the plan" }, parts[0].get_SubTopics().Cast<Topic>().Select(t => t.Text));
         Assert.All(parts.Skip(1), p => Assert.Equal("No Matches", p.get_SubTopics().Cast<Topic>().Single().Text));
 

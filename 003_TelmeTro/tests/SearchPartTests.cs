@@ -73,7 +73,7 @@ public class SearchPartTests : IDisposable
     /// <summary>Each kind's wizard selects its lists its own way; each part fills with the items of those lists, grouped as its kind says.</summary>
     [Theory]
     [InlineData("Custom List", "Ideas", "Plan B")]
-    [InlineData("Documents", "", "Budget")]
+    [InlineData("Documents", "", "Budget, Minutes")]
     [InlineData("Images", "", "Logo")]
     [InlineData("Calendar", "", "Launch party")]
     [InlineData("Tasks", "Tasks", "Bake the cake, Plan the launch")]
@@ -83,6 +83,8 @@ public class SearchPartTests : IDisposable
     {
         var part = AddPart(entry, pick);
         Assert.Equal(items, Tree(part));
+        if (entry == "Documents" || entry == "Images") // each topic links to its own file
+            Assert.All(part.get_SubTopics(false).Cast<Topic>(), t => Assert.Matches("^" + SiteUrl + "/(Shared Documents|Pictures)/" + t.Text + @"\.\w+$", t.Hyperlink.Address));
     }
 
     static string Tree(Topic t) => string.Join(", ", t.get_SubTopics(false).Cast<Topic>().Select(s => s.Text + (s.get_SubTopics(false).Count > 0 ? "(" + Tree(s) + ")" : "")).OrderBy(s => s));

@@ -115,6 +115,43 @@ public class WizardTests : IDisposable
     }
 
     [Fact]
+    public void ANameTypedInAPersonFilterSelectsThatPersonsItemsOnly()
+    {
+        var map = (DocumentClass)_app.ActiveDocument;
+        map.Selected.Add(map.CentralTopic);
+        SyncDefinition finished = null;
+        Drive(f =>
+        {
+            if (!(f is frmSyncDefinitionWizard wizard)) return false;
+            Pump(() => false, 1500);
+            var tree = All(f).OfType<TreeView>().FirstOrDefault(t => t.Visible);
+            if (tree != null && tree.Nodes.Count > 0) tree.Nodes[0].Checked = true;
+            foreach (var r in All(f).OfType<RadioButton>().Where(r => r.Visible && r.Text == "Tasks")) r.Checked = true;
+            foreach (var l in All(f).OfType<ListView>().Where(l => l.Visible && l.SelectedItems.Count == 0))
+                foreach (ListViewItem i in l.Items) if (i.Text == "Tasks") i.Selected = i.Checked = true;
+            foreach (var person in All(f).OfType<TelmeTro.Filter_Components.filterUIUser>().Where(p => p.Visible))
+            {
+                All(person).OfType<RadioButton>().Single(r => r.Name == "rbtnSpecify").Checked = true;
+                All(person).OfType<TextBox>().Single().Text = "Bo Berg";
+            }
+            Pump(() => false, 1000);
+            Button next = Button(f, "btnNext"), finish = Button(f, "btnFinish");
+            if (next.Visible && next.Enabled) { next.PerformClick(); return false; }
+            if (!finish.Enabled) return false;
+            finished = wizard.SyncDef;
+            finish.PerformClick();
+            return true;
+        });
+        Command("Tasks").DoClick();
+        Pump(() => finished != null, 60000);
+        var part = Topics(map.CentralTopic).First(t => MMTopic.GetTopicAttrVal(t, MMTopic.TopicAttrs.SyncDefinition) != "");
+        Pump(() => TopicVariation.GetVariation(part) != MMUtils.SPMapPartVariation.Busy && part.get_SubTopics(false).Count > 0, 20000);
+
+        Assert.Contains("<Predicate Name=\"AssignedTo\" Type=\"User\" Comparison=\"Equals\" Value=\"Bo Berg\"", finished.GetQuery().ToXml());
+        Assert.Equal(new[] { "Build the prototype" }, part.get_SubTopics(false).Cast<Topic>().Select(t => t.Text));
+    }
+
+    [Fact]
     public void NextWaitsForASiteAndCancelStoresNothing()
     {
         var syncDef = new SyncDefinition(SyncDefinitionType.SharePointList);

@@ -313,16 +313,10 @@ namespace TelmeTro.Filter_Components
         }
 
         /// <summary>
-        /// Only "Me" compares with Equals; a typed name produces a NotEqual predicate.
+        /// "Me" and a typed name alike select the person's items.
         /// </summary>
         private Predicate.Comparisons getComparison() {
-            Predicate.Comparisons comparison = Predicate.Comparisons.NotEquals;
-
-            if (rbtnMe.Checked) {
-                comparison = Predicate.Comparisons.Equals;
-            }
-
-            return comparison;
+            return Predicate.Comparisons.Equals;
         }
 
         protected override void addPredicates(Query spQuery) {
