@@ -127,21 +127,24 @@ public class ItemTests : IDisposable
         Pump(() => MMTopic.GetSPItemURL(topic) != "", 15000);
         Assert.DoesNotContain("ows_DueDate", Items("Tasks").Split(new[] { "<z:row" }, StringSplitOptions.None).Single(r => r.Contains("ows_Title=\"Paint\"")));
 
-        topic.Task.Priority = MmTaskPriority.mmTaskPriority1;
-        topic.Task.Complete = 50;
-        topic.Task.StartDate = new DateTime(2024, 5, 6);
-        topic.Task.DueDate = new DateTime(2024, 5, 10);
-        topic.Task.Resources = "Bo Berg";
-        topic.Notes.Text = "Two coats";
-        topic.Text = "Paint the hall";
-        Pump(() => Items("Tasks").Contains("Paint the hall"), 15000);
-        string item = Items("Tasks").Split(new[] { "<z:row" }, StringSplitOptions.None).Single(r => r.Contains("Paint the hall"));
-        Assert.Contains("ows_Priority=\"(1) High\"", item);
-        Assert.Contains("ows_PercentComplete=\"0.5", item);
-        Assert.Contains("ows_StartDate=\"2024-05-06", item);
-        Assert.Contains("ows_DueDate=\"2024-05-10", item);
-        Assert.Contains("ows_AssignedTo=\"2;#Bo Berg\"", item);
-        Assert.Contains("ows_Body=\"Two coats", item);
+        // Edited as a user edits, one field at a time: each edit is written before the next.
+        string item = "";
+        var edits = new (Action edit, string written)[]
+        {
+            (() => topic.Task.Priority = MmTaskPriority.mmTaskPriority1, "ows_Priority=\"(1) High\""),
+            (() => topic.Task.Complete = 50, "ows_PercentComplete=\"0.5"),
+            (() => topic.Task.StartDate = new DateTime(2024, 5, 6), "ows_StartDate=\"2024-05-06"),
+            (() => topic.Task.DueDate = new DateTime(2024, 5, 10), "ows_DueDate=\"2024-05-10"),
+            (() => topic.Task.Resources = "Bo Berg", "ows_AssignedTo=\"2;#Bo Berg\""),
+            (() => { topic.Notes.Text = "Two coats"; topic.Text = "Paint the hall"; }, "ows_Body=\"Two coats"),
+        };
+        foreach (var (edit, written) in edits)
+        {
+            edit();
+            Pump(() => (item = Items("Tasks").Split(new[] { "<z:row" }, StringSplitOptions.None).Single(r => r.Contains("ows_Title=\"Paint"))).Contains(written), 15000);
+        }
+        Assert.Contains("Paint the hall", item);
+        Assert.All(edits, e => Assert.Contains(e.written, item));
 
         // A date edited alone is written too: the host tells of a task info change.
         topic.Task.DueDate = new DateTime(2024, 5, 17);
