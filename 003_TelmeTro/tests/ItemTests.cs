@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using System.Net;
 using System.Threading;
 using System.Windows.Forms;
 using Elnerex.MindManager.Host;
@@ -349,15 +348,7 @@ public class ItemTests : IDisposable
     }
 
     /// <summary>The list's items as the stand-in answers them.</summary>
-    static string Items(string list)
-    {
-        using (var client = new WebClient())
-        {
-            client.Headers["Content-Type"] = "text/xml";
-            return client.UploadString(SiteUrl + "/_vti_bin/lists.asmx", "<s:Envelope xmlns:s=\"http://schemas.xmlsoap.org/soap/envelope/\"><s:Body>" +
-                "<GetListItems xmlns=\"http://schemas.microsoft.com/sharepoint/soap/\"><listName>" + list + "</listName></GetListItems></s:Body></s:Envelope>");
-        }
-    }
+    static string Items(string list) => Lists(SiteUrl, "GetListItems", list);
 
 
     /// <summary>Hands each open form to the steps in turn; after 20 s every form is closed so no dialog waits forever.</summary>

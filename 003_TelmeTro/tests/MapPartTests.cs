@@ -67,16 +67,16 @@ public class MapPartTests : IDisposable
         Assert.Equal(new[] { "Write the plan", "Build the prototype", "Review the prototype" }, Texts(part));
         Assert.Equal(MMUtils.SPMapPartVariation.Normal, State(part));
 
-        Soap("<UpdateListItems xmlns=\"http://schemas.microsoft.com/sharepoint/soap/\"><listName>Tasks</listName><updates><Batch>" +
+        Lists(Site, "UpdateListItems", "Tasks",
             "<Method ID=\"1\" Cmd=\"New\"><Field Name=\"Title\">Ship it</Field></Method>" +
             "<Method ID=\"2\" Cmd=\"Update\"><Field Name=\"ID\">2</Field><Field Name=\"Title\">Build the model</Field></Method>" +
-            "<Method ID=\"3\" Cmd=\"Delete\"><Field Name=\"ID\">3</Field></Method></Batch></updates></UpdateListItems>");
+            "<Method ID=\"3\" Cmd=\"Delete\"><Field Name=\"ID\">3</Field></Method>");
         Refresh(part);
         Assert.Equal(new[] { "Write the plan", "Build the model", "Ship it" }, Texts(part));
 
         // A part's topic edited in the map is written back with the people it is assigned to.
         part.get_SubTopics(false).Cast<Topic>().ElementAt(1).Text = "Build the frame";
-        Func<string> item = () => Soap("<GetListItems xmlns=\"http://schemas.microsoft.com/sharepoint/soap/\"><listName>Tasks</listName></GetListItems>")
+        Func<string> item = () => Lists(Site, "GetListItems", "Tasks")
             .Split(new[] { "<z:row" }, StringSplitOptions.None).Single(r => r.Contains("ows_ID=\"2\""));
         Pump(() => item().Contains("Build the frame"), 15000);
         Assert.Contains("ows_AssignedTo=\"2;#Bo Berg\"", item());
@@ -157,8 +157,8 @@ public class MapPartTests : IDisposable
         Select(part);
         Command("SPMapPartDisconnect").DoClick();
         Assert.False(TelmeTro.MMHelpers.MMTopic.IsSPAIMapPart(part));
-        Soap("<UpdateListItems xmlns=\"http://schemas.microsoft.com/sharepoint/soap/\"><listName>Tasks</listName><updates><Batch>" +
-            "<Method ID=\"1\" Cmd=\"New\"><Field Name=\"Title\">Ship it</Field></Method></Batch></updates></UpdateListItems>");
+        Lists(Site, "UpdateListItems", "Tasks",
+            "<Method ID=\"1\" Cmd=\"New\"><Field Name=\"Title\">Ship it</Field></Method>");
         TelmeTro.Commands.SyncManager.Instance.RefreshMap(_map, true, null, false);
         Pump(() => false, 2000);
         Assert.Equal(new[] { "Write the plan", "Build the prototype", "Review the prototype" }, Texts(part));
@@ -236,17 +236,6 @@ public class MapPartTests : IDisposable
         Select(part);
         Command(name).DoUpdateState(out bool enabled, out _);
         return enabled;
-    }
-
-    static Button Button(Control form, string name) => All(form).OfType<Button>().First(b => b.Name == name);
-
-    static string Soap(string call)
-    {
-        using (var client = new System.Net.WebClient())
-        {
-            client.Headers["Content-Type"] = "text/xml";
-            return client.UploadString(Site + "/_vti_bin/lists.asmx", "<s:Envelope xmlns:s=\"http://schemas.xmlsoap.org/soap/envelope/\"><s:Body>" + call + "</s:Body></s:Envelope>");
-        }
     }
 
     void Click(string entry) => _app.AllCommands.Items.First(c => c.Caption.Split('\n')[0] == entry).DoClick();

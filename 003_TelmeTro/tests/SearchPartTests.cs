@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 using System.Linq;
-using System.Net;
 using System.Threading;
 using System.Windows.Forms;
 using Elnerex.MindManager.Host;
@@ -155,7 +154,7 @@ public class SearchPartTests : IDisposable
             foreach (var c in All(f).OfType<CheckBox>().Where(c => c.Visible && c.Text == pick)) c.Checked = true;
             foreach (var r in All(f).OfType<RadioButton>().Where(r => r.Visible && r.Text == pick)) r.Checked = true;
             Pump(() => false, 800);
-            Button next = Btn(f, "btnNext"), finish = Btn(f, "btnFinish");
+            Button next = Button(f, "btnNext"), finish = Button(f, "btnFinish");
             if (next.Visible && next.Enabled) next.PerformClick();
             else if (finish.Enabled) { finish.PerformClick(); finished = true; timer.Dispose(); return; }
             timer.Start();
@@ -170,18 +169,5 @@ public class SearchPartTests : IDisposable
 
     static string[] Texts(Topic part) => part.get_SubTopics(false).Cast<Topic>().Select(t => t.Text).OrderBy(t => t).ToArray();
 
-    static Button Btn(Control form, string name) => All(form).OfType<Button>().First(b => b.Name == name);
-
     void Click(string entry) => _app.AllCommands.Items.First(c => c.Caption.Split('\n')[0] == entry).DoClick();
-
-    /// <summary>Calls an operation of the stand-in's Lists service, as another SharePoint client would.</summary>
-    static string Lists(string site, string operation, string list, string batch = null)
-    {
-        using (var client = new WebClient())
-        {
-            client.Headers["Content-Type"] = "text/xml";
-            return client.UploadString(site + "/_vti_bin/lists.asmx", "<s:Envelope xmlns:s=\"http://schemas.xmlsoap.org/soap/envelope/\"><s:Body><" + operation +
-                " xmlns=\"http://schemas.microsoft.com/sharepoint/soap/\"><listName>" + list + "</listName><updates><Batch>" + batch + "</Batch></updates></" + operation + "></s:Body></s:Envelope>");
-        }
-    }
 }

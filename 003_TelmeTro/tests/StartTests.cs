@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Net;
 using System.Threading;
 using System.Windows.Forms;
 using Elnerex.MindManager.Host;
@@ -210,6 +211,19 @@ public class StartTests : IDisposable
     }
 
     internal static void Click(Form form, string text) => All(form).OfType<Button>().First(b => b.Name == text || b.Text == text).PerformClick();
+
+    internal static Button Button(Control form, string name) => All(form).OfType<Button>().First(b => b.Name == name);
+
+    /// <summary>Calls an operation of the stand-in's Lists service, as another SharePoint client would.</summary>
+    internal static string Lists(string site, string operation, string list, string batch = null)
+    {
+        using (var client = new WebClient())
+        {
+            client.Headers["Content-Type"] = "text/xml";
+            return client.UploadString(site + "/_vti_bin/lists.asmx", "<s:Envelope xmlns:s=\"http://schemas.xmlsoap.org/soap/envelope/\"><s:Body><" + operation +
+                " xmlns=\"http://schemas.microsoft.com/sharepoint/soap/\"><listName>" + list + "</listName><updates><Batch>" + batch + "</Batch></updates></" + operation + "></s:Body></s:Envelope>");
+        }
+    }
 
     internal static IEnumerable<Control> All(Control control) => control.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c)));
 

@@ -240,8 +240,6 @@ public class WizardTests : IDisposable
 
     CommandClass Command(string entry) => _app.AllCommands.Items.First(c => c.Caption.Split('\n')[0] == entry);
 
-    static Button Button(Control form, string name) => All(form).OfType<Button>().First(b => b.Name == name);
-
 
     /// <summary>Hands each open form to the steps in turn; after 60 s every form is closed so no dialog waits forever.</summary>
     static void Drive(params Func<Form, bool>[] steps)
