@@ -34,7 +34,8 @@ namespace Elnerex.WebDAVFileExplorer
 
         internal static void DeletSubTopics(Topic pTopic)
         {
-            foreach (Topic tp in pTopic.AllSubTopics)
+            Topic tp;
+            while ((tp = pTopic.AllSubTopics.Cast<Topic>().FirstOrDefault()) != null)
                 tp.Delete();
         }
 
