@@ -61,7 +61,7 @@ namespace Elnerex.WebDAVFileExplorer.ShellLibrary
         [MethodImpl(MethodImplOptions.PreserveSig)]
         int GetAttributesOf(uint cidl, [MarshalAs(UnmanagedType.LPArray, SizeParamIndex = 0)] IntPtr[] apidl, ref uint rgfInOut);
         [MethodImpl(MethodImplOptions.PreserveSig)]
-        int GetUIObjectOf(IntPtr hwndOwner, uint cidl, IntPtr[] apidl, Guid riid, ref uint rgfReserved, out IntPtr ppv);
+        int GetUIObjectOf(IntPtr hwndOwner, uint cidl, [MarshalAs(UnmanagedType.LPArray, SizeParamIndex = 1)] IntPtr[] apidl, Guid riid, ref uint rgfReserved, out IntPtr ppv);
         /// <summary>
         /// The name can come back as an offset, a wide string or a pointer in the STRRET, depending
         /// on its type field.
