@@ -458,7 +458,7 @@
                 case MmCustomPropertyFormatType.mmCustomPropertyFormatTypeReal:
                     double dblBufferVal = NumberBase.SPNumberToDouble(
                         SPFieldVal, -1);
-                    if ((double)custProp.Value == dblBufferVal)
+                    if (custProp.Value != null && (double)custProp.Value == dblBufferVal)
                     {
                         // nothing to do here
                     }
@@ -470,7 +470,7 @@
                 case MmCustomPropertyFormatType.mmCustomPropertyFormatTypeDateAndTime:
                     DateTime dtTimestampVal = MMSPTranslator.
                         ConvertDateTimeSPtoMM(SPFieldVal);
-                    if ((DateTime)custProp.Value == dtTimestampVal)
+                    if (custProp.Value != null && (DateTime)custProp.Value == dtTimestampVal)
                     {
                         // nothing to do here
                     }
@@ -485,7 +485,7 @@
                     // Date-only properties keep just the date part. For example, 14:07 on
                     // 2011-11-23 is stored as 2011-11-23 00:00.
                     DateTime dtDateVal = (DateTime)tsDate.Date;
-                    if (((DateTime)custProp.Value).Date == dtDateVal)
+                    if (custProp.Value != null && ((DateTime)custProp.Value).Date == dtDateVal)
                     {
                         // nothing to do here
                     }
@@ -497,7 +497,7 @@
                 case MmCustomPropertyFormatType.mmCustomPropertyFormatTypeTime:
                     DateTime tsTime = MMSPTranslator.
                         ConvertDateTimeSPtoMM(SPFieldVal);
-                    if ((DateTime)custProp.Value == tsTime)
+                    if (custProp.Value != null && (DateTime)custProp.Value == tsTime)
                     {
                         // nothing to do here
                     }
@@ -509,7 +509,7 @@
                 case MmCustomPropertyFormatType.mmCustomPropertyFormatTypeInteger:
                     int iVal = MMSPTranslator.
                         ConvertIntSPtoMM(SPFieldVal);
-                    if ((int)custProp.Value == iVal)
+                    if (custProp.Value != null && (int)custProp.Value == iVal)
                     {
                         // nothing to do here
                     }
