@@ -485,6 +485,8 @@ namespace TelmeTro.Commands
                 else
                 {
                     TaskData data = new TaskData(newItem);
+                    _spItem = newItem;
+                    endExecution(CommandResult.Successful);
                 }
             }
             catch (Exception e)
