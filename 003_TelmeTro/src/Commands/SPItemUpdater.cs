@@ -997,6 +997,12 @@ namespace TelmeTro.Commands
 
                             if (shortName == SPMemberDisplayName)
                             {
+                                if (assignToCheckboxIsNotSupported && matchedResourceNames.Count > 0)
+                                {
+                                    nameFoundInSP = true;
+                                    break;
+                                }
+
                                 if (newAssignedTo.Length > 0)
                                     newAssignedTo = newAssignedTo + ";#";
 
