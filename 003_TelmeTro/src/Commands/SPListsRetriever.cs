@@ -178,7 +178,12 @@ namespace TelmeTro.Commands
                     // Members are fetched only after lists succeed, so a failed list fetch never
                     // starts the second request.
                     _spSite.GetMembersCompleted += _getMembersCompletedHandler;
-                    _spSite.GetMembers();
+                    if (!_spSite.GetMembers())
+                    {
+                        _spSite.GetMembersCompleted -= _getMembersCompletedHandler;
+                        updateMessage ("getmembers", "SharePoint GetMembers Unsuccessful", ReporterMessageType.Error, true);
+                        handleError(CommandErrors.SPOperation.GetMembers, CommandErrors.ErrorCode.Unknown, "", _spContext, null, true);
+                    }
                 }
             }
             catch (Exception e)
