@@ -33,7 +33,15 @@ namespace TelmeTro.Commands
         /// <param name="siteUrl">The url to the SharePoint Site</param>
         public SPMembersRetriever(string siteUrl)
         {
+            _logCmdNamd = "MEMRET";
             this.SiteUrl = siteUrl;
+
+            _spContext = new SharePointContext(_spSite);
+
+            _getMembersCompleteHandler = _spSite_GetMembersCompleted;
+
+            _commandName = Utils.StringFormat(Res.Operation_RetrieveMembers, _spSite.DisplayName);
+            _operation = CommandErrors.SPOperation.GetMembers;
         }
 
         /// <summary>
