@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Runtime.Serialization;
 using DraraVan.Connectors;
 using TelmeTro.Commands;
 
@@ -118,6 +119,15 @@ namespace TelmeTro.Data
             }
         }
         #endregion
+
+        [OnDeserialized]
+        private void OnDeserialized(StreamingContext context)
+        {
+            _siteInfos = new SortedList<string, SPPartialSiteInfo>();
+            _availableSiteUrls = new List<string>();
+            _siteListViews = new List<SPSiteListView>();
+            _availableTypes = new List<List.ListTypes>();
+        }
 
         #region public properties
 
