@@ -420,9 +420,9 @@ namespace TelmeTro.Filter_Components
 
             case SPUtils.GeneralDataType.Boolean:
 
-                // Convert.ToBoolean accepts only "True" or "False" text, case-insensitive; the
-                // "Yes"/"No" words written by addPredicates throw here.
-                if (Convert.ToBoolean(pred.Value))
+                // The "Yes"/"No" words written by addPredicates are read directly; any other text
+                // goes to Convert.ToBoolean, which accepts only "True" or "False", case-insensitive.
+                if (pred.Value == "Yes" || (pred.Value != "No" && Convert.ToBoolean(pred.Value)))
                 {
                     cboValue.Text = Res.Filter_YesNo_Yes;
                 }
