@@ -140,7 +140,7 @@ namespace TelmeTro.Filter_Components
             }
             else if (this.cboSearchIn.Text == Res.Filter_Keyword_ByDescription)
             {
-                baseColumn = SPUtils.GetBaseColumn(SPUtils.SPColumnName.Description);
+                baseColumn = SPUtils.GetBaseColumn(_descriptionColumnName);
             }
 
             SPUtils.AddTextPredicate(spQuery, baseColumn, keyWord);
@@ -148,7 +148,7 @@ namespace TelmeTro.Filter_Components
 
         /// <summary>
         /// Rebuilds the keyword list from saved column predicates. Duplicate values are kept once,
-        /// in first-seen order. If any predicate is on Description the whole set loads as a
+        /// in first-seen order. If any predicate is on DescriptionColumn the whole set loads as a
         /// description search, otherwise as a title search.
         /// </summary>
         protected override bool loadPredicates(System.Collections.Generic.List<DraraVan.Connectors.Predicate> predicates)
@@ -158,7 +158,7 @@ namespace TelmeTro.Filter_Components
             bool isDescription = false;
             foreach (DraraVan.Connectors.Predicate predicate in predicates)
             {
-                if (predicate.BaseColumn.Name == SPUtils.SPColumnName.Description.ToString())
+                if (predicate.BaseColumn.Name == _descriptionColumnName.ToString())
                 {
                     isDescription = true;
                 }
@@ -228,7 +228,7 @@ namespace TelmeTro.Filter_Components
         {
             System.Collections.Generic.List<DraraVan.Connectors.Predicate> applicablePredicates = new System.Collections.Generic.List<DraraVan.Connectors.Predicate>();
             DraraVan.Columns.BaseColumn titleColumn = SPUtils.GetBaseColumn(SPUtils.SPColumnName.Title);
-            DraraVan.Columns.BaseColumn descriptionColumn = SPUtils.GetBaseColumn(SPUtils.SPColumnName.Description);
+            DraraVan.Columns.BaseColumn descriptionColumn = SPUtils.GetBaseColumn(_descriptionColumnName);
 
             foreach (DraraVan.Connectors.Predicate predicateItem in spQuery.Predicates)
             {
