@@ -125,9 +125,7 @@ namespace TelmeTro.Filter_Components
             bool retValue = true;
             try
             {
-                // An empty list leaves the box unticked, but still reaches predicates[0] in the
-                // else branch. The exception that follows is caught below and reported as a load
-                // failure.
+                // An empty list leaves the box unticked and the range as it is.
                 chkFilterEnabled.Checked = (predicates.Count > 0);
                 int rangeBottomValue = 0;
                 int rangeTopValue = 0;
@@ -153,7 +151,7 @@ namespace TelmeTro.Filter_Components
                         SetRangeTop(rangeBottomValue);
                     }
                 }
-                else
+                else if (predicates.Count > 1)
                 {
                     rangeBottomValue = Convert.ToInt16(DraraVan.Columns.Number.SPNumberToPercentComplete(predicates[0].Value) * 100);
                     rangeTopValue = Convert.ToInt16(DraraVan.Columns.Number.SPNumberToPercentComplete(predicates[1].Value) * 100);
