@@ -272,8 +272,8 @@ namespace TelmeTro
 		public static void CreateFilterTargetTopics(Topic currentParent, GroupingSet groupingDefinitions, SharePointContext spContext, 
 			System.Collections.Hashtable topicsToDelete)
 		{
-			// aTopic is not reset between iterations, so a non-Filter grouping can reach the
-			// finally with the previous topic still set.
+			// aTopic is reset after each release, so a non-Filter grouping reaches the
+			// finally with no topic set.
 			Topic aTopic = null;
 
 			if (groupingDefinitions != null)
@@ -295,6 +295,7 @@ namespace TelmeTro
 						if (aTopic != null)
 						{
 							ComUtilities.Release(aTopic);
+							aTopic = null;
 						}
 					}
 				}
@@ -792,7 +793,7 @@ namespace TelmeTro
 				try
 				{
 					System.Xml.Serialization.XmlSerializer inStream = new System.Xml.Serialization.XmlSerializer(aGroupingSet.GetType());
-					fstream = new System.IO.FileStream(groupingDefinitionFilePath, System.IO.FileMode.Open);
+					fstream = new System.IO.FileStream(groupingDefinitionFilePath, System.IO.FileMode.Open, System.IO.FileAccess.Read);
 					aGroupingSet = (GroupingSet)inStream.Deserialize(fstream);
 				}
 				catch (Exception ex)
