@@ -205,10 +205,15 @@ namespace TelmeTro
 
     public static void EnteringMethod()
     {
-      EnteringMethod("");
+      pEnteringMethod("");
     }
 
     public static void EnteringMethod(string message)
+    {
+      pEnteringMethod(message);
+    }
+
+    private static void pEnteringMethod(string message)
     {
       try
       {
