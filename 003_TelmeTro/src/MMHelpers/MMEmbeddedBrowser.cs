@@ -210,9 +210,10 @@ namespace TelmeTro.MMHelpers
                             updateQueryMapParts(_modifiedSiteUrls);
                     }
 
-                    // Cleared on every form exit, so in BrowserClose mode only the site from the
-                    // latest form exit is still pending when about:blank arrives.
-                    _modifiedSiteUrls.Clear();
+                    // Cleared after each refresh in URLChanged mode; in BrowserClose mode the
+                    // collected sites stay pending until about:blank arrives.
+                    if (_refreshGesture == RefreshGesture.URLChanged)
+                        _modifiedSiteUrls.Clear();
                 }
 
             }
