@@ -241,7 +241,7 @@ namespace TelmeTro.MMHelpers
         public static Uri GetSPUri(Elnerex.MindManager.Interop.Topic aTopic)
         {
             // Format the Server URL
-            string srvrUrl = GetTopicAttrVal(aTopic, "ServerUri");
+            string srvrUrl = GetTopicAttrVal(aTopic, TopicAttrs.ServerURL);
             Uri serverUri = DraraVan.Utilities.General.BuildContainerUri(srvrUrl);
             return serverUri;
         }
