@@ -191,9 +191,9 @@ namespace TelmeTro
             {
                 // The ObjectModified and DocumentAdded flags switched off at the start of the
                 // handler are restored here on every exit path, including a throw or a cancelled
-                // edit; DocumentAdded is left disabled rather than re-enabled.
+                // edit.
                 MMAppContext.Instance.EventHandlers.SetEventEnabledState(MmDocumentEventFlags.mmEventFlagObjectModified, true);
-                MMAppContext.Instance.EventHandlers.SetEventEnabledState(MmDocumentEventFlags.mmEventFlagDocumentAdded, false);
+                MMAppContext.Instance.EventHandlers.SetEventEnabledState(MmDocumentEventFlags.mmEventFlagDocumentAdded, true);
             }
         }
 
