@@ -178,6 +178,7 @@ namespace TelmeTro.SharePointItems
                             // Handles the result of a fetch of a single item from the matched
                             // list. If no list ID matches, no handler is attached.
                             _list.GetItemCompleted += new DraraVan.Connectors.BaseConnector.DraraVanSharePointCallback2(getItemCompleted);
+                            _list.GetItem(_folderPath, _itemID);
                             break;
                         }
                     }
