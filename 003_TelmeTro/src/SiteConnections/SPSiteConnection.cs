@@ -211,7 +211,9 @@ namespace TelmeTro.SiteConnections
 				UIMessaging.ShowEx(ex, Res.ErrMsg_AuthenticatingSite);
 				// If the exception is thrown before the synchronizer exists, _siteSync is still
 				// null or still refers to an earlier instance.
-				_siteSync.Dispose();
+				_isAuthenticating = false;
+				if (_siteSync != null)
+					_siteSync.Dispose();
 				_updateNameOnAuthentication = false;
 				return false;
 			}
