@@ -25,7 +25,7 @@ namespace TelmeTro.UI_Components
     public List<string> KeywordValues 
     {
       get {return getKeywordValues();}
-      set {SetKeywordValues(value);}
+      set {ClearValues(); SetKeywordValues(value);}
     }
 
     public string Text
