@@ -70,12 +70,13 @@ namespace TelmeTro.UI_Components
       try
       {
         // The picker rejects values outside its MinDate and MaxDate. The error is logged and the
-        // old value kept.
+        // control returned to the null state.
         dtpDate.Value = dateTimeVal;
       }
       catch (Exception ex)
       {
         Logging.LogException(ex);
+        IsNull = true;
       }
     }
 
