@@ -173,10 +173,10 @@ namespace TelmeTro.UI_Components
             try
             {
                 string selectedSiteConnectionName = getSelectedSiteConnectionName();
-                // Listeners are told before selectSite runs, so at this point they still see the
-                // previous site connection in SelectedSiteListView.
-                fireSelectionChanged();
+                // Listeners are told after selectSite runs, so they see the new site connection
+                // in SelectedSiteListView.
                 selectSite(selectedSiteConnectionName, false, false);
+                fireSelectionChanged();
             }
             catch (Exception ex)
             {
@@ -344,17 +344,24 @@ namespace TelmeTro.UI_Components
                 // An unchanged name is only reloaded when reselect is true.
                 if (siteConnectionName != _siteListView.SiteConnection.DisplayName || reselect == true)
                 {
+                    // The stored list and view choice is dropped only when the site changes.
+                    if (siteConnectionName != _siteListView.SiteConnection.DisplayName)
+                    {
+                        _siteListView.ClearView();
+                        _siteListView.ClearList();
+                    }
+
                     _siteListView.SiteConnection = _siteConnections.GetSiteConnectionByName(siteConnectionName);
+
+                    if (selectInUI)
+                    {
+                        cboSiteConnections.SelectedItem = siteConnectionName;
+                    }
 
                     string siteURL = getSiteURL(siteConnectionName);
                     success = getSiteLists(siteURL);
                 }
             }
-
-            // This runs on every call, including a blank name or an unchanged site, so the stored
-            // list and view choice is always dropped.
-            _siteListView.ClearView();
-            _siteListView.ClearList();
 
             return success;
         }
@@ -439,6 +446,11 @@ namespace TelmeTro.UI_Components
                 setSPListControlsState(false);
                 lstViewItems.Items.Clear();
                 setSPViewControlsState(false);
+                if (_listsRetriever != null)
+                {
+                    _listsRetriever.ExecutionFinished -= new ExecutionFinishedEventHandler(_listRetriever_ExecutionFinished);
+                }
+                disposeListsRetriever();
                 // The site is kept in _site because the lists callback fills the control from it,
                 // and selectList resolves list IDs against it.
                 _site = SPUtils.GetGALVOMEXSite(GALVOMEXLogReporter.SubReporter, siteURL);
@@ -588,6 +600,13 @@ namespace TelmeTro.UI_Components
 
             try
             {
+                if (_viewRetriever != null)
+                {
+                    _viewRetriever.ExecutionFinished -= new ExecutionFinishedEventHandler(_viewRetriever_ExecutionFinished);
+                }
+                disposeViewRetriever();
+                lstViewItems.Items.Clear();
+                setSPViewControlsState(false);
                 _viewRetriever = new SPViewsRetriever(spList);
                 _viewRetriever.ExecutionFinished += new ExecutionFinishedEventHandler(_viewRetriever_ExecutionFinished);
                 _viewRetriever.Execute(true);
@@ -606,8 +625,8 @@ namespace TelmeTro.UI_Components
         /// </summary>
         private void populateViewList(DraraVan.Connectors.List spList)
         {
-            // This returns before prepareViewList, so on failure the view control keeps its
-            // earlier contents and enabled state.
+            // This returns before prepareViewList, so on failure the view control stays
+            // cleared and disabled as getListViews left it.
             if (!spList.Success)
             {
                 MessageBox.Show(SPUtils.GetGALVOMEXErrorMessage(spList));
