@@ -213,10 +213,9 @@ namespace TelmeTro
         {
             string res = String.Empty;
 
-            // Each match is a digit with the one character before it, so the result keeps those
-            // leading characters too. Example: "a1b2" gives "a1b2", and a lone leading digit with
-            // nothing before it is not matched.
-            MatchCollection mc = Regex.Matches(s, @"(.[0-9])");
+            // Each match is a single digit, so only digits are kept.
+            // Example: "a1b2" gives "12".
+            MatchCollection mc = Regex.Matches(s, @"([0-9])");
             foreach (Match m in mc)
             {
                 res += m.ToString();
