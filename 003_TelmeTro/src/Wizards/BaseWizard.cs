@@ -67,6 +67,7 @@ namespace TelmeTro.Wizards
         public void Dispose()
         {
             dispose();
+            base.Dispose();
         }
 		protected virtual void dispose()
 		{
