@@ -17,8 +17,8 @@ namespace TelmeTro.Wizards
 		#region Fields (1) 
 
 		/// <summary>
-		/// Reported to callers through FormResult; it starts as OK and nothing in this form changes
-		/// it, so it stays OK whether the wizard finishes or is cancelled.
+		/// Reported to callers through FormResult; it starts as OK and is set to Cancel
+		/// when the wizard is cancelled.
 		/// </summary>
 		System.Windows.Forms.DialogResult _formResult = System.Windows.Forms.DialogResult.OK;
 		#endregion Fields 
@@ -136,6 +136,7 @@ namespace TelmeTro.Wizards
 		{
 			// Setting DialogResult on a modal form already ends ShowDialog; Hide also covers the
 			// form when it is shown modelessly.
+			_formResult = DialogResult.Cancel;
 			DialogResult = DialogResult.Cancel;
 			this.Hide();
 		}
