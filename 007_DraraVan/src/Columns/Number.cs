@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.Web;
 using System.Xml;
 
@@ -61,9 +62,9 @@ namespace DraraVan.Columns
         {
             double v = 0.0;
 
-            // TryParse uses the current culture, not en-US, so "0.5" may fail or misparse on
-            // comma-decimal systems and then formats as empty.
-            if (Double.TryParse(theValue, out v))
+            // TryParse uses the column culture, so "0.5" parses the same on comma-decimal
+            // systems; unparsable text formats as empty.
+            if (Double.TryParse(theValue, NumberStyles.Float | NumberStyles.AllowThousands, _sCultureInfo, out v))
                 return GetFormattedValue(v);
 
             return "";
