@@ -70,9 +70,9 @@ namespace DraraVan.Columns
         public double ActualDefaultNumber
         {
             get { return SPNumberToDouble(DefaultNumber, -1); }
-            // Unlike the min and max setters this uses the current thread culture, so a
-            // comma-decimal locale can write "0,5", which en-US parsing later reads differently.
-            set { DefaultNumber = value.ToString(); }
+            // Like the min and max setters this uses en-US formatting, so the stored string
+            // parses back the same way on any desktop culture.
+            set { DefaultNumber = value.ToString(_sCultureInfo); }
         }
 
         public NumberBase(string name): base(name, cDefaultType)
