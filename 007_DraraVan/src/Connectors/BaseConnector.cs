@@ -673,9 +673,9 @@ namespace DraraVan.Connectors
 			mID = (id == null) ? "" : id.Value;
 			// Parsed with the current culture, so the text must match the culture used when toXml
 			// wrote it.
-			mCreatedOn = (createdon == null) ? DateTime.MinValue : System.Convert.ToDateTime(createdon.Value);
+			mCreatedOn = (createdon == null) ? DateTime.MinValue : DateTime.SpecifyKind(System.Convert.ToDateTime(createdon.Value), DateTimeKind.Utc).ToLocalTime();
 			mCreatedBy = (createdby == null) ? "" : createdby.Value;
-			mModifiedOn = (modifiedon == null) ? DateTime.MinValue : System.Convert.ToDateTime(modifiedon.Value);
+			mModifiedOn = (modifiedon == null) ? DateTime.MinValue : DateTime.SpecifyKind(System.Convert.ToDateTime(modifiedon.Value), DateTimeKind.Utc).ToLocalTime();
 			mModifiedBy = (modifiedby == null) ? "" : modifiedby.Value;
 			mPersistentContainerID = (persistantContainerID == null) ? "" : persistantContainerID.Value;
 			mPersistentContainerDisplayName = (persistantContainerDisplayName == null) ? "" : persistantContainerDisplayName.Value;
