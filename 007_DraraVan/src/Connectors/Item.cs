@@ -363,7 +363,7 @@ namespace DraraVan.Connectors
 
             if (n1 != null)
             {
-                XmlAttributeCollection xAC0 = node.Attributes;
+                XmlAttributeCollection xAC0 = n1.Attributes;
 
                 XmlNode aC0 = xAC0.GetNamedItem(cCanContainSubItems);
                 mCanContainSubItems = (aC0 != null
@@ -656,6 +656,8 @@ namespace DraraVan.Connectors
             Logger.EnteringMethod();
 
             List<XmlNode> rows = getRows(n);
+
+            mSubItems.Clear();
 
             Item li;
 
@@ -1275,7 +1277,7 @@ namespace DraraVan.Connectors
 
             if (s != null && s.Length > 0)
             {
-                folder = @"<Folder>Shared Documents/A Folder</Folder>";
+                folder = @"<Folder>" + SecurityElement.Escape(s) + @"</Folder>";
             }
 
             return generateNode("QueryOptions", folder);
