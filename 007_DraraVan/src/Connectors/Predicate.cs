@@ -364,6 +364,7 @@ namespace DraraVan.Connectors
 			mType = baseColumn.Type;
 			mComparison = comparison;
 			mValue = getValue(theValue);
+			mBaseColumn = baseColumn;
 		}
 
 		#endregion
