@@ -355,10 +355,14 @@ namespace DraraVan.Connectors
                     return ContentTypes.Task;
                 case cContentTypeProjectTask:
                     return ContentTypes.ProjectTask;
+                case cContentTypeProjectMilestone:
+                    return ContentTypes.ProjectMilestone;
                 case cContentTypeImage:
                     return ContentTypes.Image;
                 case cContentTypeIssue:
                     return ContentTypes.Issue;
+                case cContentTypeProjectIssue:
+                    return ContentTypes.ProjectIssue;
                 case cContentTypeEvent:
                     return ContentTypes.Event;
                 case cContentTypeAnnouncement:
@@ -597,6 +601,10 @@ namespace DraraVan.Connectors
                     k++;
                     break;
                 }
+            }
+            if (savedPredicate == null)
+            {
+                return;
             }
             // A match on the last condition leaves k equal to Count, so the twin is appended
             // instead of inserted.
@@ -884,8 +892,12 @@ namespace DraraVan.Connectors
                 if (s.EndsWith("/"))
                     s = s.Substring(0, s.Length - 1);
                 // Single quotes are doubled to keep the value inside the SQL string literal. The
-                // trailing AND expects a condition to follow.
-                sb.AppendFormat(" Site='{0}' AND", s.Replace("'", "''"));
+                // trailing AND is added only when a condition or keywords follow.
+                sb.AppendFormat(" Site='{0}'", s.Replace("'", "''"));
+                if (mConditions.Count > 0 || (this.Keywords != null && this.Keywords.Length > 0))
+                {
+                    sb.Append(" AND");
+                }
             }
             foreach (Condition condition in mConditions)
             {
