@@ -104,8 +104,13 @@ namespace DraraVan.Utilities
 		/// <param name="cred">The credential to store</param>
 		/// <param name="flags">Any flags needed, typicall 0</param>
 		/// <returns>Whether the credentials were successfully stored</returns>
+		public static bool CredWrite(CRED.Credential cred,int flags)
+		{
+			return CredWriteNative(ref cred, flags);
+		}
+
 		[DllImport("advapi32", EntryPoint="CredWriteW", CharSet=CharSet.Unicode)] 
-		public static extern bool CredWrite(CRED.Credential cred,int flags);
+		private static extern bool CredWriteNative(ref CRED.Credential cred,int flags);
 
 		/// <summary>
 		/// Reads a credential from the store for the specific user
