@@ -140,7 +140,7 @@ namespace DraraVan.Utilities
             if (spName != null)
                 mSPName = spName;
             if (displayName != null)
-                mDisplayName = displayName;
+                mDisplayName = encode(displayName);
             else
                 mDisplayName = mTDName;
             mToService = toService;
