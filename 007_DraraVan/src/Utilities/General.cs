@@ -44,16 +44,15 @@ namespace DraraVan.Utilities {
 
       string absolutePath = uri.AbsolutePath.ToLower();
       // A trailing page such as "/sites/a/sitepages/home.aspx" is cut back to
-      // "/sites/a/sitepages/", keeping the original casing of the path.
+      // "/sites/a/sitepages/", in lower case like the rest of the path.
       if (absolutePath.EndsWith("aspx")) {
         int i = absolutePath.LastIndexOf(@"/");
         if (i < 0) {
           absolutePath = @"/";
         }
         else {
-          // Past this point the path may be mixed case while the searches below are lower case, so
-          // a mixed-case path keeps its argument segments.
-          absolutePath = uri.AbsolutePath.Substring(0, i + 1);
+          // The path stays lower case here, matching the lower case searches below.
+          absolutePath = absolutePath.Substring(0, i + 1);
         }
       }
 
@@ -306,10 +305,13 @@ namespace DraraVan.Utilities {
           return result;
         }
         // Only decimal entities are handled. "&#65;" becomes "A", while a hexadecimal "&#x41;"
-        // makes Convert.ToInt32 throw a FormatException. A value above 65535 is truncated by the
-        // char cast.
+        // is left as it is. A value above 65535 is truncated by the char cast.
         string nomen = result.Substring(beginNomen + 2, endNomen - beginNomen - 2);
-        int numeral = Convert.ToInt32(nomen, 10);
+        int numeral;
+        if (!int.TryParse(nomen, out numeral)) {
+          beginNomen = result.IndexOf("&#", beginNomen + 1);
+          continue;
+        }
         char c = (char)numeral;
 
         string beginString = beginNomen == result.Length - 1 ? "" : result.Substring(0, beginNomen);
