@@ -278,16 +278,12 @@ namespace DraraVan.Utilities
 
 		public static ISODateTime operator -(ISODateTime p1, Duration p2)
 		{
-			p1.AddHours(-p2.Hours);
-
-			return p1;
+			return new ISODateTime(p1.DateTime.AddHours(-p2.Hours));
 		}
 
 		public static ISODateTime operator +(ISODateTime p1, Duration p2)
 		{
-			p1.AddHours(p2.Hours);
-
-			return p1;
+			return new ISODateTime(p1.DateTime.AddHours(p2.Hours));
 		}
 
 		public static bool operator >(ISODateTime p1, ISODateTime p2)
