@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.Xml;
 
 namespace DraraVan.Columns
@@ -49,9 +50,9 @@ namespace DraraVan.Columns
         public override string GetFormattedValue(string theValue)
         {
             double val;
-            // Text that does not parse as a double formats to an empty string rather than
-            // throwing.
-            if ( double.TryParse(theValue,out val))
+            // Parsed with the column culture, like Number; text that does not parse formats to an
+            // empty string rather than throwing.
+            if ( double.TryParse(theValue, NumberStyles.Float | NumberStyles.AllowThousands, _sCultureInfo, out val))
             {
                 return GetFormattedValue(val);
             }

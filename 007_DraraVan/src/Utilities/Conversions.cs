@@ -24,7 +24,7 @@ namespace DraraVan.Utilities
         {
             try
             {
-                return Convert.ToDouble(s);
+                return Convert.ToDouble(s, System.Globalization.CultureInfo.InvariantCulture);
             }
             catch (Exception e)
             {
