@@ -117,6 +117,74 @@ public class WizardTests : IDisposable
     [Fact]
     public void ANameTypedInAPersonFilterSelectsThatPersonsItemsOnly()
     {
+        var (finished, part) = FinishWizard("Tasks", f =>
+        {
+            foreach (var person in All(f).OfType<TelmeTro.Filter_Components.filterUIUser>().Where(p => p.Visible))
+            {
+                All(person).OfType<RadioButton>().Single(r => r.Name == "rbtnSpecify").Checked = true;
+                All(person).OfType<TextBox>().Single().Text = "Bo Berg";
+            }
+        });
+
+        Assert.Contains("<Predicate Name=\"AssignedTo\" Type=\"User\" Comparison=\"Equals\" Value=\"Bo Berg\"", finished.GetQuery().ToXml());
+        Assert.Equal(new[] { "Build the prototype" }, part.get_SubTopics(false).Cast<Topic>().Select(t => t.Text));
+    }
+
+    [Fact]
+    public void AKeywordSoughtInTheDescriptionSelectsTheTasksWhoseDescriptionHoldsIt()
+    {
+        var (finished, part) = FinishWizard("Tasks", f =>
+        {
+            foreach (var keywords in All(f).OfType<TelmeTro.Filter_Components.filterUIKeywordsSimple>().Where(k => k.Visible))
+            {
+                All(keywords).OfType<TextBox>().Single().Text = "draft";
+                All(keywords).OfType<ComboBox>().Single(c => c.Name == "cboSearchIn").SelectedItem = "Description";
+            }
+        });
+
+        Assert.Contains("<Predicate Name=\"Body\"", finished.GetQuery().ToXml());
+        Assert.Equal(new[] { "Write the plan" }, part.get_SubTopics(false).Cast<Topic>().Select(t => t.Text));
+    }
+
+    [Fact]
+    public void AYesNoFilterOfACustomListPartIsShownAgainWhenThePartIsEdited()
+    {
+        var (finished, part) = FinishWizard("Custom List", f =>
+        {
+            foreach (var filter in All(f).OfType<TelmeTro.Filter_Components.filterUIDynamic>().Where(d => d.Visible))
+            {
+                var field = All(filter).OfType<ComboBox>().Single(c => c.Name == "cboField");
+                if (field.Text != "Flagged") field.SelectedItem = "Flagged";
+                All(filter).OfType<ComboBox>().Single(c => c.Name == "cboValue").Text = "Yes";
+            }
+        });
+        Assert.Contains("<Predicate Name=\"Flagged\" Type=\"Boolean\" Comparison=\"Equals\" Value=\"Yes\"", finished.GetQuery().ToXml());
+
+        string shown = null;
+        bool back = false;
+        Drive(f =>
+        {
+            if (!(f is frmSyncDefinitionWizard)) return false;
+            var filter = All(f).OfType<TelmeTro.Filter_Components.filterUIDynamic>().FirstOrDefault(d => d.Visible);
+            // from the review back to the filter, once, outside the driver's tick: a failed load shows its error there
+            if (filter == null)
+            {
+                if (!back) f.BeginInvoke((Action)Button(f, "btnPrevious").PerformClick);
+                back = true;
+                return false;
+            }
+            shown = All(filter).OfType<ComboBox>().Single(c => c.Name == "cboValue").Text;
+            Button(f, "btnCancel").PerformClick();
+            return true;
+        });
+        ((TopicClass)part).EditBusinessTopic();
+
+        Assert.Equal("Yes", shown);
+    }
+
+    /// <summary>Walks the entry's wizard over the stand-in's Tasks list, filled at each stage by fill, and waits for the new part's topics.</summary>
+    (SyncDefinition, Topic) FinishWizard(string entry, Action<Form> fill)
+    {
         var map = (DocumentClass)_app.ActiveDocument;
         map.Selected.Add(map.CentralTopic);
         SyncDefinition finished = null;
@@ -129,11 +197,7 @@ public class WizardTests : IDisposable
             foreach (var r in All(f).OfType<RadioButton>().Where(r => r.Visible && r.Text == "Tasks")) r.Checked = true;
             foreach (var l in All(f).OfType<ListView>().Where(l => l.Visible && l.SelectedItems.Count == 0))
                 foreach (ListViewItem i in l.Items) if (i.Text == "Tasks") i.Selected = i.Checked = true;
-            foreach (var person in All(f).OfType<TelmeTro.Filter_Components.filterUIUser>().Where(p => p.Visible))
-            {
-                All(person).OfType<RadioButton>().Single(r => r.Name == "rbtnSpecify").Checked = true;
-                All(person).OfType<TextBox>().Single().Text = "Bo Berg";
-            }
+            fill(f);
             Pump(() => false, 1000);
             Button next = Button(f, "btnNext"), finish = Button(f, "btnFinish");
             if (next.Visible && next.Enabled) { next.PerformClick(); return false; }
@@ -142,13 +206,11 @@ public class WizardTests : IDisposable
             finish.PerformClick();
             return true;
         });
-        Command("Tasks").DoClick();
+        Command(entry).DoClick();
         Pump(() => finished != null, 60000);
         var part = Topics(map.CentralTopic).First(t => MMTopic.GetTopicAttrVal(t, MMTopic.TopicAttrs.SyncDefinition) != "");
         Pump(() => TopicVariation.GetVariation(part) != MMUtils.SPMapPartVariation.Busy && part.get_SubTopics(false).Count > 0, 20000);
-
-        Assert.Contains("<Predicate Name=\"AssignedTo\" Type=\"User\" Comparison=\"Equals\" Value=\"Bo Berg\"", finished.GetQuery().ToXml());
-        Assert.Equal(new[] { "Build the prototype" }, part.get_SubTopics(false).Cast<Topic>().Select(t => t.Text));
+        return (finished, part);
     }
 
     [Fact]
