@@ -464,7 +464,7 @@
                     }
                     else
                     {
-                        custProp.Value = (double)dblBufferVal;
+                        custProp.Value = dblBufferVal;
                     }
                     break;
                 case MmCustomPropertyFormatType.mmCustomPropertyFormatTypeDateAndTime:
@@ -476,7 +476,7 @@
                     }
                     else
                     {
-                        custProp.Value = (DateTime)dtTimestampVal;
+                        custProp.Value = dtTimestampVal;
                     }
                     break;
                 case MmCustomPropertyFormatType.mmCustomPropertyFormatTypeDate:
@@ -484,14 +484,14 @@
                         ConvertDateTimeSPtoMM(SPFieldVal);
                     // Date-only properties keep just the date part. For example, 14:07 on
                     // 2011-11-23 is stored as 2011-11-23 00:00.
-                    DateTime dtDateVal = (DateTime)tsDate.Date;
+                    DateTime dtDateVal = tsDate.Date;
                     if (custProp.Value != null && ((DateTime)custProp.Value).Date == dtDateVal)
                     {
                         // nothing to do here
                     }
                     else
                     {
-                        custProp.Value = (DateTime)dtDateVal;
+                        custProp.Value = dtDateVal;
                     }
                     break;
                 case MmCustomPropertyFormatType.mmCustomPropertyFormatTypeTime:
@@ -503,7 +503,7 @@
                     }
                     else
                     {
-                        custProp.Value = (DateTime)tsTime;
+                        custProp.Value = tsTime;
                     }
                     break;
                 case MmCustomPropertyFormatType.mmCustomPropertyFormatTypeInteger:
@@ -515,7 +515,7 @@
                     }
                     else
                     {
-                        custProp.Value = (int)iVal;
+                        custProp.Value = iVal;
                     }
                     break;
                 case MmCustomPropertyFormatType.mmCustomPropertyFormatTypeMultiLineText:
