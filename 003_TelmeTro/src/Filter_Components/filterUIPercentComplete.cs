@@ -76,7 +76,7 @@ namespace TelmeTro.Filter_Components
                 SPUtils.AddPredicate(spQuery, pred);
 
                 //If the setting is to show nulls for zero, then we need to
-                if (numRangeBottom.Value == 0 && Properties.Settings.Default.SPConversionNullPercentEqualsZero == true)
+                if (numRangeBottom.Value == minPercentComplete && Properties.Settings.Default.SPConversionNullPercentEqualsZero == true)
                 {
                     spQuery.IncludeNullValue(SPUtils.SPColumnName.PercentComplete.ToString());
 
