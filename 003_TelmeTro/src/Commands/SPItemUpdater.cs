@@ -997,6 +997,9 @@ namespace TelmeTro.Commands
 
                             if (shortName == SPMemberDisplayName)
                             {
+                                // When the column takes a single person, only the first match is
+                                // written and kept in matchedResourceNames. Later matches end the
+                                // member loop here without being added.
                                 if (assignToCheckboxIsNotSupported && matchedResourceNames.Count > 0)
                                 {
                                     nameFoundInSP = true;
@@ -1013,19 +1016,7 @@ namespace TelmeTro.Commands
                                 newAssignedTo = newAssignedTo + member.ID + ";#" + member.DisplayName;
 
                                 nameFoundInSP = true;
-
-                                // When the column takes a single person, matchedResourceNames
-                                // keeps only the first match. Later matches end the member loop
-                                // here without being added.
-                                if (assignToCheckboxIsNotSupported)
-                                {
-                                    if (matchedResourceNames.Count > 0)
-                                        break;
-                                    else
-                                        matchedResourceNames.Add(member.DisplayName);
-                                }
-                                else
-                                    matchedResourceNames.Add(member.DisplayName);
+                                matchedResourceNames.Add(member.DisplayName);
 
                                 break;
                             }
