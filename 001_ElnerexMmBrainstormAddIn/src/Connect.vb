@@ -45,6 +45,12 @@ Public Class Connect
         setMMapp(Nothing, Nothing)
         m_applicationtaskpane.Delete()
         m_applicationtaskpane = Nothing
+        DeleteButton(mmribbonbutton)
+        If Not mform Is Nothing Then
+            mform.Close()
+            mform.Dispose()
+            mform = Nothing
+        End If
         If System.Runtime.InteropServices.Marshal.IsComObject(mmCommand2) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(mmCommand2)
         If System.Runtime.InteropServices.Marshal.IsComObject(mmChallenge) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(mmChallenge)
         If System.Runtime.InteropServices.Marshal.IsComObject(mmIdea) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(mmIdea)
@@ -66,7 +72,7 @@ Public Class Connect
                 button.Delete()
             Catch ex As Exception
                 ' object is not valid and can be ignored
-                Trace.WriteLine("cannot delete button", button.Caption)
+                Trace.WriteLine("cannot delete button", ex.Message)
             End Try
             button = Nothing
         End If
