@@ -336,7 +336,7 @@ Friend Class frmCards
         Dim editing As Boolean = (Not isnew) AndAlso CardRead(c)
         If Not editing Then CardInitNew(c)
         Using dlg As New frmEditCard(Not editing)
-            ' Set after the dialog is made, whose own texts pass through gcard, and before it is shown.
+            ' Set before the dialog is shown: its Load reads gcard.
             gcard = c
             If dlg.ShowDialog() = DialogResult.OK Then
                 If editing Then

@@ -1,6 +1,7 @@
 Public Class frmEditCard
     Private isnewcard As Boolean
     Dim imagefile As String = ""
+    Dim initializing As Boolean = False
 
 
     Public Sub New(ByVal isnew As Boolean)
@@ -9,7 +10,9 @@ Public Class frmEditCard
 
         ' Must be set before InitializeResources, which reads it.
         isnewcard = isnew
+        initializing = True
         InitializeResources()
+        initializing = False
         ' Add any initialization after the InitializeComponent() call.
     End Sub
 
@@ -84,6 +87,13 @@ Public Class frmEditCard
 
     End Sub
 
+    Private Sub frmEditCard_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        Panel1.BackgroundImage.Dispose()
+        pnlBack.BackgroundImage.Dispose()
+        btnIconSelect.BackgroundImage.Dispose()
+        btnSelectFile.BackgroundImage.Dispose()
+    End Sub
+
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
         ' OK_Button has no DialogResult in the designer, so this assignment is what closes the
         ' modal dialog.
@@ -118,6 +128,7 @@ Public Class frmEditCard
     Private Sub rdoImpulse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdoImpulse.Click
         lblType.Show()
         cboCardType.Show()
+        setMode(cboCardType.SelectedIndex)
         Gui2Card(gcard)
         OK_Button.Enabled = True
     End Sub
@@ -236,6 +247,7 @@ Public Class frmEditCard
     ' may be different from card object fields
 
     Private Sub Gui2Card(ByRef c As Card)
+        If initializing Then Return
         c.Text = txtPrompt.Text
         c.Word = txtFocusWord.Text
         ' A file picked in this session wins. Otherwise the path Card2Gui resolved is kept, and ""
