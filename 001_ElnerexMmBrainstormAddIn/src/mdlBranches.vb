@@ -336,6 +336,7 @@ Module mdlBranches
 
         'Declare the XML reader  
         Dim reader As New Xml.XmlTextReader(filename)
+        Try
         ' Without a resolver, no external resource that the file refers to is fetched while it is
         ' read.
         reader.XmlResolver = Nothing
@@ -372,6 +373,17 @@ Module mdlBranches
                     nodename = reader.Name
                     If nodename = "categorization" Or nodename = "refinement" Then
                         branchtype = nodename
+                    End If
+
+                    'An empty branches element has no end tag, so the set is added here
+                    If nodename = "branches" AndAlso reader.IsEmptyElement Then
+                        If branchtype = "categorization" Then
+                            allcategorization.Add(branchset)
+                        ElseIf branchtype = "refinement" Then
+                            allrefinement.Add(branchset)
+                        End If
+                        branchset.branchset = ""
+                        branchset.branches = ""
                     End If
 
                     If reader.HasAttributes Then
@@ -417,7 +429,9 @@ Module mdlBranches
 
         End While
 
-        reader.Close()
+        Finally
+            reader.Close()
+        End Try
 
     End Sub
 
