@@ -111,8 +111,10 @@ Module mdlCards
         Dim tmpcard As New Card
         CardInit(tmpcard) 'initialize as empty for cases there nothing is selected
         If (selection.Count <= 0) Then 'if no items in selection get out
+            deckindex = -1 'signals no cards in selection
             Return tmpcard
         ElseIf (favorite = True And favorites.Count <= 0) Then 'if no items in favorites get out
+            deckindex = -1
             Return tmpcard
         Else
             If favorite Then
@@ -238,6 +240,7 @@ Module mdlCards
         RebuildSelection(currentcardtype, currentchallengetype)
         RebuildFavorites()
         RebuildRandomLookup()
+        Return True
     End Function
     '
     Public Function CardDelete() As Boolean
@@ -339,14 +342,19 @@ Module mdlCards
         CardSelect(currentcardtype, currentchallengetype)
         RebuildFavorites()
         RebuildRandomLookup()
-        ' The first deck card becomes current.
-        deckindex = 0
+        ' The first deck card becomes current, or none when the deck is empty.
+        If deck.Count > 0 Then
+            deckindex = 0
+        Else
+            deckindex = -1
+        End If
     End Sub
     '
     Public Sub DeckLoad(filename As String)
         Dim reader As New XmlTextReader(filename)
         ' No resolver, so DTDs and external entities in the file are not fetched.
         reader.XmlResolver = Nothing
+        Try
         reader.MoveToContent()
         Dim tmpcard As New Card 'temp
         Dim strname As String = ""
@@ -407,9 +415,11 @@ Module mdlCards
                     End If
             End Select
         Loop
+        Finally
         reader.Close()
         'reset everything
         RebuildAll()
+        End Try
     End Sub
     '
     Public Sub DeckSave(ByRef filename As String)
@@ -482,6 +492,7 @@ Module mdlCards
         tmpcard = New Card
         Dim i1 As Integer = FreeFile()
         FileOpen(i1, filename, OpenMode.Input)
+        Try
         Dim i As Integer = 0
         Dim line As String
         ' The first line is a header row shown to the user for confirmation. It is not imported.
@@ -519,9 +530,11 @@ Module mdlCards
         End If
         ' If the user answers No the deck is unchanged, but RebuildAll still resets the selection
         ' positions.
+        Finally
         FileClose(i1)
         'reset everything
         RebuildAll()
+        End Try
     End Sub
     '
     Public Sub DeckClear()
