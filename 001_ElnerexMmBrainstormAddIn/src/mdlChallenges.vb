@@ -10,9 +10,10 @@ Module mdlChallenges
         Dim tmp As String = ""
         For Each mychl In allchallenges
             i += 1
-            ' Each entry ends with CRLF. Passing ["a","b"] back through ChallengesSet gives "a",
-            ' "b" and a trailing "".
-            tmp = tmp & mychl & vbCrLf
+            ' Entries are separated by CRLF. Passing ["a","b"] back through ChallengesSet gives "a"
+            ' and "b".
+            If i > 1 Then tmp = tmp & vbCrLf
+            tmp = tmp & mychl
         Next
         Return tmp
     End Function
@@ -31,6 +32,7 @@ Module mdlChallenges
     '
     Public Sub ChallengesImport(ByVal filename As String)
         Dim reader As New XmlTextReader(filename)
+        Try
         ' No resolver, so DTDs and external entities are not fetched.
         reader.XmlResolver = Nothing
         reader.MoveToContent()
@@ -57,7 +59,9 @@ Module mdlChallenges
                     End If
             End Select
         Loop
-        reader.Close()
+        Finally
+            reader.Close()
+        End Try
     End Sub
     '
     Public Sub ChallengesExport(ByRef filename As String)

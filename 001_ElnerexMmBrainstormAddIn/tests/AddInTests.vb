@@ -153,8 +153,8 @@ Public Class AddInTests
         Assert.Equal("What stops us?", topic.Text)
         Assert.Equal({MmStockIcon.mmStockIconQuestionMark, MmStockIcon.mmStockIconExclamationMark}, Icons(topic))
         Assert.Same(topic, Map.Selection.PrimaryTopic)
-        Assert.Equal("How might we save time?" & vbCrLf & "How to sell more tickets?" & vbCrLf & "What stops us?" & vbCrLf, ChallengesGet())
-        ' Reopened, the list is read back from ChallengesGet: the caret at the end of line 2, then at the end of the text, on the empty last line.
+        Assert.Equal("How might we save time?" & vbCrLf & "How to sell more tickets?" & vbCrLf & "What stops us?", ChallengesGet())
+        ' Reopened, the list is read back from ChallengesGet: the caret at the end of line 2, then at the end of the text, on the last line, whose topic is there already.
         WithDialog(Of frmChallenges)(AddressOf Cmd("challenge").DoClick,
             Sub(dlg)
                 dlg.txtChallenges.SelectionStart = dlg.txtChallenges.Text.IndexOf(vbCrLf & "What")

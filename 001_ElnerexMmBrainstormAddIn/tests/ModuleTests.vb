@@ -85,7 +85,7 @@ Public Class ModuleTests
         ChallengesExport(tmpFile)
         ChallengesSet("other")
         ChallengesImport(tmpFile)
-        Assert.Equal("How might we grow?" & vbCrLf & vbCrLf & "Why now?" & vbCrLf, ChallengesGet())
+        Assert.Equal("How might we grow?" & vbCrLf & vbCrLf & "Why now?", ChallengesGet())
     End Sub
 
     <Fact>
