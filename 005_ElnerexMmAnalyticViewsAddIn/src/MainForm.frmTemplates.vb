@@ -150,6 +150,7 @@ Public Class frmTemplates
         newview = templates.ViewCreate(vu)
 
         ' Add new template
+        lstTemplates.SelectedItems.Clear()
         items = lstTemplates.Items.Add(vu.analyticsview)
         items.Tag = newview
         ' The item must be selected because EditTemplate reads SelectedItems(0).
@@ -218,7 +219,7 @@ Public Class frmTemplates
 
     Private Sub lstTemplates_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstTemplates.DoubleClick
 
-        If (lstTemplates.SelectedItems.Count > 0) Then
+        If (lstTemplates.SelectedItems.Count > 0) And (Not b__IsReadOnlyMap) Then
             EditTemplate()
         End If
 
@@ -239,6 +240,7 @@ Public Class frmTemplates
         view = templates.ViewRead(lstTemplates.SelectedItems(0).Index)
         dlgConfig = New dlgConfigure(templates, view, lstTemplates.SelectedItems(0).Index, My.Resources.MmAnalyticViewsAddIn.EditTemplate, True)
         dlgConfig.ShowDialog()
+        dlgConfig.Dispose()
 
         s_vues = MAGetLocalDataPath(My.Resources.MmAnalyticViewsAddIn.fileViews)
         templates.ViewsSave(s_vues)
