@@ -1032,14 +1032,22 @@ Public Class MainForm
             iconfile = GetIconFromString(oldview.analyticsicon, i, m_Document)
             If MAFileExists(iconfile) Then
                 Dim markerimage As Image = Image.FromFile(iconfile)
+                Dim oldimage As Image = Nothing
                 If i = 0 Then
+                    oldimage = btnMarker1.BackgroundImage
                     btnMarker1.BackgroundImage = markerimage
                 ElseIf i = 1 Then
+                    oldimage = btnMarker2.BackgroundImage
                     btnMarker2.BackgroundImage = markerimage
                 ElseIf i = 2 Then
+                    oldimage = btnMarker3.BackgroundImage
                     btnMarker3.BackgroundImage = markerimage
                 ElseIf i = 3 Then
+                    oldimage = btnMarker4.BackgroundImage
                     btnMarker4.BackgroundImage = markerimage
+                End If
+                If Not oldimage Is Nothing Then
+                    oldimage.Dispose()
                 End If
             End If
             i += 1
@@ -1668,7 +1676,7 @@ Public Class MainForm
         topic.y = y
         topic.priority = CalcPriority(x, y)
         views.TopicUpdate(topicid, topic)
-        views.TopicSaveCoord(v_MyMap, views.TopicFind(topic.text))
+        views.TopicSaveCoord(v_MyMap, topicid)
 
         Glg.Update()
 
