@@ -440,7 +440,7 @@ Module MarkerProfileCache
 					s_NewLabel = f_GetMapMarkerName(CInt(s_SplitLabel(0)), CInt(s_SplitLabel(1)))
 
 					' Replace the value in the filename.
-					f_IconNameConversion = s_FilePath.Replace(s_SplitFileName(0), s_NewLabel)
+					f_IconNameConversion = s_FilePath.Substring(0, s_FilePath.Length - s_CurrentFileName.Length) & s_NewLabel & s_CurrentFileName.Substring(s_SplitFileName(0).Length)
 
 					' We have now found the marker name.
 					b_LabelFound = True
