@@ -440,9 +440,8 @@ Module mdlMapAPI
                 red = Mid(value1, 1, 3)
                 green = Mid(value1, 5, 3)
                 blue = Mid(value1, 9, 3)
+                v_Topic.Topic.TextColor.SetARGB(255, red, green, blue)
             End If
-
-            v_Topic.Topic.TextColor.SetARGB(255, red, green, blue)
 
         ElseIf attr = "ShapeColor" Then
             Dim redT, greenT, blueT As Byte
@@ -454,9 +453,8 @@ Module mdlMapAPI
                 redT = Mid(value1, 1, 3)
                 greenT = Mid(value1, 5, 3)
                 blueT = Mid(value1, 9, 3)
+                v_Topic.Topic.FillColor.SetARGB(255, redT, greenT, blueT)
             End If
-
-            v_Topic.Topic.FillColor.SetARGB(255, redT, greenT, blueT)
 
         ElseIf attr = "Custom" Then
             Dim custom As Elnerex.MindManager.Interop.CustomAttributes
@@ -643,6 +641,7 @@ Module mdlMapAPI
         If s_ViewTopicText <> "" Then
             ReDim Preserve v_ViewTopics(0 To i_ViewTopics + 1)
             v_ViewTopics(i_ViewTopics).Topic = m_Topic
+            i_ViewTopics += 1
         End If
 
         Dim subTopic As Topic
