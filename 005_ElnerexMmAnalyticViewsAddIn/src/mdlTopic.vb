@@ -209,13 +209,13 @@ Friend Class mdlTopic
             t.status = "notused"
         End If
 
-        ' Val reads only '.' as the decimal point and stops at the first other character, so
-        ' "12,5" gives 12. An empty half leaves the caller's value; after TopicInit that is 50.
+        ' Val reads only '.' as the decimal point, so a ',' written under another culture is
+        ' read as '.'. An empty half leaves the caller's value; after TopicInit that is 50.
         If x_val <> "" Then
-            t.x = Val(x_val)
+            t.x = Val(x_val.Replace(",", "."))
         End If
         If y_val <> "" Then
-            t.y = Val(y_val)
+            t.y = Val(y_val.Replace(",", "."))
         End If
 
         If t.status = "" Then
