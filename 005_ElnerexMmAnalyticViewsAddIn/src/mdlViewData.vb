@@ -11,10 +11,10 @@ Friend Class mdlViewData
     ' Create a new entry.
     '==============================================================================
     Public Function ViewCreate(v As AView) As Integer
-        ' IndexOf returns the first equal entry, so if an equal view is already listed, its
-        ' earlier index is returned.
+        ' The new entry is added last, so its index is Count - 1 even if an equal view is already
+        ' listed.
         allviews.Add(v)
-        Return allviews.IndexOf(v)
+        Return allviews.Count - 1
     End Function
 
     '==ViewRead====================================================================
@@ -66,8 +66,10 @@ Friend Class mdlViewData
             Next
             'Reduce currentindex if it becomes out of range
             If viewindex > 0 Then
-                ' When the first view is deleted, currentindex is left unchanged.
                 currentindex = viewindex - 1
+            ElseIf currentindex >= allviews.Count Then
+                ' When the first view is deleted, currentindex is reduced only if out of range.
+                currentindex = allviews.Count - 1
             End If
         Catch ex As Exception
             MsgBox(My.Resources.MmAnalyticViewsAddIn.errIndex & " " & viewindex.ToString)
@@ -174,7 +176,7 @@ Friend Class mdlViewData
         End If
 
         att = t.Topic("http://www.realize.se/schemas/viewdata/" & (saveindex.ToString))
-        tmp_av.analyticsview = (underline2space(att.GetAttributeValue("analyticsname")))
+        tmp_av.analyticsview = att.GetAttributeValue("analyticsname")
         ' ViewSave writes only the name into the terminator slot, so nothing else is read from it.
         If tmp_av.analyticsview = "@@notfound@@" Then
             att = Nothing
@@ -201,11 +203,11 @@ Friend Class mdlViewData
         tmp_av.analyticsyhighisgood = CBool(space(3))
         tmp_av.analyticsarea = (underline2space(att.GetAttributeValue("analyticsarea")))
         tmp_av.analyticscustom = (underline2space(att.GetAttributeValue("analyticscustom")))
-        tmp_av.analyticsglg = att.GetAttributeValue("analyticsglg")
-        tmp_av.analyticsicon = att.GetAttributeValue("analyticsicon")
-        tmp_av.analyticsfocus = att.GetAttributeValue("analyticsfocus")
+        tmp_av.analyticsglg = underline2space(att.GetAttributeValue("analyticsglg"))
+        tmp_av.analyticsicon = underline2space(att.GetAttributeValue("analyticsicon"))
+        tmp_av.analyticsfocus = underline2space(att.GetAttributeValue("analyticsfocus"))
 
-        tmp_av.analyticslevel = att.GetAttributeValue("analyticslevel")
+        tmp_av.analyticslevel = underline2space(att.GetAttributeValue("analyticslevel"))
 
         att = Nothing
         t = Nothing
@@ -263,29 +265,43 @@ Friend Class mdlViewData
         ' analyticsid records the slot index; ViewLoad does not read it back.
         att.SetAttributeValue("analyticsid", (saveindex).ToString)
         att.SetAttributeValue("analyticstype", space2underline(allviews.Item(saveindex).analyticstype))
-        ' Optional fields are written only when they are non-empty.
+        ' Optional fields are written as empty text when they are empty.
         If (space2underline(allviews.Item(saveindex).analyticssettings)) <> "" Then
             att.SetAttributeValue("analyticssettings", space2underline(allviews.Item(saveindex).analyticssettings))
+        Else
+            att.SetAttributeValue("analyticssettings", "")
         End If
         att.SetAttributeValue("analyticsx", space2underline(allviews.Item(saveindex).analyticsxname) & "," & space2underline(allviews.Item(saveindex).analyticsxhigh) & "," & space2underline(allviews.Item(saveindex).analyticsxlow) & "," & space2underline(allviews.Item(saveindex).analyticsxhighisgood.ToString))
         att.SetAttributeValue("analyticsy", space2underline(allviews.Item(saveindex).analyticsyname) & "," & space2underline(allviews.Item(saveindex).analyticsyhigh) & "," & space2underline(allviews.Item(saveindex).analyticsylow) & "," & space2underline(allviews.Item(saveindex).analyticsyhighisgood.ToString))
         If (space2underline(allviews.Item(saveindex).analyticsarea)) <> "" Then
             att.SetAttributeValue("analyticsarea", space2underline(allviews.Item(saveindex).analyticsarea))
+        Else
+            att.SetAttributeValue("analyticsarea", "")
         End If
         If (space2underline(allviews.Item(saveindex).analyticscustom)) <> "" Then
             att.SetAttributeValue("analyticscustom", space2underline(allviews.Item(saveindex).analyticscustom))
+        Else
+            att.SetAttributeValue("analyticscustom", "")
         End If
         If (space2underline(allviews.Item(saveindex).analyticsglg)) <> "" Then
             att.SetAttributeValue("analyticsglg", space2underline(allviews.Item(saveindex).analyticsglg))
+        Else
+            att.SetAttributeValue("analyticsglg", "")
         End If
         If (space2underline(allviews.Item(saveindex).analyticsicon)) <> "" Then
             att.SetAttributeValue("analyticsicon", space2underline(allviews.Item(saveindex).analyticsicon))
+        Else
+            att.SetAttributeValue("analyticsicon", "")
         End If
         If (space2underline(allviews.Item(saveindex).analyticsfocus)) <> "" Then
             att.SetAttributeValue("analyticsfocus", space2underline(allviews.Item(saveindex).analyticsfocus))
+        Else
+            att.SetAttributeValue("analyticsfocus", "")
         End If
         If (space2underline(allviews.Item(saveindex).analyticslevel)) <> "" Then
             att.SetAttributeValue("analyticslevel", space2underline(allviews.Item(saveindex).analyticslevel))
+        Else
+            att.SetAttributeValue("analyticslevel", "")
         End If
 
         att = Nothing
@@ -430,6 +446,7 @@ Friend Class mdlViewData
     '===============================================================================
     Public Sub ViewsLoad(filename As String)
         Dim reader As New XmlTextReader(filename)
+        Try
         ' Stops the reader from resolving external DTDs or entities named in the file.
         reader.XmlResolver = Nothing
         reader.MoveToContent()
@@ -507,7 +524,9 @@ Friend Class mdlViewData
             End Select
 
         Loop
-        reader.Close()
+        Finally
+            reader.Close()
+        End Try
     End Sub 'ViewsLoad
 
     ''' <summary>
@@ -522,6 +541,7 @@ Friend Class mdlViewData
         Dim tmp_numView As Integer = 0
 
         Dim writer As New XmlTextWriter(filename, System.Text.Encoding.UTF8)
+        Try
 
         writer.Formatting = Formatting.Indented
         ' Write the xml declaration
@@ -609,7 +629,9 @@ Friend Class mdlViewData
 
         ' Write the end tag for the root element
         writer.WriteEndElement()
-        writer.Close()
+        Finally
+            writer.Close()
+        End Try
 
     End Sub
 
