@@ -993,9 +993,9 @@ Public Class MainForm
 
         ' The level string is used only when it contains a colon, and it must then hold eight
         ' fields. An empty field keeps the default above. Val reads the leading number, so a
-        ' non-numeric field yields 0.
+        ' non-numeric field yields 0; a ',' written under another culture is read as '.'.
         If (InStr(oldview.analyticslevel, ":") > 0) Then
-            sops = Split(oldview.analyticslevel, ":")
+            sops = Split(oldview.analyticslevel.Replace(",", "."), ":")
             If Not sops(0) = "" Then
                 x1 = Val(sops(0))
             End If
