@@ -221,6 +221,9 @@ Public Class AddInTests
         Dim form = PaneForm
         AddIns.Disconnect(addIn)
         Assert.Empty(app.Panes.Items)
+        ' The split button and the pane's form go with the add-in.
+        Assert.Empty(app.RibbonTabs.Items(0).Items.Single(Function(g) g.Uri = "http://www.elnerex.com/MindManager/Ribbon/2007/ToolsGroup").Controls.Items)
+        Assert.True(form.IsDisposed)
         cards.Dispose()
         form.Dispose()
         Dim saved = File.ReadAllText(localDeck)

@@ -76,8 +76,11 @@ Public Class AnalyticViewsTests
     Public Sub Chart_TopicMovedOntoTheChartAndDraggedKeepsItsPlaceInTheMap()
         Using run As New HostRun()
             Dim alpha As TopicClass = run.Topic("Alpha")
-            run.NewView(1)
+            ' A second topic of the same text, as two new topics with the default name are.
+            Dim twin As TopicClass = run.Topic("Alpha")
+            run.NewView(2)
             run.List.Items(0).Selected = True
+            run.List.Items(1).Selected = True
             HostRun.Click(run.Find("btnAddTopicToMatrix"))
             Assert.Empty(run.List.Items)
             Assert.Equal("inuse", run.TopicAttr(alpha, 0, "analyticsstatus"))
@@ -88,6 +91,11 @@ Public Class AnalyticViewsTests
             Dim coord() As Double = run.TopicAttr(alpha, 0, "analyticscoord").Split(";"c).Select(Function(s) Double.Parse(s, Globalization.CultureInfo.InvariantCulture)).ToArray()
             Assert.InRange(coord(0), 59.5, 60.5)
             Assert.InRange(coord(1), 39.5, 40.5)
+            ' The twin's place goes to the twin, not to the first topic of its text.
+            Dim alphaPlace As String = run.TopicAttr(alpha, 0, "analyticscoord")
+            Drag(glg, "Topics/Topic1", -0.07, 0.07)
+            Assert.NotEqual("50.0;50.0", run.TopicAttr(twin, 0, "analyticscoord"))
+            Assert.Equal(alphaPlace, run.TopicAttr(alpha, 0, "analyticscoord"))
 
             ' A marker line is dragged only while the marker controls are shown; its place is kept in the view.
             HostRun.Raise(run.Find("chkShowMarkers"), "OnClick", EventArgs.Empty)
@@ -151,7 +159,7 @@ Public Class AnalyticViewsTests
             run.NewView(1)
             HostRun.Answer(Function(f) TypeOf f Is dlgConfigure,
                            Sub(f)
-                               f.Controls.Find("txtViewname", True)(0).Text = "Risks"
+                               f.Controls.Find("txtViewname", True)(0).Text = "Top_Risks"
                                HostRun.Click(f.Controls.Find("btn2AxisMarker1", True)(0))
                                Dim menu As ContextMenuStrip = f.GetType().GetProperty("mnuIcons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
                                Dim icons = menu.Items.OfType(Of ToolStripMenuItem)().SelectMany(Function(m) m.DropDownItems.Cast(Of ToolStripItem)())
@@ -161,9 +169,9 @@ Public Class AnalyticViewsTests
                            End Sub)
             HostRun.Click(run.Find("btnConfigure"))
             Dim tabs As TabControl = run.Find("tabControl")
-            Assert.Equal("Risks", tabs.TabPages(0).Text)
-            Assert.Equal("Risks", run.ViewAttr(0, "analyticsname"))
-            Assert.Equal("Risks", run.Cmd(5).Caption)
+            Assert.Equal("Top_Risks", tabs.TabPages(0).Text)
+            Assert.Equal("Top_Risks", run.ViewAttr(0, "analyticsname"))
+            Assert.Equal("Top_Risks", run.Cmd(5).Caption)
             Assert.StartsWith("TaskPriorityIcon-1.jpg,", run.ViewAttr(0, "analyticsicon"))
 
             ' The "+" tab adds a view; Delete takes the shown one out of the map again, and the
@@ -184,7 +192,7 @@ Public Class AnalyticViewsTests
             Assert.Equal("@@notfound@@", run.ViewAttr(2, "analyticsname"))
             Assert.Equal("inuse", run.TopicAttr(alpha, 1, "analyticsstatus"))
             Assert.Equal("50.0;50.0", run.TopicAttr(alpha, 1, "analyticscoord"))
-            Assert.Equal({"Risks", "New View 1"}, {run.Cmd(5).Caption, run.Cmd(6).Caption})
+            Assert.Equal({"Top_Risks", "New View 1"}, {run.Cmd(5).Caption, run.Cmd(6).Caption})
         End Using
     End Sub
 
