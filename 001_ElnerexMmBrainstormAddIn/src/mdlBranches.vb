@@ -377,13 +377,7 @@ Module mdlBranches
 
                     'An empty branches element has no end tag, so the set is added here
                     If nodename = "branches" AndAlso reader.IsEmptyElement Then
-                        If branchtype = "categorization" Then
-                            allcategorization.Add(branchset)
-                        ElseIf branchtype = "refinement" Then
-                            allrefinement.Add(branchset)
-                        End If
-                        branchset.branchset = ""
-                        branchset.branches = ""
+                        BranchesLoadAdd(branchtype, branchset)
                     End If
 
                     If reader.HasAttributes Then
@@ -414,16 +408,7 @@ Module mdlBranches
                     ' Other end tags, among them SetName, categorization and refinement, do not
                     ' commit anything.
                     If reader.Name = "branches" Then
-                        'Insert branchset into appropriate list of branchsets and reset variables
-                        If branchtype = "categorization" Then
-                            allcategorization.Add(branchset)
-                        ElseIf branchtype = "refinement" Then
-                            allrefinement.Add(branchset)
-                        End If
-
-                        'Reset variables for the next set of branches
-                        branchset.branchset = ""
-                        branchset.branches = ""
+                        BranchesLoadAdd(branchtype, branchset)
                     End If
             End Select
 
@@ -433,6 +418,23 @@ Module mdlBranches
             reader.Close()
         End Try
 
+    End Sub
+
+    ''' <summary>
+    ''' Adds a set that BranchesLoad has read to the list of its type, at a branches end tag or an
+    ''' empty branches element.
+    ''' </summary>
+    Private Sub BranchesLoadAdd(ByVal branchtype As String, ByRef branchset As Branchsets)
+        'Insert branchset into appropriate list of branchsets and reset variables
+        If branchtype = "categorization" Then
+            allcategorization.Add(branchset)
+        ElseIf branchtype = "refinement" Then
+            allrefinement.Add(branchset)
+        End If
+
+        'Reset variables for the next set of branches
+        branchset.branchset = ""
+        branchset.branches = ""
     End Sub
 
     ''' <summary>
