@@ -516,7 +516,7 @@ Module mdlCards
                     tmpcard.Mode = fields(2)
                     tmpcard.Name = fields(3)
                     tmpcard.BackText = fields(4)
-                    tmpcard.Mode = fields(5)
+                    tmpcard.Language = fields(5)
                     tmpcard.Text = fields(6)
                     tmpcard.Word = fields(7)
                     tmpcard.Image = fields(8)

@@ -115,9 +115,9 @@ Module mdlMapAPI
         centraltopic.topic = Nothing
         currentmap = New MAMap
         ' Also refreshes currentmap. The cached centraltopic is the fallback start point for
-        ' MAFindTopic.
+        ' MAFindTopic. With no map open, the topic stays Nothing.
         currentmap = MAGetCurrentMap()
-        centraltopic.topic = currentmap.map.VisibleCentralTopic
+        If Not IsNothing(currentmap.map) Then centraltopic.topic = currentmap.map.VisibleCentralTopic
         Return centraltopic
     End Function
 

@@ -268,8 +268,8 @@ Public Class AddInTests
         Start(False)
         Cmd("inspiration").DoClick()
         Dim txt = Path.GetTempFileName()
-        File.WriteAllLines(txt, {String.Join(vbTab, "No", "Type", "Mode", "Name", "Back", "Mode", "Text", "Word", "Image", "Favorite"),
-                                 String.Join(vbTab, "1", "Regular", "Ideas", "Door", "Ask who comes", "Ideas", "Sell tickets at the door", "Door", "", "False")})
+        File.WriteAllLines(txt, {String.Join(vbTab, "No", "Type", "Mode", "Name", "Back", "Language", "Text", "Word", "Image", "Favorite"),
+                                 String.Join(vbTab, "1", "Regular", "Ideas", "Door", "Ask who comes", "English", "Sell tickets at the door", "Door", "", "False")})
         WithDialogs(AddressOf PaneButton("Load deck from text...").PerformClick,
                     Sub(dlg)
                         ' As a user would: into the file's folder first (the folder the dialog recalls may be gone), then the file.
@@ -284,6 +284,8 @@ Public Class AddInTests
         Assert.Equal(1, DeckCount())
         Assert.Equal("Sell tickets at the door", PaneForm.cards.lblCardText.Text)
         Assert.Equal("Door", PaneForm.cards.lblCardWord.Text)
+        Assert.Equal("Ideas", gcard.Mode)
+        Assert.Equal("English", gcard.Language)
         Assert.True(deckchanged)
     End Sub
 

@@ -113,4 +113,10 @@ Public Class ModuleTests
         Assert.True(MAFileExists(tmpFile))
         Assert.False(MAFileExists(tmpFile & ".none"))
     End Sub
+
+    <Fact>
+    Public Sub MapAPI_CentralTopic_IsNoneWithNoMapOpen()
+        setMMapp(New ApplicationClass(), Nothing)
+        Assert.Null(MAGetCentralTopic().topic)
+    End Sub
 End Class
