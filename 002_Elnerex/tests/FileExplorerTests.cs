@@ -177,7 +177,18 @@ namespace Elnerex.WebDAVFileExplorer.Tests
         public void RefreshLocalFolderAndFile()
         {
             string dir = MakeFolder(false);
-            RefreshFollowsChanges(dir, Insert(central, dir));
+            TopicClass topic = Insert(central, dir);
+            RefreshFollowsChanges(dir, topic);
+
+            // A file topic whose link and url are relative to My Maps refreshes from that file.
+            string name = Path.GetFileName(dir) + ".txt", myMaps = app.GetPath(MmDirectory.mmDirectoryMyMaps);
+            File.WriteAllText(myMaps + name, "hello");
+            TopicClass file = Child(topic, "b.txt");
+            file.CreateHyperlink(name);
+            file.DataContainer.CustomProperties.SetCustomPropertyValue("url", name);
+            file.Refresh();
+            File.Delete(myMaps + name);
+            Assert.Equal("5 Bytes", Property(file, "size"));
         }
 
         [Fact]
@@ -223,6 +234,11 @@ namespace Elnerex.WebDAVFileExplorer.Tests
             doc.Selected.Set(file);
             Command("Detach").DoClick();
             Assert.False(file.get_HasAttributesNamespace(FEBT));
+
+            // With no map open, Detach is off.
+            doc.Close();
+            Command("Detach").DoUpdateState(out bool enabled, out bool _);
+            Assert.False(enabled);
         }
     }
 

@@ -145,9 +145,9 @@ namespace Elnerex.WebDAVFileExplorer
         void m_businessTopicCommand_UpdateState(ref bool pEnabled, ref bool pChecked)
         {
             pChecked = false;
-            // pEnabled is written only for file explorer topics. For any other topic it keeps the
-            // value the caller passed in.
-            if (Commons.IsFileExplorerBusinessTopic(m_app.ActiveDocument.Selection.PrimaryTopic))
+            // pEnabled is written only for file explorer topics, and when no document is open. For
+            // any other topic it keeps the value the caller passed in.
+            if (m_app.ActiveDocument == null || Commons.IsFileExplorerBusinessTopic(m_app.ActiveDocument.Selection.PrimaryTopic))
                 pEnabled = m_app.VisibleDocuments.Count > 0;
         }
 
@@ -506,7 +506,8 @@ new ShellBrowseForFolderDialog.InitializedHandler(InitializedEvent);
                 // check.
                 if (IsFileSystemHyperlink(pTopic.Hyperlink))
                 {
-                    string hyperlink = pTopic.Hyperlink.Address;
+                    // A relative address is resolved against My Maps, as IsFileSystemHyperlink does.
+                    string hyperlink = pTopic.Hyperlink.Absolute ? pTopic.Hyperlink.Address : m_app[Commons.MMDIRECTORY_MYMAPS] + pTopic.Hyperlink.Address;
                     FileSystemFetch aFileSystemFetch = new FileSystemFetch(hyperlink, pTopic, m_BTFolderUri, m_BTFileUri);
                     aFileSystemFetch.SmartRefresh(hyperlink, pTopic);
                     return;
