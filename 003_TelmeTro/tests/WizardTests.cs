@@ -182,6 +182,16 @@ public class WizardTests : IDisposable
         Assert.Equal("Yes", shown);
     }
 
+    [Fact]
+    public void AComparisonSetWhileTheFilterIsHiddenIsKept()
+    {
+        var selector = new TelmeTro.UI_Components.ComparisonSelector();
+        new Panel { Visible = false }.Controls.Add(selector); // as on a wizard stage not shown
+        selector.Initialize(SPUtils.GeneralDataType.Text);
+        selector.SelectedComparison = DraraVan.Connectors.Predicate.Comparisons.NotEquals;
+        Assert.Equal(DraraVan.Connectors.Predicate.Comparisons.NotEquals, selector.SelectedComparison);
+    }
+
     /// <summary>Walks the entry's wizard over the stand-in's Tasks list, filled at each stage by fill, and waits for the new part's topics.</summary>
     (SyncDefinition, Topic) FinishWizard(string entry, Action<Form> fill)
     {
@@ -213,10 +223,12 @@ public class WizardTests : IDisposable
         return (finished, part);
     }
 
-    [Fact]
-    public void NextWaitsForASiteAndCancelStoresNothing()
+    [Theory]
+    [InlineData(SyncDefinitionType.SharePointList)]
+    [InlineData(SyncDefinitionType.ImportResources)]
+    public void NextWaitsForASiteAndCancelStoresNothing(SyncDefinitionType type)
     {
-        var syncDef = new SyncDefinition(SyncDefinitionType.SharePointList);
+        var syncDef = new SyncDefinition(type);
         var states = new List<bool>();
         Drive(f =>
         {

@@ -19,8 +19,7 @@ namespace TelmeTro.UI_Components
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
         public Predicate.Comparisons SelectedComparison
         {
-            // Reads the value back from the combo's text, so a value set while the control was
-            // hidden is lost until it is selected.
+            // Reads the value back from the combo's text.
             get
             {
                 _selectedComparison = getSelectedComparison();
@@ -30,10 +29,7 @@ namespace TelmeTro.UI_Components
             set
             {
                 _selectedComparison = value;
-                // While hidden, only the field is updated and the combo is left unchanged.
-                if (this.Visible) {
-                    selectComparison(_selectedComparison);
-                }
+                selectComparison(_selectedComparison);
             }
         }
 

@@ -42,10 +42,10 @@ namespace TelmeTro.Wizards.StageManagers
 		protected override void initializeStages()
 		{
 			createStages();
-            // Site selection has no prerequisite. The review stage is enabled only once the Stage1
-            // flag is completed.
+            // Site selection has no prerequisite. The review stage is enabled once site selection
+            // (Stage0) is completed.
             addStage(_stageSelectMultipleSites, _stageUISelectSites, BaseWizardStage.StageFlags.None);
-            addStage(_stageReviewAll, _stageUIReviewAll, BaseWizardStage.StageFlags.Stage1);
+            addStage(_stageReviewAll, _stageUIReviewAll, BaseWizardStage.StageFlags.Stage0);
 		}
 		protected override bool leaveStage(int stageIndex)
 		{
