@@ -311,12 +311,13 @@ Public Class dlgConfigure
     End Sub
 
     Private Sub rdo2Axis_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdo2Axis.Click
-        GetSegmentedInfo()
+        ' The fields carry over only from the panel shown, so clicking the current type keeps them.
+        If pnlSegmented.Visible Then Get2AxisInfo()
         SetMode("2axis")
     End Sub
 
     Private Sub rdoSegmented_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdoSegmented.Click
-        Get2AxisInfo()
+        If pnl2Axis.Visible Then GetSegmentedInfo()
         SetMode("segmented")
     End Sub
 

@@ -186,20 +186,20 @@ Friend Class mdlViewData
         tmp_av.analyticstype = (underline2space(att.GetAttributeValue("analyticstype")))
         tmp_av.analyticssettings = (underline2space(att.GetAttributeValue("analyticssettings")))
         ' The axis is stored as name,high,low,highisgood. For example, "Cost,High,Low,True" gives
-        ' name Cost, high High, low Low and highisgood True. A comma inside a label would shift
-        ' the fields, and fewer than four fields throws on space(3).
+        ' name Cost, high High, low Low and highisgood True. ViewSave writes a comma inside a label
+        ' as %2C, so it doesn't shift the fields. Fewer than four fields throws on space(3).
         tmp_string = underline2space(att.GetAttributeValue("analyticsx"))
         space = Split(tmp_string, ",")
-        tmp_av.analyticsxname = space(0)
-        tmp_av.analyticsxhigh = space(1)
-        tmp_av.analyticsxlow = space(2)
+        tmp_av.analyticsxname = space(0).Replace("%2C", ",")
+        tmp_av.analyticsxhigh = space(1).Replace("%2C", ",")
+        tmp_av.analyticsxlow = space(2).Replace("%2C", ",")
         ' CBool accepts the "True" or "False" text that Boolean.ToString produced at save.
         tmp_av.analyticsxhighisgood = CBool(space(3))
         tmp_string = underline2space(att.GetAttributeValue("analyticsy"))
         space = Split(tmp_string, ",")
-        tmp_av.analyticsyname = space(0)
-        tmp_av.analyticsyhigh = space(1)
-        tmp_av.analyticsylow = space(2)
+        tmp_av.analyticsyname = space(0).Replace("%2C", ",")
+        tmp_av.analyticsyhigh = space(1).Replace("%2C", ",")
+        tmp_av.analyticsylow = space(2).Replace("%2C", ",")
         tmp_av.analyticsyhighisgood = CBool(space(3))
         tmp_av.analyticsarea = (underline2space(att.GetAttributeValue("analyticsarea")))
         tmp_av.analyticscustom = (underline2space(att.GetAttributeValue("analyticscustom")))
@@ -271,8 +271,8 @@ Friend Class mdlViewData
         Else
             att.SetAttributeValue("analyticssettings", "")
         End If
-        att.SetAttributeValue("analyticsx", space2underline(allviews.Item(saveindex).analyticsxname) & "," & space2underline(allviews.Item(saveindex).analyticsxhigh) & "," & space2underline(allviews.Item(saveindex).analyticsxlow) & "," & space2underline(allviews.Item(saveindex).analyticsxhighisgood.ToString))
-        att.SetAttributeValue("analyticsy", space2underline(allviews.Item(saveindex).analyticsyname) & "," & space2underline(allviews.Item(saveindex).analyticsyhigh) & "," & space2underline(allviews.Item(saveindex).analyticsylow) & "," & space2underline(allviews.Item(saveindex).analyticsyhighisgood.ToString))
+        att.SetAttributeValue("analyticsx", space2underline(Replace(allviews.Item(saveindex).analyticsxname, ",", "%2C")) & "," & space2underline(Replace(allviews.Item(saveindex).analyticsxhigh, ",", "%2C")) & "," & space2underline(Replace(allviews.Item(saveindex).analyticsxlow, ",", "%2C")) & "," & space2underline(allviews.Item(saveindex).analyticsxhighisgood.ToString))
+        att.SetAttributeValue("analyticsy", space2underline(Replace(allviews.Item(saveindex).analyticsyname, ",", "%2C")) & "," & space2underline(Replace(allviews.Item(saveindex).analyticsyhigh, ",", "%2C")) & "," & space2underline(Replace(allviews.Item(saveindex).analyticsylow, ",", "%2C")) & "," & space2underline(allviews.Item(saveindex).analyticsyhighisgood.ToString))
         If (space2underline(allviews.Item(saveindex).analyticsarea)) <> "" Then
             att.SetAttributeValue("analyticsarea", space2underline(allviews.Item(saveindex).analyticsarea))
         Else

@@ -157,9 +157,16 @@ Public Class AnalyticViewsTests
         Using run As New HostRun()
             Dim alpha As TopicClass = run.Topic("Alpha")
             run.NewView(1)
+            Dim carried As String = ""
             HostRun.Answer(Function(f) TypeOf f Is dlgConfigure,
                            Sub(f)
                                f.Controls.Find("txtViewname", True)(0).Text = "Top_Risks"
+                               ' An axis edited on the segmented panel carries over to the 2-axis one; a label may hold a comma.
+                               HostRun.Raise(f.Controls.Find("rdoSegmented", True)(0), "OnClick", EventArgs.Empty)
+                               f.Controls.Find("txtSegmentedHorizontal", True)(0).Text = "Cost, total"
+                               HostRun.Raise(f.Controls.Find("rdo2Axis", True)(0), "OnClick", EventArgs.Empty)
+                               HostRun.Raise(f.Controls.Find("rdo2Axis", True)(0), "OnClick", EventArgs.Empty)
+                               carried = f.Controls.Find("txt2AxisHorizontal", True)(0).Text
                                HostRun.Click(f.Controls.Find("btn2AxisMarker1", True)(0))
                                Dim menu As ContextMenuStrip = f.GetType().GetProperty("mnuIcons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
                                Dim icons = menu.Items.OfType(Of ToolStripMenuItem)().SelectMany(Function(m) m.DropDownItems.Cast(Of ToolStripItem)())
@@ -173,6 +180,7 @@ Public Class AnalyticViewsTests
             Assert.Equal("Top_Risks", run.ViewAttr(0, "analyticsname"))
             Assert.Equal("Top_Risks", run.Cmd(5).Caption)
             Assert.StartsWith("TaskPriorityIcon-1.jpg,", run.ViewAttr(0, "analyticsicon"))
+            Assert.Equal("Cost, total", carried)
 
             ' The "+" tab adds a view; Delete takes the shown one out of the map again, and the
             ' topics of the views after it move with their views.
@@ -192,6 +200,10 @@ Public Class AnalyticViewsTests
             Assert.Equal("@@notfound@@", run.ViewAttr(2, "analyticsname"))
             Assert.Equal("inuse", run.TopicAttr(alpha, 1, "analyticsstatus"))
             Assert.Equal("50.0;50.0", run.TopicAttr(alpha, 1, "analyticscoord"))
+            Assert.Equal({"Top_Risks", "New View 1"}, {run.Cmd(5).Caption, run.Cmd(6).Caption})
+
+            ' Started again, the add-in reads the views back from the map, the comma label's too.
+            run.Restart()
             Assert.Equal({"Top_Risks", "New View 1"}, {run.Cmd(5).Caption, run.Cmd(6).Caption})
         End Using
     End Sub
