@@ -51,6 +51,8 @@ namespace DraraVan.Tests
 
             StandIn.Await(d => site.GetInformationCompleted += s => d(), site.GetInformation);
             StandIn.Await(d => site.GetSubSitesCompleted += s => d(), () => site.GetSubSites(false, 0));
+            // One level deep: the subsites start no fetch of their own, and the call still completes.
+            StandIn.Await(d => site.GetSubSitesCompleted += s => d(), () => site.GetSubSites(true, 1));
             StandIn.Await(d => site.GetListsCompleted += s => d(), site.GetLists);
 
             Assert.Equal("Project X", site.DisplayName);
@@ -133,6 +135,7 @@ namespace DraraVan.Tests
             var query = new Query(new List<Predicate> { new Predicate(list.Schema["Status"], Predicate.Comparisons.Equals, "In Progress") });
             StandIn.Await(d => list.ReadCompleted += s => d(), () => list.Read(query));
             Assert.Equal("Build the prototype", list.Items.Single().DisplayName);
+            Assert.IsType<TaskData>(DraraVan.Data.Factory.ToClass(list.Items.Single()));
 
             Item found = null;
             list.GetItemCompleted += (s, item) => found = item as Item;
@@ -185,6 +188,7 @@ namespace DraraVan.Tests
             StandIn.Await(d => list.ReadCompleted += s => d(), () => list.Read(byId));
             var read = new TaskData(list.Items.Single());
             Assert.Equal("Ship it", read.DisplayName);
+            Assert.Equal("", read.Assignments);
             Assert.Equal("In Progress", read.Status);
             Assert.Equal("(1) High", read.Priority);
             Assert.Equal(0.25, read.PercentComplete);
@@ -200,7 +204,8 @@ namespace DraraVan.Tests
         public void SeveralSitesAtOnce()
         {
             var amalgam = new Amalgam();
-            amalgam.Add(new Site(new ActivityReporter(), mStandIn.Url("sites/x")), true);
+            var site = new Site(new ActivityReporter(), mStandIn.Url("sites/x"));
+            amalgam.Add(site, true);
 
             StandIn.Await(d => amalgam.TestConnectionsCompleted += s => d(), amalgam.TestConnections);
             Assert.Single(amalgam.PassedConnections);
@@ -210,6 +215,7 @@ namespace DraraVan.Tests
 
             var status = (Choice)amalgam.MergedSchema["Status"];
             Assert.Equal(new[] { "Not Started", "In Progress", "Completed", "Deferred" }, status.Choices);
+            Assert.Equal(new[] { "Not Started", "In Progress", "Completed" }, ((Choice)site.Lists.Find(l => l.DisplayName == "Tasks").Schema["Status"]).Choices);
             Assert.Contains("Expires", amalgam.MergedSchema.Keys);
             Assert.Equal(new[] { "(1) High", "(2) Normal", "(3) Low" }, amalgam.GetChoiceValues("Priority"));
         }
@@ -272,13 +278,14 @@ namespace DraraVan.Tests
         [Fact]
         public void FilteredReadCompletesOverASubSiteWithoutThatListType()
         {
-            var amalgam = new Amalgam { Filter = List.ListTypes.Announcements };
+            var schema = new Dictionary<string, BaseColumn>();
+            var amalgam = new Amalgam(schema) { Filter = List.ListTypes.Announcements };
             amalgam.Add(new Site(new ActivityReporter(), mStandIn.Url("sites/x")), true);
 
             readSchemas(amalgam);
 
-            Assert.Contains("Expires", amalgam.MergedSchema.Keys);
-            Assert.DoesNotContain("Status", amalgam.MergedSchema.Keys);
+            Assert.Contains("Expires", schema.Keys);
+            Assert.DoesNotContain("Status", schema.Keys);
         }
 
         [Fact]
@@ -294,6 +301,8 @@ namespace DraraVan.Tests
 
             Assert.Equal("<Query><Where><And><Eq><FieldRef Name=\"Status\" /><Value Type=\"Choice\">Completed</Value></Eq>" +
                 "<Gt><FieldRef Name=\"PercentComplete\" /><Value Type=\"Number\">0.5</Value></Gt></And></Where></Query>", query.ToOuterCaml());
+
+            Assert.Equal(" NOT CONTAINS(Status, 'Completed')", new Predicate("Status", "Choice", Predicate.Comparisons.NotEquals, "Completed").ToSQL());
 
             string packet = query.ToKeywordSearchString();
             Assert.Contains("plan ContentType:\"Task\"</QueryText>", packet);

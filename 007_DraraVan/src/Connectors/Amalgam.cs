@@ -425,6 +425,7 @@ namespace DraraVan.Connectors
         /// </summary>
         /// <param name="mergedSchema">The merged schema to start from.</param>
         public Amalgam(Dictionary<string, BaseColumn> mergedSchema)
+            : this()
         {
             // This constructor starts from the given dictionary, which is used directly, so merges
             // change the caller's instance.
@@ -642,9 +643,9 @@ namespace DraraVan.Connectors
                         // Manually copying to be certain no re-objecting occurs..
                         Choice first = new Choice(item.Key);
                         first.DisplayName = item.Value.DisplayName;
-                        // The Choices collection is assigned, not copied. Options appended during
-                        // a later merge therefore also appear in the first list's own column.
-                        first.Choices = (item.Value as Choice).Choices;
+                        // The Choices collection is copied, so options appended during a later
+                        // merge stay out of the first list's own column.
+                        first.Choices = new List<string>((item.Value as Choice).Choices);
                         schema[item.Key] = first;
                     }
                     else

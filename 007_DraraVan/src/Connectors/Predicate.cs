@@ -741,7 +741,7 @@ namespace DraraVan.Connectors
 			
 			if (IsText)
 			{
-				if (mComparison == Comparisons.DoesNotContain)
+				if (mComparison == Comparisons.DoesNotContain || mComparison == Comparisons.NotEquals)
 					sbSQLResult.Append(" NOT");
 				string escapedValue = Value.Replace("'", "''");
 				if (needsDoubleQuotes(Value))

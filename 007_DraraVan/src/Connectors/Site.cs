@@ -1373,6 +1373,7 @@ namespace DraraVan.Connectors {
                 else {
                     // Each child is added to the board before its fetch starts, so an early
                     // completion finds its key and removes it.
+                    bool started = false;
                     foreach ( Site site in mSubSites ) {
                         mSubSiteBoard.Add( site.Uri.ToString(), site );
 
@@ -1388,6 +1389,14 @@ namespace DraraVan.Connectors {
                             // off the board straight away to avoid waiting for it forever.
                             mSubSiteBoard.Remove( site.Uri.ToString() );
                         }
+                        else {
+                            started = true;
+                        }
+                    }
+
+                    // When no child started, none reports back, so completion is raised here.
+                    if ( !started ) {
+                        callback_GetSubSitesCompleted( this );
                     }
                 }
             }

@@ -17,9 +17,8 @@ namespace DraraVan.Data
 			// Throws if the item holds no ContentType value.
 			var contentType = item.KeyValuePairs[BaseData.cContentType];
 			
-			// Compares the value with the column name "ContentType" itself; any other value yields
-			// null.
-			if (contentType == BaseData.cContentType)
+			// A task's content type value is "Task"; any other value yields null.
+			if (contentType == Query.cContentTypeTask)
 				return new TaskData(item);
 
 			return null;

@@ -211,13 +211,11 @@ namespace DraraVan.Data
 				if (mSPItem.Schema == null)
 					return "";
 					
-				if (!mSPItem.Schema.ContainsKey(cAssignedTo))
+				if (!mSPItem.Schema.ContainsKey(cAssignedTo) || !mSPItem.KeyValuePairs.ContainsKey(cAssignedTo))
 					return "";
 
 				var allAssignments = mSPItem.Schema[cAssignedTo] as PersonOrGroup;
 				
-				// Needs the AssignedTo value in the item as well as the schema column; only the
-				// schema is checked here.
 				return allAssignments.GetFormattedValue(mSPItem.KeyValuePairs[cAssignedTo]);
 			}
 		}
